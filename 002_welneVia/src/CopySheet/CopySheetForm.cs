@@ -1,0 +1,437 @@
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Data;
+using System.Drawing;
+using System.Linq;
+using System.Text;
+using System.Windows.Forms;
+using Autodesk.Revit.UI;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.Architecture;
+using Autodesk.Revit.DB.Plumbing;
+using System.Diagnostics;
+
+namespace CopySheet
+{
+    /// <summary>
+    /// Formular copySheet
+    /// </summary>
+    public partial class CopySheetForm : System.Windows.Forms.Form
+    {
+        /// <summary>
+        /// UI aplikace
+        /// </summary>
+        public UIApplication uiApp;
+        /// <summary>
+        /// Dokument aplikace
+        /// </summary>
+        public UIDocument uidoc;
+        /// <summary>
+        /// Dokument
+        /// </summary>
+        public Document document;
+        /// <summary>
+        /// pohled
+        /// </summary>
+        public Autodesk.Revit.DB.View view;
+        /// <summary>
+        /// This holds the title block types collected in initForm.
+        /// </summary>
+        List<Element> list1;
+
+
+        /// <summary>
+        /// konstruktor formuláře
+        /// </summary>
+        public CopySheetForm()
+        {
+
+            InitializeComponent();
+            lblErrorNum.Visible = false;
+            lblErrorPrefixSheet.Visible = false;
+            lblErrorPrefixView.Visible = false;
+            //lokalizace
+            this.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet HeadLine", WelneVia.Application.currentCulture);
+            label1.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet Label1", WelneVia.Application.currentCulture);
+            label4.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet label4", WelneVia.Application.currentCulture);
+            label7.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet label7", WelneVia.Application.currentCulture);
+            lblErrorPrefixView.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet lblErrorPrefixView", WelneVia.Application.currentCulture);
+            label8.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet label8", WelneVia.Application.currentCulture);
+            label2.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet label2", WelneVia.Application.currentCulture);
+            label3.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet label3", WelneVia.Application.currentCulture);
+            label5.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet label5", WelneVia.Application.currentCulture);
+            lblErrorNum.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet lblErrorNum", WelneVia.Application.currentCulture);
+
+            btnCopy.Text = WelneVia.Application.LocalizationManager.GetString("CopySheet btnCopy", WelneVia.Application.currentCulture);
+            dgVykresy.Columns[0].HeaderText = WelneVia.Application.LocalizationManager.GetString("CopySheet grid0", WelneVia.Application.currentCulture);
+            dgVykresy.Columns[1].HeaderText = WelneVia.Application.LocalizationManager.GetString("CopySheet grid1", WelneVia.Application.currentCulture);
+            dgVykresy.Columns[2].HeaderText = WelneVia.Application.LocalizationManager.GetString("CopySheet grid2", WelneVia.Application.currentCulture);
+
+            this.HelpButtonClicked += CopySheetForm_HelpButtonClicked;
+            
+        }
+
+        private void CopySheetForm_HelpButtonClicked(object sender, CancelEventArgs e)
+        {
+            // The help link opens the CopySheet section of the add-in help page.
+            Process.Start(WelneVia.Application.HelpURL + "#CopySheet");
+        }
+
+        /// <summary>
+        /// inicializace comboboxů
+        /// </summary>
+        public void initForm()
+        {
+           //Rozpinsky
+
+            System.Data.DataTable dt1 = new System.Data.DataTable();
+            dt1.Columns.Add("ID");
+            dt1.Columns.Add("name");
+
+            // The title block types, not their placed instances, are what the new sheets are
+            // created from.
+            FilteredElementCollector collector1 = new FilteredElementCollector(document);
+            collector1.OfCategory(BuiltInCategory.OST_TitleBlocks);
+            collector1.WhereElementIsElementType();
+            list1 = collector1.ToElements().ToList();
+            foreach (Element e in list1)
+            {
+                DataRow row = dt1.NewRow();
+                // IDs are stored as strings so they match the string TitleBlockID values in the
+                // sheet table. The combo column binds on equal values.
+                row["ID"] = e.Id.IntegerValue.ToString();
+                row["name"] = e.Name + ": " + e.Name;
+                dt1.Rows.Add(row);
+            }
+
+
+            //vykresy
+            ElementClassFilter filter = new ElementClassFilter(typeof(ViewSheet));
+            FilteredElementCollector collector = new FilteredElementCollector(document);
+            List<ViewSheet> dd = collector.WherePasses(filter).ToElements().OfType<ViewSheet>().ToList();
+
+            System.Data.DataTable dtSheets = new System.Data.DataTable();
+            dtSheets.Columns.Add("ID");
+            dtSheets.Columns.Add("Name");
+            dtSheets.Columns.Add("TitleBlockID");
+            // The sheets are listed in name order.
+            foreach (ViewSheet e in dd.OrderBy(p => p.Name).ToList())
+            {
+
+                DataRow row = dtSheets.NewRow();
+                row["ID"] = e.Id.IntegerValue;
+                row["Name"] = e.Name;
+                
+                ElementClassFilter filte1r = new ElementClassFilter(typeof(FamilyInstance));
+                FilteredElementCollector collector1r = new FilteredElementCollector(document, e.Id);
+                List<Element> rozp = collector1r.WherePasses(filte1r).ToElements().ToList();
+                if (rozp.Count > 0)
+                {
+                    // The first FamilyInstance on the sheet is taken as its title block, and its
+                    // type becomes the default in the combo cell. Sheets without one leave the
+                    // cell empty.
+                    row["TitleBlockID"] = ((rozp[0] as FamilyInstance).Symbol).Id.IntegerValue.ToString();
+                }
+                dtSheets.Rows.Add(row);
+
+            }
+            dgVykresy.DataSource = dtSheets;
+
+            //v gridu rozpiska
+            DataGridViewComboBoxColumn cmbCell = (DataGridViewComboBoxColumn)dgVykresy.Columns["Rozpiska"];
+            // The combo column lists title block types by ID. The grid's TitleBlockID column
+            // preselects each sheet's current type.
+            cmbCell.DataSource = dt1;
+            cmbCell.DisplayMember = "name";
+            cmbCell.ValueMember = "ID";
+        }
+
+        private void cmbSheet_SelectedIndexChanged(object sender, EventArgs e)
+        {
+         
+           
+        }
+
+       
+        
+        
+
+        private void btnCopy_Click(object sender, EventArgs e)
+        {
+            // Only the view prefix is required. It keeps the duplicated view names from matching
+            // their sources.
+            if (txtPrefix.Text == "")
+            {
+                lblErrorPrefixView.Visible = true;
+                return;
+            }
+            else
+            {
+                lblErrorPrefixView.Visible = false;
+                lblErrorPrefixSheet.Visible = false;
+                try
+                {
+                    // This parse only checks the input. On failure the error label is shown and
+                    // nothing is created.
+                    int.Parse(txtSheetNum.Text);
+                }
+                catch
+                {
+                    lblErrorNum.Visible = true;
+                    return;
+                }
+                int pocet = int.Parse(txtSheetNum.Text);
+                // All selected sheets are made inside this one transaction. Nothing is kept unless
+                // the loop finishes and reaches the commit.
+                Transaction t = new Transaction(uidoc.Document, "typ podlahy");
+                t.Start();
+
+                foreach (DataGridViewRow row in dgVykresy.Rows)
+                {
+                    DataGridViewCheckBoxCell ck = row.Cells["Select"] as DataGridViewCheckBoxCell;
+                    // A check cell that was never clicked holds null rather than false, so such
+                    // rows are passed over before the bool cast.
+                    if (ck.Value == null) {
+                        continue;
+                    }
+                    else
+                    {
+                        if ((bool)ck.Value)
+                        {
+                            // The sheet is looked up through the hidden ID column that holds the
+                            // element id.
+                            ViewSheet sheet = document.GetElement(new ElementId(int.Parse(row.Cells["ID"].Value.ToString()))) as ViewSheet;
+                            DataGridViewComboBoxCell rozpiska = row.Cells["Rozpiska"] as DataGridViewComboBoxCell;
+
+                            Element rozp = document.GetElement(new ElementId(int.Parse(rozpiska.Value.ToString())));
+                            ViewSheet viewSheet = ViewSheet.Create(document, rozp.Id);
+                            //zarovnám rozpisky k sobě
+
+                            ElementClassFilter filtes = new ElementClassFilter(typeof(FamilyInstance));
+                            FilteredElementCollector collectors = new FilteredElementCollector(document, viewSheet.Id);
+                            List<Element> rozps = collectors.WherePasses(filtes).ToElements().ToList();
+
+                            ElementClassFilter filtes1 = new ElementClassFilter(typeof(FamilyInstance));
+                            FilteredElementCollector collectors1 = new FilteredElementCollector(document, sheet.Id);
+                            List<Element> rozps1 = collectors1.WherePasses(filtes1).ToElements().ToList();
+
+                            // The first FamilyInstance on each sheet is taken as its title block.
+                            // The alignment happens only when both the copy and the source have
+                            // one.
+                            if (rozps.Count > 0 && rozps1.Count>0)
+                            {
+                                //rozpiska na vykrese
+                                FamilyInstance f_instance1 = rozps1[0] as FamilyInstance;
+                                BoundingBoxXYZ box1 = f_instance1.get_BoundingBox(sheet);
+
+                                //rozpiska na kopii vykresu
+                                FamilyInstance f_instance = rozps[0] as FamilyInstance;
+                                BoundingBoxXYZ box = f_instance.get_BoundingBox(viewSheet);
+                                // Moving by the negated minimum puts the copy's title block corner
+                                // at the origin. The next move then puts it on the original's
+                                // corner. Example: copy min (2, 1) and original min (5, 3) give
+                                // (0, 0) and then (5, 3), so both title blocks sit in the same
+                                // place on their sheets.
+                                f_instance.Location.Move(box.Min.Negate());
+                                f_instance.Location.Move(box1.Min);
+                            }
+
+
+
+                            foreach (Parameter p in sheet.Parameters)
+                            {
+                                // Read-only parameters on the source are skipped because they
+                                // cannot be written.
+                                if (p.IsReadOnly  )
+                                {
+                                    continue;
+                                }
+
+                                var def = p.Definition as InternalDefinition;
+                                // The sheet number is left out of the parameter copy because it
+                                // has to be unique in the document. It is built from the prefix,
+                                // number and suffix further down.
+                                if (def.BuiltInParameter == BuiltInParameter.SHEET_NUMBER)
+                                {
+                                    continue;
+                                }
+
+                                // The target parameter is matched by its definition name, so the
+                                // first parameter of that name on the new sheet receives the
+                                // value.
+                                Parameter pp = viewSheet.get_Parameter(p.Definition.Name);
+                                Element pEl = document.GetElement(p.Id);
+                                if (pp  != null)
+                                {
+                                    // Parameters that are writable on the source may still be
+                                    // read-only on the new sheet, for example when they are driven
+                                    // by the chosen title block.
+                                    if (pp.IsReadOnly)
+                                    {
+                                        continue;
+                                    }
+                                    // The value is copied with the storage type of the source
+                                    // parameter. Types outside these four are left unset.
+                                    switch (p.StorageType)
+                                    {
+                                        case StorageType.Double:
+                                            pp.Set(p.AsDouble());
+                                            break;
+                                        case StorageType.ElementId:
+                                            pp.Set(p.AsElementId());
+                                            break;
+                                        case StorageType.Integer:
+                                            pp.Set(p.AsInteger());
+                                            break;
+                                        case StorageType.String:
+                                            pp.Set(p.AsString());
+                                            break;
+                                    }
+                                   
+                                }
+                            }
+                            Parameter pt = viewSheet.get_Parameter(BuiltInParameter.SHEET_NUMBER);
+                            if(pt != null)
+                            {
+                                // Example: prefix "A-", start number 101 and suffix "b" give
+                                // "A-101b", and the next ticked sheet gets "A-102b".
+                                pt.Set(txtSheetPrefix.Text +pocet.ToString()+ txtSheetSufix.Text);
+                            }
+                            
+
+
+                            try
+                            {
+                                viewSheet.Name = txtprefixSheet.Text + sheet.Name;
+                                // Renaming can throw, for example when a sheet with that number
+                                // already exists. The catch below shows the message and rolls
+                                // back.
+                                viewSheet.SheetNumber = txtSheetPrefix.Text + pocet.ToString() + txtSheetSufix.Text;
+                            }
+                            catch (Exception es)
+                            {
+                                TaskDialog.Show("Kopírovaní výkresu", es.Message);
+                                // The rollback undoes every sheet created so far in this click,
+                                // not just the current one, because all of them share one
+                                // transaction.
+                                t.RollBack();
+                                return;
+
+                            }
+
+
+
+
+                            List<ElementId> girdIds = sheet.GetAllViewports().ToList();
+
+                            foreach(ElementId id in girdIds)
+                            {
+                                var gr = document.GetElement(id) as Viewport;
+                                var type = document.GetElement(gr.ViewId) as Autodesk.Revit.DB.View;
+                                var circ_center = gr.GetBoxCenter();
+                                var circ_box = gr.get_BoundingBox(sheet);
+                                var circ_tr = new UV();
+
+                                if (circ_box != null)
+                                {
+                                    var circv_tr = new XYZ(type.Outline.Max.U, type.Outline.Max.V, 0);
+                                    var circv_bl = new XYZ(type.Outline.Min.U, type.Outline.Min.V, 0);
+                                    circ_tr = new UV(circ_box.Max.X - circv_tr.X, circ_box.Max.Y - circv_tr.Y);
+                                    
+
+                                }
+                                // A legend can be placed on many sheets, so the same view is
+                                // placed again. Other views can sit on only one sheet, so they are
+                                // duplicated first.
+                                if (type.ViewType == ViewType.Legend)
+                                {
+                                    var nev = Viewport.Create(document, viewSheet.Id, type.Id, new XYZ());
+                                    if (nev != null)
+                                    {
+                                        // The viewport is re-centred on the original box centre,
+                                        // so the point given to Create only matters until this
+                                        // call.
+                                        nev.SetBoxCenter(circ_center);
+                                        ElementId idtype = gr.GetTypeId();
+                                        if (idtype != null)
+                                        {
+                                            nev.ChangeTypeId(idtype);
+                                        }
+                                    }
+                                        
+                                }
+                                else
+                                {
+                                    // WithDetailing brings the view-specific annotation along with
+                                    // the duplicate.
+                                    var newId = type.Duplicate(ViewDuplicateOption.WithDetailing);
+                                    var vv = document.GetElement(newId) as Autodesk.Revit.DB.View;
+
+                                   // These characters are not allowed in Revit view names. They
+                                   // are stripped so that setting the name with the prefix does
+                                   // not throw.
+                                   string p=type.Name.Replace("\\","");
+                                    p = p.Replace(":", "");
+                                    p = p.Replace("{", "");
+                                    p = p.Replace("}", "");
+                                    p = p.Replace("[", "");
+                                    p = p.Replace("]", "");
+                                    p = p.Replace("|", "");
+                                    p = p.Replace(";", "");
+                                    p = p.Replace("<", "");
+                                    p = p.Replace(">", "");
+                                    p = p.Replace("?", "");
+                                    p = p.Replace("`", "");
+                                    p = p.Replace("~", "");
+                                    try
+                                    {
+                                        vv.Name = txtPrefix.Text + p;
+                                        var nev = Viewport.Create(document, viewSheet.Id, vv.Id, new XYZ(circ_tr.U, circ_tr.V, 0));
+                                        nev.SetBoxCenter(circ_center);
+                                        // The viewport type is copied so the title and border
+                                        // style match the source sheet.
+                                        nev.ChangeTypeId(gr.GetTypeId());
+                                    }
+                                    catch(Exception es)
+                                    {
+                                        TaskDialog.Show("Kopírovaní výkresu", es.Message);
+                                        t.RollBack();
+                                        return;
+
+                                    }
+
+                                }
+                            }
+
+                            //pridani schedule
+                            ElementClassFilter filte1r = new ElementClassFilter(typeof(ScheduleSheetInstance));
+                            FilteredElementCollector collector1r = new FilteredElementCollector(document, sheet.Id);
+                            List<ScheduleSheetInstance> lss = collector1r.WherePasses(filte1r).ToElements().OfType<ScheduleSheetInstance>().ToList();
+
+                            foreach(ScheduleSheetInstance ss in lss)
+                            {
+                                var newSchedule = document.GetElement(ss.ScheduleId) as ViewSchedule;
+                                // Revision schedules come with the title block itself and are not
+                                // placed separately.
+                                if (newSchedule.IsTitleblockRevisionSchedule == false)
+                                {
+                                    // The original insertion point keeps the schedule at the same
+                                    // spot on the new sheet.
+                                    ScheduleSheetInstance d = ScheduleSheetInstance.Create(document, viewSheet.Id, ss.ScheduleId, ss.Point);
+                                }
+                            }
+                            
+                        }
+                        // This runs for every row whose check cell has a value, ticked or not, so
+                        // the next number advances past unticked rows that were once touched.
+                        pocet = pocet + 1;
+                    }
+
+                }
+                t.Commit();
+                Close();
+            }
+        }
+    }
+}
