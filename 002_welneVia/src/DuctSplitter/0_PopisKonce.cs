@@ -9,12 +9,12 @@ using System.Text;
 
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.UI.Selection;
+using WindowHandle = Optimal.WindowHandle;
 
 namespace DuctSplitter
 {
     /// <summary>
-    /// The command edits marks but opens no transaction itself, so the regeneration and transaction
-    /// modes here decide how those edits are applied.
+    /// The command writes the marks in its own transaction, opened in the form's select handler.
     /// </summary>
     [Regeneration(RegenerationOption.Manual)]
     [Transaction(TransactionMode.Manual)]
@@ -265,7 +265,8 @@ namespace DuctSplitter
                 }
             }
             List<Types> types = new List<Types>();
-
+            Transaction t = new Transaction(document, "Popis");
+            t.Start();
             foreach (var kvp in pointAirsSplitter)
             {
 
@@ -293,7 +294,7 @@ namespace DuctSplitter
                     {
                         BoundingBoxXYZ bbox = airEl.get_BoundingBox(view);
                         width = Math.Abs(bbox.Max.X - bbox.Min.X);
-                        height = Math.Abs(bbox.Max.X - bbox.Min.X);
+                        height = Math.Abs(bbox.Max.Y - bbox.Min.Y);
                         var dWidth = air.width - width;
                         var dHeigth = air.height - height;
                         if (dWidth > -0.00001 && dWidth < 0.0001 && dHeigth > -0.00001 && dHeigth < 0.0001 && air.typeID == airEl.GetTypeId())
@@ -342,6 +343,7 @@ namespace DuctSplitter
                     parElement.Set((sender as PopisForm).tbxPrefix.Text + type.markID.ToString().PadLeft((int)(sender as PopisForm).numPadding.Value, '0') + (sender as PopisForm).tbxSuffix.Text);
 
             }
+            t.Commit();
         }
 
         /// <summary>

@@ -9,6 +9,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.Linq;
 using System.Windows.Forms;
+using WindowHandle = Optimal.WindowHandle;
 
 namespace DuctSplitter
 {

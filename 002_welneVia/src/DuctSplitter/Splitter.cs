@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using Autodesk.Revit.UI.Selection;
 using Autodesk.Revit.Attributes;
 using WelneVia;
+using WindowHandle = Optimal.WindowHandle;
 
 namespace DuctSplitter
 {
@@ -24,7 +25,7 @@ namespace DuctSplitter
         public UIApplication uiApp;
         public UIDocument uiDoc;
         public Document document;
-        public View view;
+        public Autodesk.Revit.DB.View view;
 
         private double delkaRect = 0;
         private double delkaRound = 0;

@@ -15,7 +15,7 @@ namespace Optimal
         public UIApplication uiApp;
         public UIDocument uidoc;
         public Document document;
-        public View view;
+        public Autodesk.Revit.DB.View view;
 
         private static WindowHandle _hWndRevit = null;
 

@@ -166,7 +166,7 @@ namespace Optimal
                 foreach (DataGridViewRow row in dataGridView1.Rows)
                 {
                     ElementId eID = new ElementId(Int32.Parse(row.Cells["ID"].Value.ToString()));
-                    string size = row.Cells[4].Value.ToString();
+                    string size = row.Cells[3].Value.ToString();
                     double Tloustka = 0;
                     Double.TryParse(row.Cells[5].Value.ToString(), out Tloustka);
                     // The grid holds thickness in the display unit shown in the column header.
@@ -220,7 +220,7 @@ namespace Optimal
                 {
                     ElementId eID = new ElementId(Int32.Parse(row.Cells["ID"].Value.ToString()));
                     Element pipeElem = document.GetElement(eID);
-                    string size = row.Cells[4].Value.ToString();
+                    string size = row.Cells[3].Value.ToString();
                     double Tloustka = 0;
                     Double.TryParse(row.Cells[5].Value.ToString(), out Tloustka);
                     Tloustka = WelneVia.Utils.getFeet(Tloustka);

@@ -16,81 +16,6 @@ using System.Reflection;
 
 namespace Optimal
 {
-    public class SavedValuesDuct
-    {
-        public int ElementID;
-        public string size;
-        public int IzolaceID;
-        public double Tloustka;
-    }
-
-    public class TypesFind
-    {
-        public int typeID;
-        public string size;
-        public double MaxSize;
-        public bool isFamilyInstance;
-    }
-
-    public static class RWData
-    {
-        public static void StoreElementIDtoElement(ElementId id, Element el)
-        {
-            //get or create schema
-            List<Schema> schemas = Autodesk.Revit.DB.ExtensibleStorage.Schema.ListSchemas().Where(p => p.SchemaName == "CS_Annotation").ToList();
-            Schema schema = null;
-            if (schemas.Count == 0)
-            {
-                //create schema
-                SchemaBuilder sb = new SchemaBuilder(new Guid("b438052e-0a57-4813-9d92-25bd6b2d9599"));
-                sb.SetReadAccessLevel(AccessLevel.Public);
-                sb.SetWriteAccessLevel(AccessLevel.Public);
-                sb.SetVendorId("CDSO");
-
-                FieldBuilder fb = sb.AddSimpleField("SystemID", typeof(ElementId));
-                fb.SetDocumentation("A stored data.");
-
-                sb.SetSchemaName("CS_Annotation");
-
-                schema = sb.Finish();
-            }
-            else
-            {
-                schema = schemas[0];
-            }
-            //store data
-            Entity entity = new Entity(schema);
-            entity.Set<ElementId>(schema.GetField("SystemID"), id);
-            el.SetEntity(entity);
-        }
-        //read saved data
-        public static ElementId ReadElementIDfromElement(Element el)
-        {
-            List<Schema> schemas = Autodesk.Revit.DB.ExtensibleStorage.Schema.ListSchemas().Where(p => p.SchemaName == "CS_Annotation").ToList();
-            if (schemas.Count > 0)
-            {
-                Entity entity = el.GetEntity(schemas[0]);
-                if (entity != null)
-                {
-                    try
-                    {
-                        // An element without stored data gives back an entity whose Schema is
-                        // null, not a null entity.
-                        if (entity.Schema != null)
-                        {
-                            ElementId id = entity.Get<ElementId>(schemas[0].GetField("SystemID"));
-                            return id;
-                        }
-                    }
-                    catch (Exception)
-                    {
-                    }
-                }
-            }
-            return null;
-        }
-    }
-
     public partial class SmerProudeniForm : System.Windows.Forms.Form
     {
         public Autodesk.Revit.UI.UIApplication uiApp;
@@ -197,16 +122,5 @@ namespace Optimal
                 cbListSystem.SetItemChecked(i, cbAllSystems.Checked);
             }
         }
-    }
-
-    /// <summary>
-    /// Carries references to the live form controls so the generate handler can read the checked
-    /// systems, views and angle text.
-    /// </summary>
-    public class sendItem
-    {
-        public System.Windows.Forms.TextBox txtUhel;
-        public System.Windows.Forms.CheckedListBox cbListSystem;
-        public System.Windows.Forms.CheckedListBox cbListView;
     }
 }
