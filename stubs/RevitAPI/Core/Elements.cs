@@ -1,0 +1,169 @@
+// Part of the Revit API stand-in: the element classes and their hierarchy. Members beyond the basics are
+// added by each area in its own partial files (stubs/RevitAPI/<Area>/).
+using System.Collections.Generic;
+using System.Linq;
+
+namespace Autodesk.Revit.DB
+{
+    public partial class Level : Element
+    {
+        public double Elevation { get => get_Parameter(BuiltInParameter.LEVEL_ELEV)?.AsDouble() ?? 0; set => (get_Parameter(BuiltInParameter.LEVEL_ELEV) ?? AddParameter(BuiltInParameter.LEVEL_ELEV, 0.0)).Set(value); }
+        public double ProjectElevation => Elevation;
+    }
+    public partial class View : Element
+    {
+        public ViewType ViewType { get; set; } = ViewType.FloorPlan;
+        public string ViewName { get => Name; set => Name = value; }
+        public int Scale { get; set; } = 100;
+        public bool IsTemplate { get; set; }
+        public Level GenLevel => Level;
+        public XYZ Origin { get; set; } = XYZ.Zero;
+        public XYZ ViewDirection { get; set; } = XYZ.BasisZ;
+        public XYZ RightDirection { get; set; } = XYZ.BasisX;
+        public XYZ UpDirection { get; set; } = XYZ.BasisY;
+        public BoundingBoxXYZ CropBox { get; set; }
+        public bool CropBoxActive { get; set; }
+        public SketchPlane SketchPlane { get; set; }
+        public bool CanBePrinted => !IsTemplate;
+    }
+    public partial class ViewPlan : View { }
+    public partial class ViewSection : View { }
+    public partial class View3D : View { }
+    public partial class ViewDrafting : View { }
+    public partial class ViewSheet : View
+    {
+        public string SheetNumber { get => get_Parameter(BuiltInParameter.SHEET_NUMBER)?.AsString() ?? ""; set => (get_Parameter(BuiltInParameter.SHEET_NUMBER) ?? AddParameter(BuiltInParameter.SHEET_NUMBER, "")).Set(value); }
+    }
+    public partial class TableView : View { }
+    public partial class ViewSchedule : TableView { }
+    public partial class Viewport : Element { public ElementId ViewId { get; set; } = ElementId.InvalidElementId; public ElementId SheetId => OwnerViewId; }
+    public partial class SketchPlane : Element { public Plane Plane { get; set; } = new Plane(); public Plane GetPlane() => Plane; }
+
+    public partial class HostObject : Element { }
+    public partial class Wall : HostObject
+    {
+        public WallType WallType { get => Document?.GetElement(GetTypeId()) as WallType; set => ChangeTypeId(value.Id); }
+        public double Width { get => get_Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)?.AsDouble() ?? WallType?.Width ?? 0; }
+        public bool Flipped { get; set; }
+        public XYZ Orientation { get { var c = (Location as LocationCurve)?.Curve as Line; var d = c?.Direction ?? XYZ.BasisX; var o = new XYZ(d.Y, -d.X, 0); return Flipped ? o.Negate() : o; } }
+    }
+    public partial class CeilingAndFloor : HostObject { }
+    public partial class Floor : CeilingAndFloor { public FloorType FloorType => Document?.GetElement(GetTypeId()) as FloorType; }
+    public partial class Ceiling : CeilingAndFloor { }
+    public partial class RoofBase : HostObject { public RoofType RoofType => Document?.GetElement(GetTypeId()) as RoofType; }
+    public partial class FootPrintRoof : RoofBase { }
+    public partial class ExtrusionRoof : RoofBase { }
+
+    public partial class Instance : Element
+    {
+        public Transform GetTransform() { var p = Location as LocationPoint; var t = Transform.CreateRotation(XYZ.BasisZ, p?.Rotation ?? 0); t.Origin = p?.Point ?? XYZ.Zero; return t; }
+    }
+    public partial class FamilyInstance : Instance
+    {
+        public FamilySymbol Symbol { get => Document?.GetElement(GetTypeId()) as FamilySymbol; set => ChangeTypeId(value.Id); }
+        public Element Host => Document?.GetElement(HostId);
+        public bool HandFlipped { get; set; }
+        public bool FacingFlipped { get; set; }
+        public XYZ FacingOrientation { get; set; } = XYZ.BasisY;
+        public XYZ HandOrientation { get; set; } = XYZ.BasisX;
+        public ElementId SuperComponentId { get; set; } = ElementId.InvalidElementId;
+        public Element SuperComponent => Document?.GetElement(SuperComponentId);
+    }
+    public partial class ImportInstance : Instance { public bool IsLinked { get; set; } }
+    public partial class InsertableObject : ElementType { }
+    public partial class FamilySymbol : InsertableObject
+    {
+        public Family Family => Document?.AllElements.OfType<Family>().FirstOrDefault(f => f.Name == FamilyName);
+        public bool IsActive { get; set; } = true;
+        public void Activate() => IsActive = true;
+    }
+    public partial class Family : Element { public IEnumerable<ElementId> GetFamilySymbolIds() => Document.AllElements.OfType<FamilySymbol>().Where(s => s.FamilyName == Name).Select(s => s.Id).ToList(); }
+    public partial class HostObjAttributes : ElementType { }
+    public partial class WallType : HostObjAttributes { public double Width { get => get_Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)?.AsDouble() ?? 0; } public WallKind Kind { get; set; } = WallKind.Basic; }
+    public partial class FloorType : HostObjAttributes { }
+    public partial class RoofType : HostObjAttributes { }
+    public partial class CeilingType : HostObjAttributes { }
+    public partial class CADLinkType : ElementType { }
+    public partial class GroupType : ElementType { }
+    public partial class Group : Element { public GroupType GroupType => Document?.GetElement(GetTypeId()) as GroupType; public IList<ElementId> GetMemberIds() => Document.AllElements.Where(e => e.GroupId == Id).Select(e => e.Id).ToList(); }
+
+    public partial class CurveElement : Element
+    {
+        public Curve GeometryCurve { get => (Location as LocationCurve)?.Curve; set { if (Location is LocationCurve l) l.Curve = value; else Location = new LocationCurve(value); } }
+        public GraphicsStyle LineStyle { get; set; }
+    }
+    public partial class ModelCurve : CurveElement { }
+    public partial class DetailCurve : CurveElement { }
+    public partial class DetailLine : DetailCurve { }
+    public partial class TextElement : Element { }
+    public partial class TextNote : TextElement
+    {
+        string text = "";
+        public string Text { get => text; set { var o = text; Changing(() => text = o); text = value; } }
+        public XYZ Coord => (Location as LocationPoint)?.Point;
+    }
+    public partial class TextNoteType : ElementType { }
+    public partial class Dimension : Element { }
+    public partial class DimensionType : ElementType { }
+    public partial class IndependentTag : Element { public ElementId TaggedLocalElementId { get; set; } = ElementId.InvalidElementId; }
+    public partial class Material : Element { }
+    public partial class GraphicsStyle : Element { public Category GraphicsStyleCategory => Category; }
+    public partial class Phase : Element { }
+    public partial class ProjectInfo : Element { }
+    public partial class ParameterElement : Element { }
+    public partial class SharedParameterElement : ParameterElement { }
+
+    public partial class SpatialElement : Element
+    {
+        public double Area => get_Parameter(BuiltInParameter.ROOM_AREA)?.AsDouble() ?? 0;
+        public double Perimeter => get_Parameter(BuiltInParameter.ROOM_PERIMETER)?.AsDouble() ?? 0;
+        public string Number { get => get_Parameter(BuiltInParameter.ROOM_NUMBER)?.AsString() ?? ""; set => (get_Parameter(BuiltInParameter.ROOM_NUMBER) ?? AddParameter(BuiltInParameter.ROOM_NUMBER, "")).Set(value); }
+        public override string Name { get => get_Parameter(BuiltInParameter.ROOM_NAME)?.AsString() ?? base.Name; set { if (get_Parameter(BuiltInParameter.ROOM_NAME) is Parameter p) p.Set(value); else base.Name = value; } }
+    }
+    public partial class Area : SpatialElement { }
+    public partial class MEPCurve : HostObject { }
+    public partial class MEPCurveType : ElementType { }
+    public partial class MEPSystem : Element { }
+    public partial class MEPModel : APIObject { }
+    public partial class InsulationLiningBase : Element { public ElementId HostElementId => HostId; }
+    public partial class Connector : APIObject { }
+    public partial class ConnectorManager : APIObject { }
+    public partial class ConnectorSet : RevitSet<Connector> { }
+}
+namespace Autodesk.Revit.DB.Architecture
+{
+    public partial class Room : SpatialElement { }
+    public partial class RoomTag : Element { }
+}
+namespace Autodesk.Revit.DB.Mechanical
+{
+    public partial class Space : SpatialElement { }
+    public partial class Duct : MEPCurve { }
+    public partial class FlexDuct : MEPCurve { }
+    public partial class DuctType : MEPCurveType { }
+    public partial class DuctInsulation : InsulationLiningBase { }
+    public partial class DuctInsulationType : ElementType { }
+    public partial class MechanicalSystem : MEPSystem { }
+    public partial class MechanicalFitting : MEPModel { }
+}
+namespace Autodesk.Revit.DB.Plumbing
+{
+    public partial class Pipe : MEPCurve { }
+    public partial class PipeType : MEPCurveType { }
+    public partial class PipeInsulation : InsulationLiningBase { }
+    public partial class PipeInsulationType : ElementType { }
+    public partial class PipingSystem : MEPSystem { }
+}
+namespace Autodesk.Revit.DB
+{
+    public partial class CompoundStructure : APIObject { public IList<CompoundStructureLayer> GetLayers() => Layers; public List<CompoundStructureLayer> Layers { get; } = new List<CompoundStructureLayer>(); public int LayerCount => Layers.Count; public double GetWidth() => Layers.Sum(l => l.Width); }
+    public partial class CompoundStructureLayer : APIObject { public double Width { get; set; } public ElementId MaterialId { get; set; } = ElementId.InvalidElementId; public MaterialFunctionAssignment Function { get; set; } }
+    public enum MaterialFunctionAssignment { None, Structure, Substrate, Insulation, Finish1, Finish2, Membrane, StructuralDeck }
+    public partial class ScheduleDefinition : APIObject { }
+    public partial class ScheduleField : APIObject { }
+    public partial class TableData : APIObject { }
+    public partial class TableSectionData : APIObject { }
+}
+namespace Autodesk.Revit.DB.Structure { public enum StructuralType { NonStructural, Beam, Brace, Column, Footing, UnknownFraming } }
+namespace Autodesk.Revit.DB.IFC { public partial class ExporterIFC { } }
+namespace Autodesk.Revit.UI.Events { public partial class DialogBoxShowingEventArgs : Autodesk.Revit.DB.Events.RevitAPIEventArgs { } }
