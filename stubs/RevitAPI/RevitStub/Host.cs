@@ -44,8 +44,12 @@ namespace RevitStub
             finally
             {
                 if (t != null && t.HasStarted()) t.RollBack();
-                foreach (var s in doc.Scopes.ToList()) { Answers.Log("Transaction left open by the command: " + s.Name); }
-                doc.Scopes.Clear();
+                for (int i = doc.Scopes.Count - 1; i >= 0; i--)
+                {   // as Revit does: a transaction the command left open is rolled back
+                    var s = doc.Scopes[i]; Answers.Log("Transaction left open by the command, rolled back: " + s.Name);
+                    doc.Scopes.RemoveAt(i);
+                    for (int j = s.Undo.Count - 1; j >= 0; j--) s.Undo[j]();
+                }
                 doc.RequireTransaction = false;
             }
         }
@@ -195,7 +199,8 @@ namespace RevitStub
             foreach (var f in WinForms.Application.OpenForms.Cast<WinForms.Form>().ToList())
             {
                 if (!f.Visible || !seen.Add(f)) continue;
-                var text = string.Join(" / ", All(f).OfType<WinForms.Label>().Select(l => l.Text).Where(t => t.Length > 0).Take(5));
+                var text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as string
+                    ?? string.Join(" / ", All(f).OfType<WinForms.Label>().Select(l => l.Text).Where(t => t.Length > 0).Take(5));
                 Answers.Log($"Form {f.GetType().Name} \"{f.Name}\" [{f.Text}] {text}");
                 var q = new[] { f.GetType().Name, f.Name, f.GetType().FullName }.Select(k => answers.TryGetValue(k, out var a) && a.Count > 0 ? a : null).FirstOrDefault(a => a != null);
                 try
