@@ -22,6 +22,9 @@ namespace Autodesk.Revit.DB
         public bool IsFamilyDocument { get; set; }
         public bool IsWorkshared { get; set; }
         public bool IsModified { get; set; }
+        /// <summary>Stand-in: the project's display units (model file attributes lengthUnit / areaUnit).</summary>
+        public DisplayUnitType LengthUnit { get; set; } = DisplayUnitType.DUT_MILLIMETERS;
+        public DisplayUnitType AreaUnit { get; set; } = DisplayUnitType.DUT_SQUARE_METERS;
         public bool IsReadOnly { get; set; }
         /// <summary>Stand-in: changes outside an open transaction throw (set by the host while a command runs).</summary>
         public bool RequireTransaction { get; set; }

@@ -196,7 +196,8 @@ namespace Autodesk.Revit.DB
             Definition = d; IsReadOnly = readOnly;
             StorageType = value is string ? StorageType.String : value is double || value is float ? StorageType.Double : value is int || value is bool ? StorageType.Integer : value is ElementId ? StorageType.ElementId : StorageType.String;
             this.value = value is bool b ? (b ? 1 : 0) : value is float f ? (double)f : value;
-            if (d.ParameterType == ParameterType.Text && StorageType != StorageType.String) d.ParameterType = StorageType == StorageType.Double ? ParameterType.Number : ParameterType.Integer;
+            if (d.ParameterType == ParameterType.Text && StorageType != StorageType.String)   // a built-in double is a length (an area when its name says so)
+                d.ParameterType = StorageType != StorageType.Double ? ParameterType.Integer : !(d is InternalDefinition i && i.BuiltInParameter != BuiltInParameter.INVALID) ? ParameterType.Number : d.Name.Contains("AREA") ? ParameterType.Area : ParameterType.Length;
         }
         public Parameter(Definition d, StorageType type, object value, bool readOnly = false) : this(d, value, readOnly) { StorageType = type; }
         public Definition Definition { get; }
@@ -221,14 +222,17 @@ namespace Autodesk.Revit.DB
             if (DisplayText != null) return DisplayText;
             switch (StorageType)
             {
-                case StorageType.Double: return AsDouble().ToString("0.###", CultureInfo.CurrentCulture);
+                case StorageType.Double: return UnitUtils.ConvertFromInternalUnits(AsDouble(), DisplayUnitType).ToString("0.##", CultureInfo.CurrentCulture);
                 case StorageType.Integer: return AsInteger().ToString(CultureInfo.CurrentCulture);
                 case StorageType.ElementId: var e = Element?.Document?.GetElement(AsElementId()); return e?.Name ?? AsElementId().ToString();
                 case StorageType.String: return AsString();
             }
             return null;
         }
-        public bool SetValueString(string s) { DisplayText = null; return StorageType == StorageType.Double && double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, out var d) ? Set(d) : StorageType == StorageType.Integer && int.TryParse(s, out var i) ? Set(i) : StorageType == StorageType.String && Set(s); }
+        /// <summary>The display unit of a length or area parameter: the document's (Document.LengthUnit / AreaUnit).</summary>
+        public DisplayUnitType DisplayUnitType => Definition.ParameterType == ParameterType.Length ? Element?.Document?.LengthUnit ?? DisplayUnitType.DUT_MILLIMETERS
+            : Definition.ParameterType == ParameterType.Area ? Element?.Document?.AreaUnit ?? DisplayUnitType.DUT_SQUARE_METERS : DisplayUnitType.DUT_UNDEFINED;
+        public bool SetValueString(string s) { DisplayText = null; return StorageType == StorageType.Double && double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, out var d) ? Set(UnitUtils.ConvertToInternalUnits(d, DisplayUnitType)) : StorageType == StorageType.Integer && int.TryParse(s, out var i) ? Set(i) : StorageType == StorageType.String && Set(s); }
         public bool Set(string s) => StorageType == StorageType.String && Store(s);
         public bool Set(double d) => StorageType == StorageType.Double && Store(d);
         public bool Set(int i) => StorageType == StorageType.Integer && Store(i);

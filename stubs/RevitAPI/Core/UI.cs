@@ -100,10 +100,11 @@ namespace Autodesk.Revit.UI
         public bool Visible { get; set; } = true;
         public readonly List<RibbonItem> Items = new List<RibbonItem>();
         public IList<RibbonItem> GetItems() => Items;
-        public RibbonItem AddItem(RibbonItemData d) { var i = d.Build(); Items.Add(i); return i; }
+        void Check(RibbonItemData d) { if (Items.Any(i => i.Name == d.Name)) throw new Autodesk.Revit.Exceptions.ArgumentException($"An item named {d.Name} already exists in the panel."); }
+        public RibbonItem AddItem(RibbonItemData d) { Check(d); var i = d.Build(); Items.Add(i); return i; }
         public IList<RibbonItem> AddStackedItems(RibbonItemData a, RibbonItemData b) => Stack(a, b);
         public IList<RibbonItem> AddStackedItems(RibbonItemData a, RibbonItemData b, RibbonItemData c) => Stack(a, b, c);
-        IList<RibbonItem> Stack(params RibbonItemData[] d) { var l = d.Select(x => x.Build()).ToList(); foreach (var i in l) i.Stacked = true; Items.AddRange(l); return l; }
+        IList<RibbonItem> Stack(params RibbonItemData[] d) { foreach (var x in d) Check(x); var l = d.Select(x => x.Build()).ToList(); foreach (var i in l) i.Stacked = true; Items.AddRange(l); return l; }
         public void AddSeparator() => Items.Add(new RibbonItem { Name = "---", ItemText = "---" });
         public void AddSlideOut() => Items.Add(new RibbonItem { Name = "slide-out", ItemText = "slide-out" });
     }

@@ -1,8 +1,9 @@
 // Part of the Revit API stand-in: the model file, a plain XML file a person can write and read.
-//   <model title="...">
+//   <model title="..." lengthUnit="DUT_MILLIMETERS" areaUnit="DUT_SQUARE_METERS">   (display units; both optional)
 //     <schema guid=".." name=".."><field name=".." type="System.Int32" container="Simple"/></schema>
 //     <element id="12" class="Wall" category="OST_Walls" name="W1" type="11" level="10" host=".." view=".." uniqueId="..">
-//       <p bip="WALL_ATTR_WIDTH_PARAM" storage="Double" value="0.82" readonly="true"/>   (or name=".." [shared="guid"])
+//       <p bip="WALL_ATTR_WIDTH_PARAM" storage="Double" value="0.82" readonly="true"/>   (or name=".." [shared="guid"];
+//          optional paramType="Length/Area/Number/..." (a built-in double is a Length, an Area if its name has AREA) and display="text")
 //       <point at="x y z" rotation="0"/> | <line from="x y z" to="x y z"/> | <arc from=".." to=".." mid=".."/>
 //       <entity schema="guid"><f name="..">value</f></entity>
 //       ... whatever the class's ReadXml/WriteXml override adds
@@ -55,6 +56,8 @@ namespace RevitStub
         {
             var doc = new Document(app);
             if (root.Attribute("title") != null) doc.Title = (string)root.Attribute("title");
+            if (root.Attribute("lengthUnit") != null) doc.LengthUnit = (DisplayUnitType)Enum.Parse(typeof(DisplayUnitType), (string)root.Attribute("lengthUnit"));
+            if (root.Attribute("areaUnit") != null) doc.AreaUnit = (DisplayUnitType)Enum.Parse(typeof(DisplayUnitType), (string)root.Attribute("areaUnit"));
             foreach (var s in root.Elements("schema"))
             {
                 var g = Guid.Parse((string)s.Attribute("guid"));
@@ -113,7 +116,6 @@ namespace RevitStub
             string A(string n) => (string)p.Attribute(n);
             Definition d = A("bip") != null ? new InternalDefinition((BuiltInParameter)Enum.Parse(typeof(BuiltInParameter), A("bip")))
                 : A("shared") != null ? new ExternalDefinition { Name = A("name"), GUID = Guid.Parse(A("shared")) } : (Definition)new InternalDefinition(A("name"));
-            if (A("paramType") != null) d.ParameterType = (ParameterType)Enum.Parse(typeof(ParameterType), A("paramType"));
             var st = (StorageType)Enum.Parse(typeof(StorageType), A("storage") ?? "String");
             string v = A("value");
             object val = v == null ? null : st == StorageType.Double ? double.Parse(v, Inv) : st == StorageType.Integer ? int.Parse(v, Inv) : st == StorageType.ElementId ? Id(v) : (object)v;
@@ -125,7 +127,7 @@ namespace RevitStub
         public static void Save(Document doc, string path) => Write(doc).Save(path);
         public static XDocument Write(Document doc)
         {
-            var root = new XElement("model", new XAttribute("title", doc.Title));
+            var root = new XElement("model", new XAttribute("title", doc.Title), new XAttribute("lengthUnit", doc.LengthUnit), new XAttribute("areaUnit", doc.AreaUnit));
             if (doc.ActiveView != null) root.Add(new XAttribute("activeView", doc.ActiveView.Id));
             var used = doc.AllElements.SelectMany(e => e.Entities.Keys).Distinct().Select(Schema.Lookup).Where(s => s != null);
             foreach (var s in used)
