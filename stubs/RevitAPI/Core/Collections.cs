@@ -9,10 +9,10 @@ namespace Autodesk.Revit.DB
     public class RevitSet<T> : IEnumerable<T>
     {
         internal readonly List<T> Items = new List<T>();
-        public bool Insert(T item) { if (Items.Contains(item)) return false; Items.Add(item); return true; }
-        public int Erase(T item) => Items.Remove(item) ? 1 : 0;
+        public virtual bool Insert(T item) { if (Items.Contains(item)) return false; Items.Add(item); return true; }
+        public virtual int Erase(T item) => Items.Remove(item) ? 1 : 0;
         public bool Contains(T item) => Items.Contains(item);
-        public void Clear() => Items.Clear();
+        public virtual void Clear() => Items.Clear();
         public int Size => Items.Count;
         public bool IsEmpty => Items.Count == 0;
         public RevitIterator<T> ForwardIterator() => new RevitIterator<T>(Items);

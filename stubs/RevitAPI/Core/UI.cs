@@ -241,9 +241,9 @@ namespace Autodesk.Revit.UI.Selection
     {
         readonly Selection owner;
         internal SelElementSet(Selection s) { owner = s; }
-        public new bool Insert(Element e) { var r = base.Insert(e); owner.Sync(this); return r; }
-        public new int Erase(Element e) { var r = base.Erase(e); owner.Sync(this); return r; }
-        public new void Clear() { base.Clear(); owner.Sync(this); }
+        public override bool Insert(Element e) { var r = base.Insert(e); owner.Sync(this); return r; }
+        public override int Erase(Element e) { var r = base.Erase(e); owner.Sync(this); return r; }
+        public override void Clear() { base.Clear(); owner.Sync(this); }
         public void Add(Element e) => Insert(e);
         public void Remove(Element e) => Erase(e);
     }

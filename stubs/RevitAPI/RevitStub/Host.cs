@@ -29,6 +29,7 @@ namespace RevitStub
         {
             message = "";
             var ui = new UIApplication(doc.Application) { ActiveUIDocument = new UIDocument(doc) };
+            ui.ActiveUIDocument.Selection.SetElementIds(Answers.Selected);
             var data = new ExternalCommandData { Application = ui };
             var mode = cmd.GetType().GetCustomAttribute<TransactionAttribute>()?.Mode ?? TransactionMode.Manual;
             Transaction t = null;
@@ -89,6 +90,7 @@ namespace RevitStub
     }
 
     /// <summary>Answers given in place of the user, taken in order. Host answers file, one per line:
+    ///   select 12 13          the elements selected when the command starts
     ///   pick 1234 [x y z]     an element (with the picked point)
     ///   finish                ends a PickObjects
     ///   point x y z           PickPoint
@@ -102,7 +104,10 @@ namespace RevitStub
         static readonly Queue<TaskDialogResult> dialogs = new Queue<TaskDialogResult>();
         public static readonly List<string> Logged = new List<string>();
         public static void Log(string s) { Logged.Add(s); Console.WriteLine(s); }
-        public static void Reset() { picks.Clear(); points.Clear(); dialogs.Clear(); Forms.Clear(); Logged.Clear(); }
+        /// <summary>The elements selected before the command starts.</summary>
+        public static readonly List<ElementId> Selected = new List<ElementId>();
+        public static void Select(params int[] ids) { foreach (var i in ids) Selected.Add(new ElementId(i)); }
+        public static void Reset() { Selected.Clear(); picks.Clear(); points.Clear(); dialogs.Clear(); Forms.Clear(); Logged.Clear(); }
         public static void Pick(params int[] ids) { foreach (var i in ids) picks.Enqueue(new ElementId(i)); }
         public static void Pick(ElementId id, XYZ at = null) => picks.Enqueue(new Reference(id) { GlobalPoint = at });
         public static void Pick(Reference r) => picks.Enqueue(r);
@@ -134,6 +139,7 @@ namespace RevitStub
                 {
                     case "pick": if (nums.Length >= 4) Pick(new ElementId(int.Parse(nums[0])), new XYZ(D(1), D(2), D(3))); else Pick(int.Parse(nums[0])); break;
                     case "finish": Finish(); break;
+                    case "select": Select(nums.Select(int.Parse).ToArray()); break;
                     case "point": Point(new XYZ(D(0), D(1), D(2))); break;
                     case "dialog": Dialog((TaskDialogResult)Enum.Parse(typeof(TaskDialogResult), rest, true)); break;
                     case "form": Forms.AnswerLine(rest); break;
