@@ -1,0 +1,108 @@
+using System;
+using System.Linq;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.Mechanical;
+using Autodesk.Revit.UI;
+using RevitStub;
+using Xunit;
+
+namespace RaldeRio.WelneVia.Tests
+{
+    /// <summary>Optimal commands on a supply system of three joined ducts, 10 ft each, in a floor plan.</summary>
+    [Collection("WelneVia.Application")]
+    public class OptimalTests
+    {
+        internal const string System = @"<element id='1' class='ViewPlan' category='OST_Views' name='Plan' viewType='FloorPlan'/>
+<element id='2' class='SketchPlane' view='1'/>
+<element id='10' class='DuctType' name='Rect'/>
+<element id='11' class='MechanicalSystem' name='SA 1' members='21'/>
+<element id='21' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_CALCULATED_SIZE' value='200x100'/><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='0 0 0' to='10 0 0'/><conn i='1' to='22:0'/></element>
+<element id='22' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_CALCULATED_SIZE' value='200x100'/><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='10 0 0' to='25 0 0'/><conn i='1' to='23:0'/></element>
+<element id='23' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_CALCULATED_SIZE' value='200x100'/><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='25 0 0' to='35 0 0'/></element>
+<element id='30' class='DuctInsulationType' name='Min 50'/>
+<element id='40' class='FamilySymbol' category='OST_GenericAnnotation' name='Mark'/>";
+
+        internal static Document Model(string elements)
+        {
+            new global::WelneVia.Application().GetSettings();
+            Answers.Reset();
+            return ModelFile.Read(XElement.Parse("<model>" + elements + "</model>"), Host.App);
+        }
+        /// <summary>Runs the add-in's command class by name, as the host does.</summary>
+        internal static Result Run(string command, Document doc) =>
+            Host.RunCommand((IExternalCommand)Activator.CreateInstance(typeof(Optimal.RWData).Assembly.GetType(command, true)), doc);
+        static void Answer(string form, Action<Form> action) => Forms.Answer(form, f => { action(f); f.Close(); });
+
+        int Insulated(string thickness)
+        {
+            var doc = Model(System);
+            Answer("DuctTypesForm", f =>
+            {
+                var row = ((DataGridView)Forms.Find(f, "dataGridView1")).Rows[0];
+                row.Cells["Izolace"].Value = new ElementId(30);
+                row.Cells["Tloustka"].Value = thickness;
+                Forms.Set(f, "click", "btnCreate");
+            });
+            Run("Optimal.CommandCreateIzolace", doc);
+            var ins = doc.AllElements.OfType<DuctInsulation>().ToList();
+            Assert.All(ins, i => Assert.Equal(50 / 304.8, i.Thickness, 6));
+            return ins.Select(i => i.HostId.IntegerValue).Distinct().Count();
+        }
+
+        [Fact]
+        public void CreateIzolace_InsulatesEachDuctOfTheSystemOnce() => Assert.Equal(3, Insulated("50"));
+
+        [Fact]
+        public void CreateIzolace_ThicknessNotANumber_CreatesNothing() => Assert.Equal(0, Insulated("abc"));
+
+        [Fact]
+        public void Annotate_PlacesSymbolsAlongTheSystemAndRemovesThem()
+        {
+            var doc = Model(System);
+            int placed = -1;
+            Answer("AnnotationForm", f =>
+            {
+                Forms.Set(f, "txtVzdalenost", "1000");
+                Forms.Set(f, "click", "btnCreate");
+                placed = doc.AllElements.OfType<FamilyInstance>().Count(e => Optimal.RWData.ReadElementIDfromElement(e)?.IntegerValue == 11);
+                Forms.Set(f, "click", "button1");
+            });
+            Run("Optimal.CommandAnnotate", doc);
+            // every 1000 mm (3.28 ft) from the start of each duct: 4 + 5 + 4
+            Assert.Equal(13, placed);
+            Assert.Empty(doc.AllElements.OfType<FamilyInstance>());
+        }
+
+        [Fact]
+        public void Annotate_SpacingNotANumber_PlacesNothing()
+        {
+            var doc = Model(System);
+            Answer("AnnotationForm", f => { Forms.Set(f, "txtVzdalenost", "abc"); Forms.Set(f, "click", "btnCreate"); });
+            Run("Optimal.CommandAnnotate", doc);
+            Assert.Empty(doc.AllElements.OfType<FamilyInstance>());
+        }
+
+        Line[] Arrows(string angle)
+        {
+            var doc = Model(System);
+            Answer("SmerProudeniForm", f => { Forms.Set(f, "cbAllSystems", "true"); Forms.Set(f, "cbAllViews", "true"); Forms.Set(f, "txtUhel", angle); Forms.Set(f, "click", "btnCreate"); });
+            Run("Optimal.CommandKoncePotrubi", doc);
+            return doc.AllElements.OfType<DetailCurve>().Select(d => (Line)((LocationCurve)d.Location).Curve).ToArray();
+        }
+
+        [Fact]
+        public void KoncePotrubi_DrawsArrowsAtTheTwoOpenEnds()
+        {
+            var lines = Arrows("60");
+            Assert.Equal(new[] { 0.0, 0, 35, 35 }, lines.Select(l => l.GetEndPoint(0).X).OrderBy(x => x));
+            // the flow runs along +X: each arrow opens backwards, 30 degrees either side
+            Assert.All(lines, l => Assert.Equal(-Math.Cos(Math.PI / 6), l.Direction.X, 6));
+            Assert.Equal(0, lines.Sum(l => l.Direction.Y), 6);
+        }
+
+        [Fact]
+        public void KoncePotrubi_AngleNotANumber_DrawsNothing() => Assert.Empty(Arrows("abc"));
+    }
+}
