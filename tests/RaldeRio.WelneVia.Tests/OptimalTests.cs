@@ -14,7 +14,7 @@ namespace RaldeRio.WelneVia.Tests
     [Collection("WelneVia.Application")]
     public class OptimalTests
     {
-        internal const string System = @"<element id='1' class='ViewPlan' category='OST_Views' name='Plan' viewType='FloorPlan'/>
+        internal const string SupplySystem = @"<element id='1' class='ViewPlan' category='OST_Views' name='Plan' viewType='FloorPlan'/>
 <element id='2' class='SketchPlane' view='1'/>
 <element id='10' class='DuctType' name='Rect'/>
 <element id='11' class='MechanicalSystem' name='SA 1' members='21'/>
@@ -37,7 +37,7 @@ namespace RaldeRio.WelneVia.Tests
 
         int Insulated(string thickness)
         {
-            var doc = Model(System);
+            var doc = Model(SupplySystem);
             Answer("DuctTypesForm", f =>
             {
                 var row = ((DataGridView)Forms.Find(f, "dataGridView1")).Rows[0];
@@ -60,7 +60,7 @@ namespace RaldeRio.WelneVia.Tests
         [Fact]
         public void Annotate_PlacesSymbolsAlongTheSystemAndRemovesThem()
         {
-            var doc = Model(System);
+            var doc = Model(SupplySystem);
             int placed = -1;
             Answer("AnnotationForm", f =>
             {
@@ -78,7 +78,7 @@ namespace RaldeRio.WelneVia.Tests
         [Fact]
         public void Annotate_SpacingNotANumber_PlacesNothing()
         {
-            var doc = Model(System);
+            var doc = Model(SupplySystem);
             Answer("AnnotationForm", f => { Forms.Set(f, "txtVzdalenost", "abc"); Forms.Set(f, "click", "btnCreate"); });
             Run("Optimal.CommandAnnotate", doc);
             Assert.Empty(doc.AllElements.OfType<FamilyInstance>());
@@ -86,7 +86,7 @@ namespace RaldeRio.WelneVia.Tests
 
         Line[] Arrows(string angle)
         {
-            var doc = Model(System);
+            var doc = Model(SupplySystem);
             Answer("SmerProudeniForm", f => { Forms.Set(f, "cbAllSystems", "true"); Forms.Set(f, "cbAllViews", "true"); Forms.Set(f, "txtUhel", angle); Forms.Set(f, "click", "btnCreate"); });
             Run("Optimal.CommandKoncePotrubi", doc);
             return doc.AllElements.OfType<DetailCurve>().Select(d => (Line)((LocationCurve)d.Location).Curve).ToArray();
