@@ -19,8 +19,7 @@ namespace RaldeRio.WelneVia.Tests
         {
             var doc = Model(Duct7m);
             Answers.Select(21);
-            // clicked once the answer returns, so that the coupling dialog it opens is answered too
-            Forms.Answer("SettingsForm", f => { Forms.Set(f, "txtRectDelka", "3000"); f.BeginInvoke(new System.Action(() => Forms.Set(f, "click", "btnSplit"))); });
+            Forms.AnswerLine("SettingsForm | txtRectDelka=3000 | click=btnSplit");
             Forms.AnswerLine("SpojkaForm | txtSpojka=100 | click=btnSet");
             Run("DuctSplitter.Splitter", doc);
             var pieces = doc.AllElements.OfType<Duct>().Select(d => ((LocationCurve)d.Location).Curve.Length * 304.8).OrderBy(l => l).ToList();

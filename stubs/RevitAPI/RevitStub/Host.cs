@@ -209,6 +209,10 @@ namespace RevitStub
                     ?? string.Join(" / ", All(f).OfType<WinForms.Label>().Select(l => l.Text).Where(t => t.Length > 0).Take(5));
                 Answers.Log($"Form {f.GetType().Name} \"{f.Name}\" [{f.Text}] {text}");
                 var q = new[] { f.GetType().Name, f.Name, f.GetType().FullName }.Select(k => answers.TryGetValue(k, out var a) && a.Count > 0 ? a : null).FirstOrDefault(a => a != null);
+                // the timer does not tick again while this runs: another one answers the dialogs the answer opens
+                var inner = new WinForms.Timer { Interval = 300 };
+                inner.Tick += (s, e) => Tick();
+                inner.Start();
                 try
                 {
                     if (q != null) { q.Dequeue()(f); continue; }
@@ -218,6 +222,7 @@ namespace RevitStub
                     if (f.Visible) { f.DialogResult = WinForms.DialogResult.Cancel; f.Close(); }
                 }
                 catch (Exception ex) { Answers.Log($"  answer failed: {ex.Message}"); f.DialogResult = WinForms.DialogResult.Cancel; f.Close(); }
+                finally { inner.Dispose(); }
             }
         }
     }
