@@ -26,7 +26,10 @@ namespace RaldeRio.WelneVia.Tests
 
         internal static Document Model(string elements)
         {
+            // what Windows gives every user; lengths typed in mm
+            using (var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"Keyboard Layout\Preload")) if (k.GetValueNames().Length == 0) k.SetValue("1", "00000409");
             new global::WelneVia.Application().GetSettings();
+            global::WelneVia.Application.Unit = "mm";
             Answers.Reset();
             return ModelFile.Read(XElement.Parse("<model>" + elements + "</model>"), Host.App);
         }
