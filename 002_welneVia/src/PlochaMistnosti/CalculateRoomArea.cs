@@ -6,7 +6,7 @@ using Autodesk.Revit.UI;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.DB.Architecture;
 
-using LocalizationManager = WelneVia.Application.LocalizationManager;
+using static WelneVia.Application;
 
 
 
@@ -222,8 +222,9 @@ namespace PlochaMistnosti
                 }
                 catch (Autodesk.Revit.Exceptions.ArgumentException)
                 {
-                    // An invalid outline throws here. The wall is then skipped with its
-                    // transaction still open.
+                    // An invalid outline throws here. The wall is then skipped and its
+                    // transaction rolled back.
+                    transaction1.RollBack();
                     continue;
                 }
 
