@@ -32,9 +32,6 @@ namespace Dimension
             XYZ face = normal.Multiply(wall.Width / 2);
             wall1Line = Line.CreateBound(line.GetEndPoint(0).Add(face), line.GetEndPoint(1).Add(face));
 
-            // One ray 1 ft above the wall base, and one at the mid height of each door and window,
-            // so that every opening is crossed.
-            List<double> rayZ = new List<double> { line.GetEndPoint(0).Z + 1 };
             foreach (ElementId id in wall.FindInserts(true, false, false, false))
             {
                 FamilyInstance fi = document.GetElement(id) as FamilyInstance;
@@ -45,24 +42,19 @@ namespace Dimension
                     fiDoor1Reference[fi] = point;
                 else if (fi.Category.Id.IntegerValue == (int)BuiltInCategory.OST_Windows)
                     fiWindow1Reference[fi] = point;
-                else
-                    continue;
-                BoundingBoxXYZ bb = fi.get_BoundingBox(null);
-                rayZ.Add((bb.Min.Z + bb.Max.Z) / 2);
             }
 
             View3D view3D = new FilteredElementCollector(document).OfClass(typeof(View3D)).Cast<View3D>().First(v => !v.IsTemplate);
             ReferenceIntersector intersector = new ReferenceIntersector(view3D);
             XYZ origin = line.GetEndPoint(0).Subtract(direction);
 
-            foreach (double z in rayZ)
+            // The rays run in the plane of the picked point, where the dimension lines lie.
+            XYZ inside = origin.Add(face).Subtract(normal.Multiply(faceGap));
+            List<Reference> own = intersector.Find(new XYZ(inside.X, inside.Y, pb1.Z), direction)
+                .Where(h => h.GetReference().ElementId == wall.Id).OrderBy(h => h.Proximity)
+                .Select(h => h.GetReference()).ToList();
+            if (own.Count > 0)
             {
-                XYZ inside = origin.Add(face).Subtract(normal.Multiply(faceGap));
-                List<Reference> own = intersector.Find(new XYZ(inside.X, inside.Y, z), direction)
-                    .Where(h => h.GetReference().ElementId == wall.Id).OrderBy(h => h.Proximity)
-                    .Select(h => h.GetReference()).ToList();
-                if (own.Count == 0)
-                    continue;
                 base1Reference.Append(own.First());
                 base1Reference.Append(own.Last());
                 cross2Reference.Append(own.First());
@@ -73,7 +65,7 @@ namespace Dimension
 
             // Walls joined on the picked side are crossed just outside the face, along the wall.
             XYZ outside = origin.Add(face).Add(normal.Multiply(faceGap));
-            foreach (ReferenceWithContext hit in intersector.Find(new XYZ(outside.X, outside.Y, rayZ[0]), direction).OrderBy(h => h.Proximity))
+            foreach (ReferenceWithContext hit in intersector.Find(new XYZ(outside.X, outside.Y, pb1.Z), direction).OrderBy(h => h.Proximity))
             {
                 if (hit.Proximity > line.Length + 1)
                     break;

@@ -913,9 +913,9 @@ namespace PlochaMistnosti
             RWData.StoreDataInRoom(red, room);
 
             paramCelkovaPlocha.Set(finalRoomArea);
-            // "Ano" marks the room as calculated, which makes the next run ask before
-            // recalculating.
-            paramVlajkaVyhodnoceno.Set("Ano");
+            // "Ano" (in the current culture, as the check at the start reads it) marks the room as
+            // calculated, which makes the next run ask before recalculating.
+            paramVlajkaVyhodnoceno.Set(LocalizationManager.GetString("Ano", WelneVia.Application.currentCulture));
 
             transaction1.Commit();
 

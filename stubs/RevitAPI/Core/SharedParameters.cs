@@ -110,7 +110,8 @@ namespace Autodesk.Revit.DB
         public bool Insert(Definition d, Binding b, BuiltInParameterGroup g)
         {
             if (Contains(d)) return false;
-            d.ParameterGroup = g; Map.Add(new KeyValuePair<Definition, Binding>(d, b));
+            d.ParameterGroup = g; var kv = new KeyValuePair<Definition, Binding>(d, b); Map.Add(kv);
+            doc.Scopes.LastOrDefault()?.Undo.Add(() => Map.Remove(kv));   // a rolled-back transaction drops the binding too
             foreach (var e in doc.AllElements.ToList()) Apply(e);
             return true;
         }

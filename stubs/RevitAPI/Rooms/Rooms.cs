@@ -151,6 +151,11 @@ namespace Autodesk.Revit.DB
         }
     }
 
+    public partial class ViewFamilyType
+    {
+        protected internal override void ReadXml(XElement x) { if (x.Attribute("viewFamily") != null) ViewFamily = (ViewFamily)Enum.Parse(typeof(ViewFamily), (string)x.Attribute("viewFamily")); }
+        protected internal override void WriteXml(XElement x) => x.SetAttributeValue("viewFamily", ViewFamily);
+    }
     public partial class ViewPlan
     {
         /// <summary>A new plan of the type's family (an area plan for an AreaPlan type) on the level.</summary>

@@ -1,0 +1,41 @@
+using System.Linq;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using RevitStub;
+using Xunit;
+
+namespace RaldeRio.WelneVia.Tests
+{
+    [Collection("WelneVia.Application")]
+    public class DimensionTests
+    {
+        [Fact]
+        public void DimensionWalls_TwoParallelWallsWithADoor_GiveOverallOpeningsAndWallStrings_AndADoorTag()
+        {
+            var doc = RoomsModel.Open();
+            doc.ActiveView = (View)doc.GetElement(new ElementId(6));
+            Answers.Pick(10);                       // the wall with the door
+            Answers.Pick(12); Answers.Finish();     // the wall parallel to it
+            Answers.Point(new XYZ(5, 5, 0));        // the side to dimension: inside the rooms
+            Forms.AnswerLine("Setup | click=_btnSet");
+            Assert.Equal(Result.Succeeded, RoomsModel.Run("Dimension.DimensionWalls", doc, out _));
+
+            var dims = doc.AllElements.OfType<Autodesk.Revit.DB.Dimension>().ToList();
+            Assert.Equal(3, dims.Count);
+            Assert.Equal(20, dims.Single(d => d.References.Size == 2).Value.Value, 6);
+            // openings: the wall's ends and the door's jambs; walls: also the faces of the walls joined on that side
+            Assert.Equal(new[] { 2, 4, 8 }, dims.Select(d => d.References.Size).OrderBy(n => n));
+            Assert.Equal(new ElementId(20), doc.AllElements.OfType<IndependentTag>().Single().TaggedLocalElementId);
+        }
+
+        [Fact]
+        public void DimensionWalls_CurvedWall_IsNotTaken()
+        {
+            var doc = RoomsModel.Open();
+            Answers.Pick(16);
+            Assert.Equal(Result.Failed, RoomsModel.Run("Dimension.DimensionWalls", doc, out var message));
+            Assert.Equal("No wall was picked.", message);
+            Assert.Empty(doc.AllElements.OfType<Autodesk.Revit.DB.Dimension>());
+        }
+    }
+}
