@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Globalization;
+using System.IO;
 using System.Linq;
 using System.Resources;
 using System.Windows.Forms;
@@ -12,7 +13,7 @@ namespace RaldeRio.LocalizationManagement
     {
         /// <summary>
         /// The manager the dialog was opened with; new languages copy its LocalizationName,
-        /// CallingType and LearningMode.
+        /// CallingType and LearningMode, and are created in its LocalizationsFolder.
         /// </summary>
         public LocalizationManager Manager { get; private set; }
 
@@ -310,7 +311,7 @@ namespace RaldeRio.LocalizationManagement
             {
                 foreach (string item in newLanguageForm.SelectedCountryCodes)
                 {
-                    LocalizationManager newLanguageManager = new LocalizationManager(Manager.LocalizationName, new CultureInfo(item), Manager.CallingType, Manager.LearningMode);
+                    LocalizationManager newLanguageManager = new LocalizationManager(Manager.LocalizationName, Path.GetDirectoryName(Manager.LocalizationsFolder), new CultureInfo(item), Manager.CallingType, Manager.LearningMode);
                     // Keyed by the chosen culture code. Dictionary.Add throws if that code is
                     // already defined.
                     DefinedLanguages.Add(item, newLanguageManager);
@@ -328,6 +329,7 @@ namespace RaldeRio.LocalizationManagement
                 {
                     LocalizationManager delete = item.Cells[2].Value as LocalizationManager;
                     delete.Destroy();
+                    DefinedLanguages.Remove(delete.CultureCode);
                 }
                 LoadDefinedLanguages();
             }

@@ -1,0 +1,97 @@
+using System;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using RaldeRio.LocalizationManagement;
+using Xunit;
+
+namespace LocalizationManagement.Tests
+{
+    public class LanguageDefinitionsFormTests : FolderTest
+    {
+        private LocalizationManager Create(string culture, string key) 
+        {
+            var manager = new LocalizationManager("Main", Folder, new CultureInfo(culture), AssemblyCallType.CallingAssembly, LocalizationLearningMode.DefaultValue);
+            manager.SetString(key, key + " " + culture);
+            return manager;
+        }
+
+        private static LocalizationManager Reload(string file) => new LocalizationManager(file, LocalizationLearningMode.ProductionRelease);
+
+        /// <summary>
+        /// Opens the full editor the way a caller does, runs the steps in it and presses OK or Storno.
+        /// </summary>
+        private static bool Edit(LocalizationManager manager, bool ok, Action<LanguageDefinitionsForm> steps)
+        {
+            When<LanguageDefinitionsForm>(f =>
+            {
+                steps(f);
+                Field<Button>(f, ok ? "btn_OK" : "btn_Storno").PerformClick();
+            });
+            return manager.LaunchLocalizationEditor();
+        }
+
+        [Fact]
+        public void AddsALanguageInTheLocalizationsFolder()
+        {
+            var manager = Create("cs-CZ", "Hello");
+            Assert.True(Edit(manager, true, f =>
+            {
+                When<ChooseNewLanguageForm>(c =>
+                {
+                    var list = Field<ListBox>(c, "lb_Cultures");
+                    Assert.DoesNotContain(list.Items.Cast<CultureInfo>(), p => p.Name == "cs-CZ");
+                    list.SelectedItem = list.Items.Cast<CultureInfo>().First(p => p.Name == "de-DE");
+                    c.DialogResult = DialogResult.OK;
+                });
+                Field<ToolStripMenuItem>(f, "MenuItemAddLanguageMutation").PerformClick();
+                Assert.Contains("de-DE", f.DefinedLanguages.Keys);
+            }));
+            Assert.True(File.Exists(FileOf("Main", "de-DE")));
+            Assert.Equal(new[] { "cs-CZ", "de-DE" }, manager.GetDefinedLanguages().Keys.OrderBy(k => k));
+        }
+
+        [Fact]
+        public void RemovedLanguageIsNotWrittenBackByOK()
+        {
+            var manager = Create("cs-CZ", "Hello");
+            Create("en-US", "Hello");
+            Assert.True(Edit(manager, true, f =>
+            {
+                var grid = Field<DataGridView>(f, "dg_Languages");
+                grid.ClearSelection();
+                grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == "en-US").Selected = true;
+                When(m => m.GetType().Name == "MessageBoxForm", m => m.DialogResult = DialogResult.Yes);
+                Field<ToolStripMenuItem>(f, "MenuItemRemoveSelectedLanguage").PerformClick();
+                Assert.False(File.Exists(FileOf("Main", "en-US")));
+            }));
+            Assert.False(File.Exists(FileOf("Main", "en-US")));
+            Assert.Equal(new[] { "cs-CZ" }, manager.GetDefinedLanguages().Keys);
+        }
+
+        [Theory]
+        [InlineData(true)]
+        [InlineData(false)]
+        public void SynchronizedKeysAreSavedByOKAndDroppedByStorno(bool ok)
+        {
+            var manager = Create("cs-CZ", "Hello");
+            Create("en-US", "Bye");
+            Assert.Equal(ok, Edit(manager, ok, f => Field<ToolStripMenuItem>(f, "MenuItemSynchronize").PerformClick()));
+
+            var english = Reload(FileOf("Main", "en-US"));
+            var czech = Reload(FileOf("Main", "cs-CZ"));
+            if (ok)
+            {
+                Assert.Equal("@Hello", english.GetUnformatedString("Hello"));
+                Assert.Equal("@Bye", czech.GetUnformatedString("Bye"));
+                Assert.Equal(1, manager.MissingTranslations);
+            }
+            else
+            {
+                Assert.Equal(new[] { "Bye" }, english.StringResources.Keys);
+                Assert.Equal(new[] { "Hello" }, czech.StringResources.Keys);
+            }
+        }
+    }
+}

@@ -1,0 +1,119 @@
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using RaldeRio.LocalizationManagement;
+using Xunit;
+
+namespace LocalizationManagement.Tests
+{
+    public class LocalizationManagerTests : FolderTest
+    {
+        private LocalizationManager Create(string culture, LocalizationLearningMode mode, string name = "Main") =>
+            new LocalizationManager(name, Folder, new CultureInfo(culture), AssemblyCallType.CallingAssembly, mode);
+
+        [Fact]
+        public void CreatesTheFileAndReloadsIt()
+        {
+            var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
+            Assert.True(File.Exists(FileOf("Main", "cs-CZ")));
+            manager.SetString("Hello", "Ahoj {0}");
+
+            var reloaded = Create("cs-CZ", LocalizationLearningMode.ProductionRelease);
+            Assert.Equal(LocalizationLearningMode.ProductionRelease, reloaded.LearningMode);
+            Assert.Equal("Ahoj Petr", reloaded.GetString("Hello", false, "Petr"));
+            Assert.Equal("Ahoj {0}", reloaded.GetUnformatedString("Hello"));
+        }
+
+        [Fact]
+        public void ProductionReleaseAnswersAMissingKeyWithAPlaceholder()
+        {
+            Create("cs-CZ", LocalizationLearningMode.DefaultValue);
+            var manager = Create("cs-CZ", LocalizationLearningMode.ProductionRelease);
+            Assert.Equal("#(Title)", manager.GetString("Title"));
+            Assert.Equal("#Title", manager.GetUnformatedString("Title"));
+            Assert.Empty(manager.StringResources);
+        }
+
+        [Fact]
+        public void DefaultValueStoresAMissingKeyUnlessSuppressed()
+        {
+            var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
+            Assert.Equal("#Title", manager.GetString("Title"));
+            Assert.Equal("#Other", manager.GetUnformatedString("Other"));
+            Assert.Equal("#(Quiet)", manager.GetString("Quiet", true));
+            Assert.Equal("#Quiet", manager.GetUnformatedString("Quiet", true));
+
+            var reloaded = Create("cs-CZ", LocalizationLearningMode.ProductionRelease);
+            Assert.Equal(new[] { "Other", "Title" }, reloaded.StringResources.Keys.OrderBy(k => k));
+        }
+
+        [Fact]
+        public void OnDemandAsksForAMissingKey()
+        {
+            var manager = Create("cs-CZ", LocalizationLearningMode.OnDemand);
+            When<StringEntryEditorForm>(f =>
+            {
+                Field<TextBox>(f, "txt_Value").Text = "Dobrý den {0}";
+                f.DialogResult = DialogResult.OK;
+            });
+            Assert.Equal("Dobrý den Petr", manager.GetString("Hello", false, "Petr"));
+            Assert.Equal("Dobrý den {0}", Create("cs-CZ", LocalizationLearningMode.ProductionRelease).GetUnformatedString("Hello"));
+
+            // Storno with "do not show again": null now, and no editor for the next key.
+            When<StringEntryEditorForm>(f =>
+            {
+                Field<CheckBox>(f, "chb_SupressEditorWindow").Checked = true;
+                f.DialogResult = DialogResult.Cancel;
+            });
+            Assert.Null(manager.GetUnformatedString("Missing"));
+            Assert.True(manager.SupressEditorWindow);
+            Assert.Null(manager.GetString("Missing"));
+            Assert.False(manager.StringResources.ContainsKey("Missing"));
+        }
+
+        [Fact]
+        public void SwitchesToAnotherLanguageAndRefusesABadCode()
+        {
+            Create("en-US", LocalizationLearningMode.DefaultValue).SetString("Hello", "Hello");
+            var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
+            manager.SetString("Hello", "Ahoj");
+
+            Assert.True(manager.SwitchToLanguage("en-US"));
+            Assert.Equal("en-US", manager.CultureCode);
+            Assert.Equal("Hello", manager.GetString("Hello"));
+
+            Assert.False(manager.SwitchToLanguage("xx-invalid"));
+            Assert.Equal("Hello", manager.GetString("Hello"));
+        }
+
+        [Fact]
+        public void LanguageSelectorSwitchesToTheChosenLanguage()
+        {
+            Create("en-US", LocalizationLearningMode.DefaultValue).SetString("Hello", "Hello");
+            var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
+            When<SelectLanguageForm>(f =>
+            {
+                var combo = Field<ComboBox>(f, "cb_Languages");
+                Assert.Equal("cs-CZ", f.SelectedCountryCode);
+                combo.SelectedItem = combo.Items.Cast<LocalizationManager>().First(p => p.CultureCode == "en-US");
+                f.DialogResult = DialogResult.OK;
+            });
+            Assert.True(manager.LaunchLanguageSelector());
+            Assert.Equal("en-US", manager.CultureCode);
+            Assert.Equal("Hello", manager.GetString("Hello"));
+        }
+
+        [Fact]
+        public void ListsTheLanguagesOfItsOwnName()
+        {
+            Create("en-US", LocalizationLearningMode.DefaultValue);
+            Create("de-DE", LocalizationLearningMode.DefaultValue, "Other");
+            var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
+
+            var languages = manager.GetDefinedLanguages();
+            Assert.Equal(new[] { "cs-CZ", "en-US" }, languages.Keys.OrderBy(k => k));
+            Assert.Equal("Main", languages["en-US"].LocalizationName);
+        }
+    }
+}

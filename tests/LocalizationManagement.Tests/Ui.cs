@@ -1,0 +1,48 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace LocalizationManagement.Tests
+{
+    /// <summary>
+    /// A fresh folder per test, and answers for the library's modal dialogs.
+    /// </summary>
+    public abstract class FolderTest : IDisposable
+    {
+        protected readonly string Folder = Path.Combine(Path.GetTempPath(), "lmtest-" + Guid.NewGuid().ToString("N"));
+
+        protected string FileOf(string name, string culture) => Path.Combine(Folder, "Localizations", name + "." + culture + ".elf");
+
+        public void Dispose()
+        {
+            if (Directory.Exists(Folder)) Directory.Delete(Folder, true);
+        }
+
+        /// <summary>
+        /// Once a visible open form matches, runs act on it (from a timer, so inside ShowDialog).
+        /// </summary>
+        protected static Timer When(Func<Form, bool> match, Action<Form> act)
+        {
+            var timer = new Timer { Interval = 100 };
+            timer.Tick += (s, e) =>
+            {
+                Form form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && match(f));
+                if (form == null) return;
+                timer.Dispose();
+                act(form);
+            };
+            timer.Start();
+            return timer;
+        }
+
+        protected static Timer When<T>(Action<T> act) where T : Form => When(f => f is T, f => act((T)f));
+
+        protected static T Field<T>(object form, string name) =>
+            (T)form.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+    }
+}
