@@ -980,7 +980,7 @@ namespace WelneVia
 
 			PushButtonData importSheduleCommand = new PushButtonData("ImportSchedule",
 				GetResourceString("ImportSchedule main"),
-				Application.AddInPath, "RevitTest2015.CommandImportSchedule");
+				Application.AddInPath, "WelneVia.CommandImportSchedule");
 			importSheduleCommand.LargeImage = new System.Windows.Media.Imaging.BitmapImage(new Uri(Application.ButtonIconsFolder + "\\schedulefromexcel.png"));
 			importSheduleCommand.ToolTip = GetResourceString("ImportSchedule description");
 			importSheduleCommand.SetContextualHelp(new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#ImportSchedule"));

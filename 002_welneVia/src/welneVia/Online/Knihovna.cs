@@ -3,7 +3,6 @@ namespace WelneVia.Online
     using Autodesk.Revit.Attributes;
     using Autodesk.Revit.DB;
     using Autodesk.Revit.UI;
-    using WelneVia.forms;
     using System.Diagnostics;
 
     /// <summary>
