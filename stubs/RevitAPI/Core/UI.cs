@@ -100,10 +100,11 @@ namespace Autodesk.Revit.UI
         public bool Visible { get; set; } = true;
         public readonly List<RibbonItem> Items = new List<RibbonItem>();
         public IList<RibbonItem> GetItems() => Items;
-        public RibbonItem AddItem(RibbonItemData d) { var i = d.Build(); Items.Add(i); return i; }
+        void Check(RibbonItemData d) { if (Items.Any(i => i.Name == d.Name)) throw new Autodesk.Revit.Exceptions.ArgumentException($"An item named {d.Name} already exists in the panel."); }
+        public RibbonItem AddItem(RibbonItemData d) { Check(d); var i = d.Build(); Items.Add(i); return i; }
         public IList<RibbonItem> AddStackedItems(RibbonItemData a, RibbonItemData b) => Stack(a, b);
         public IList<RibbonItem> AddStackedItems(RibbonItemData a, RibbonItemData b, RibbonItemData c) => Stack(a, b, c);
-        IList<RibbonItem> Stack(params RibbonItemData[] d) { var l = d.Select(x => x.Build()).ToList(); foreach (var i in l) i.Stacked = true; Items.AddRange(l); return l; }
+        IList<RibbonItem> Stack(params RibbonItemData[] d) { foreach (var x in d) Check(x); var l = d.Select(x => x.Build()).ToList(); foreach (var i in l) i.Stacked = true; Items.AddRange(l); return l; }
         public void AddSeparator() => Items.Add(new RibbonItem { Name = "---", ItemText = "---" });
         public void AddSlideOut() => Items.Add(new RibbonItem { Name = "slide-out", ItemText = "slide-out" });
     }
@@ -240,9 +241,9 @@ namespace Autodesk.Revit.UI.Selection
     {
         readonly Selection owner;
         internal SelElementSet(Selection s) { owner = s; }
-        public new bool Insert(Element e) { var r = base.Insert(e); owner.Sync(this); return r; }
-        public new int Erase(Element e) { var r = base.Erase(e); owner.Sync(this); return r; }
-        public new void Clear() { base.Clear(); owner.Sync(this); }
+        public override bool Insert(Element e) { var r = base.Insert(e); owner.Sync(this); return r; }
+        public override int Erase(Element e) { var r = base.Erase(e); owner.Sync(this); return r; }
+        public override void Clear() { base.Clear(); owner.Sync(this); }
         public void Add(Element e) => Insert(e);
         public void Remove(Element e) => Erase(e);
     }

@@ -29,6 +29,7 @@ namespace RevitStub
         {
             message = "";
             var ui = new UIApplication(doc.Application) { ActiveUIDocument = new UIDocument(doc) };
+            ui.ActiveUIDocument.Selection.SetElementIds(Answers.Selected);
             var data = new ExternalCommandData { Application = ui };
             var mode = cmd.GetType().GetCustomAttribute<TransactionAttribute>()?.Mode ?? TransactionMode.Manual;
             Transaction t = null;
@@ -44,8 +45,12 @@ namespace RevitStub
             finally
             {
                 if (t != null && t.HasStarted()) t.RollBack();
-                foreach (var s in doc.Scopes.ToList()) { Answers.Log("Transaction left open by the command: " + s.Name); }
-                doc.Scopes.Clear();
+                for (int i = doc.Scopes.Count - 1; i >= 0; i--)
+                {   // as Revit does: a transaction the command left open is rolled back
+                    var s = doc.Scopes[i]; Answers.Log("Transaction left open by the command, rolled back: " + s.Name);
+                    doc.Scopes.RemoveAt(i);
+                    for (int j = s.Undo.Count - 1; j >= 0; j--) s.Undo[j]();
+                }
                 doc.RequireTransaction = false;
             }
         }
@@ -85,6 +90,7 @@ namespace RevitStub
     }
 
     /// <summary>Answers given in place of the user, taken in order. Host answers file, one per line:
+    ///   select 12 13          the elements selected when the command starts
     ///   pick 1234 [x y z]     an element (with the picked point)
     ///   finish                ends a PickObjects
     ///   point x y z           PickPoint
@@ -98,7 +104,10 @@ namespace RevitStub
         static readonly Queue<TaskDialogResult> dialogs = new Queue<TaskDialogResult>();
         public static readonly List<string> Logged = new List<string>();
         public static void Log(string s) { Logged.Add(s); Console.WriteLine(s); }
-        public static void Reset() { picks.Clear(); points.Clear(); dialogs.Clear(); Forms.Clear(); Logged.Clear(); }
+        /// <summary>The elements selected before the command starts.</summary>
+        public static readonly List<ElementId> Selected = new List<ElementId>();
+        public static void Select(params int[] ids) { foreach (var i in ids) Selected.Add(new ElementId(i)); }
+        public static void Reset() { Selected.Clear(); picks.Clear(); points.Clear(); dialogs.Clear(); Forms.Clear(); Logged.Clear(); }
         public static void Pick(params int[] ids) { foreach (var i in ids) picks.Enqueue(new ElementId(i)); }
         public static void Pick(ElementId id, XYZ at = null) => picks.Enqueue(new Reference(id) { GlobalPoint = at });
         public static void Pick(Reference r) => picks.Enqueue(r);
@@ -130,6 +139,7 @@ namespace RevitStub
                 {
                     case "pick": if (nums.Length >= 4) Pick(new ElementId(int.Parse(nums[0])), new XYZ(D(1), D(2), D(3))); else Pick(int.Parse(nums[0])); break;
                     case "finish": Finish(); break;
+                    case "select": Select(nums.Select(int.Parse).ToArray()); break;
                     case "point": Point(new XYZ(D(0), D(1), D(2))); break;
                     case "dialog": Dialog((TaskDialogResult)Enum.Parse(typeof(TaskDialogResult), rest, true)); break;
                     case "form": Forms.AnswerLine(rest); break;
@@ -195,7 +205,8 @@ namespace RevitStub
             foreach (var f in WinForms.Application.OpenForms.Cast<WinForms.Form>().ToList())
             {
                 if (!f.Visible || !seen.Add(f)) continue;
-                var text = string.Join(" / ", All(f).OfType<WinForms.Label>().Select(l => l.Text).Where(t => t.Length > 0).Take(5));
+                var text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as string
+                    ?? string.Join(" / ", All(f).OfType<WinForms.Label>().Select(l => l.Text).Where(t => t.Length > 0).Take(5));
                 Answers.Log($"Form {f.GetType().Name} \"{f.Name}\" [{f.Text}] {text}");
                 var q = new[] { f.GetType().Name, f.Name, f.GetType().FullName }.Select(k => answers.TryGetValue(k, out var a) && a.Count > 0 ? a : null).FirstOrDefault(a => a != null);
                 try
