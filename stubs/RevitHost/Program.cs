@@ -33,6 +33,7 @@ static class Program
         }
         else if (obj is IExternalCommand cmd)
         {
+            if (AddInStart.BehindLicenceCheck(asm, Host.App)) Console.WriteLine("Add-in started behind its licence check (settings, document handlers)");
             var doc = args.Length > 2 ? Host.Open(Path.GetFullPath(args[2])) : Host.NewDocument();
             try
             {

@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using System.Reflection;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using RevitStub;
@@ -19,19 +18,10 @@ namespace RaldeRio.WelneVia.Tests
         readonly string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "timecount-" + Guid.NewGuid())).FullName;
         readonly string id = Guid.NewGuid().ToString();
 
-        /// <summary>What OnStartup does past the licence check: the document handlers on a Revit application of the test's own.</summary>
         static RevitApplication StartHandlers()
         {
-            StartTests.Settings("00000409");
             var revit = new RevitApplication();
-            var ui = new UIControlledApplication(revit);
-            var app = new Application();
-            typeof(Application).GetField("uiApplication", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, ui);
-            foreach (var name in new[] { "DocumentOpened", "DocumentCreated", "DocumentSaved", "DocumentSavedAs", "DocumentClosing" })
-            {
-                var evt = revit.GetType().GetEvent(name);
-                evt.AddEventHandler(revit, Delegate.CreateDelegate(evt.EventHandlerType, app, "ControlledApplication_" + name));
-            }
+            AddInStart.BehindLicenceCheck(typeof(Application).Assembly, revit);
             return revit;
         }
 
