@@ -1,7 +1,6 @@
 // Stand-ins for three other products' Revit plug-ins that the add-in starts and asks for ribbon
 // buttons (FamilyDownloaderPlugin, RevitCasua, ScaleMinerPlugin). They are not part of this
-// project: only the members the add-in calls, keeping the settings they are started with and
-// adding the button they are asked for.
+// project: only the members the add-in calls; each adds the button it is asked for.
 using System.Collections.Generic;
 using Autodesk.Revit.UI;
 
@@ -9,13 +8,9 @@ namespace FamilyDownloaderPlugin
 {
     public class ApplicationFamilyDownloaderPlugin
     {
-        public static string ResourceName;
-        public static Dictionary<string, object> Settings;
-
         public static void OnStartupWelneVia(UIControlledApplication application, string resourceName, Dictionary<string, object> settings)
         {
-            ResourceName = resourceName;
-            Settings = settings;
+            // the plug-in's own start (its resources, its commands) is not part of this project
         }
     }
 
@@ -32,13 +27,9 @@ namespace RevitCasua
 {
     public class CasuaApplication
     {
-        public static string ResourceName;
-        public static Dictionary<string, object> Settings;
-
         public static void OnStartupWelneVia(UIControlledApplication application, string resourceName, Dictionary<string, object> settings)
         {
-            ResourceName = resourceName;
-            Settings = settings;
+            // the plug-in's own start (its resources, its commands) is not part of this project
         }
     }
 
@@ -55,13 +46,9 @@ namespace ScaleMinerPlugin
 {
     public class ApplicationScaleMinerPlugin
     {
-        public static string ResourceName;
-        public static Dictionary<string, object> Settings;
-
         public static void OnStartupWelneVia(UIControlledApplication application, string resourceName, Dictionary<string, object> settings)
         {
-            ResourceName = resourceName;
-            Settings = settings;
+            // the plug-in's own start (its resources, its commands) is not part of this project
         }
     }
 
