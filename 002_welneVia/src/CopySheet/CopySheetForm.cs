@@ -422,10 +422,8 @@ namespace CopySheet
                                 }
                             }
                             
+                            pocet = pocet + 1;
                         }
-                        // This runs for every row whose check cell has a value, ticked or not, so
-                        // the next number advances past unticked rows that were once touched.
-                        pocet = pocet + 1;
                     }
 
                 }

@@ -8,6 +8,7 @@ using Autodesk.Revit.DB;
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.UI;
 using WelneVia;
+using WindowHandle = Optimal.WindowHandle;
 
 namespace LegendaPodlahy
 {

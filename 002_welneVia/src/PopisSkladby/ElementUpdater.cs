@@ -4,7 +4,7 @@ using Autodesk.Revit.DB.ExtensibleStorage;
 using System.Linq;
 using System.Collections.Generic;
 using Application = WelneVia.Application;
-using System.Text.RegularExpressions;
+using Regex = System.Text.RegularExpressions.Regex;
 using Microsoft.Win32;
 using Autodesk.Revit.UI;
 using WelneVia;

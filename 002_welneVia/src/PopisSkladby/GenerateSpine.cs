@@ -4,7 +4,6 @@ namespace PopisSkladby
     using Autodesk.Revit.UI;
     using Microsoft.Win32;
     using WelneVia;
-    using WelneVia.forms;
     using System;
     using System.Collections.Generic;
     using System.Linq;

@@ -110,10 +110,9 @@ namespace WelneVia
                     {
                         continue;
                     }
-                    // A header must look like "Name/3", where the part after '/' is the
-                    // ScheduleFieldId. A header without '/' or with a non-numeric id throws out of
-                    // Execute.
-                    ScheduleField scheduleField = viewCS.Definition.GetField(new ScheduleFieldId(int.Parse(currentColumn.Value.Split('/')[1])));
+                    // A header must look like "Name/3", where the part after the last '/' is the
+                    // ScheduleFieldId. A header with a non-numeric id throws out of Execute.
+                    ScheduleField scheduleField = viewCS.Definition.GetField(new ScheduleFieldId(int.Parse(currentColumn.Value.Split('/').Last())));
                     if (scheduleField == null)
                     {
                         continue;
