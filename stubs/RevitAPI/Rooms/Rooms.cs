@@ -184,10 +184,6 @@ namespace Autodesk.Revit.DB
             return doc.AddElement(v);
         }
     }
-    public partial class SketchPlane
-    {
-        public static SketchPlane Create(Document doc, Plane plane) => doc.AddElement(new SketchPlane { Plane = plane });
-    }
 }
 
 namespace Autodesk.Revit.DB.Structure
