@@ -22,26 +22,10 @@ namespace Autodesk.Revit.DB
             }
         }
     }
-    public partial class TextNote
-    {
-        public TextNoteType TextNoteType { get => Document?.GetElement(GetTypeId()) as TextNoteType; set => ChangeTypeId(value.Id); }
-        public double Width { get; set; }
-    }
     public partial class DetailCurve
     {
         /// <summary>The line styles this curve may take: the graphics styles of the document.</summary>
         public ICollection<ElementId> GetLineStyleIds() => Document.AllElements.OfType<GraphicsStyle>().Select(g => g.Id).ToList();
-    }
-    public partial class ElementType
-    {
-        /// <summary>A copy of this type, with its parameters, under a new name.</summary>
-        public ElementType Duplicate(string name)
-        {
-            var t = (ElementType)Activator.CreateInstance(GetType(), true);
-            t.Name = name; t.Category = Category; t.FamilyName = FamilyName;
-            foreach (var p in ParameterList) t.AddParameter(new Parameter(p.Definition, p.StorageType, p.Value, p.IsReadOnly));
-            return Document.AddElement(t);
-        }
     }
     public partial class View
     {
@@ -79,9 +63,5 @@ namespace Autodesk.Revit.Creation
             var c = element.Category?.Id.IntegerValue == (int)BuiltInCategory.OST_Doors ? BuiltInCategory.OST_DoorTags : element.Category?.Id.IntegerValue == (int)BuiltInCategory.OST_Windows ? BuiltInCategory.OST_WindowTags : BuiltInCategory.OST_GenericAnnotation;
             return Doc.AddElement(new IndependentTag { Category = Category.Of(c), OwnerViewId = view.Id, TaggedLocalElementId = element.Id, Location = new LocationPoint(point) });
         }
-        public TextNote NewTextNote(View view, XYZ origin, XYZ baseVec, XYZ upVec, double lineWidth, TextAlignFlags align, string text) =>
-            Doc.AddElement(new TextNote { Category = Category.Of(BuiltInCategory.OST_TextNotes), OwnerViewId = view.Id, Location = new LocationPoint(origin), Text = text, Width = lineWidth });
-        public DetailCurve NewDetailCurve(View view, Curve curve) =>
-            Doc.AddElement(new DetailCurve { Category = Category.Of(BuiltInCategory.OST_Lines), OwnerViewId = view.Id, Location = new LocationCurve(curve) });
     }
 }
