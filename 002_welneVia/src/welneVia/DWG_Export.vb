@@ -15,7 +15,7 @@ Public Class DWG_Export
         On Error GoTo bugFix
 
         'get the settings from xml-file
-        Dim xml_Array As Array = xml_Settings.xmlRead_Parameter(DebugModus:=False, xml_Node:=6)
+        Dim xml_Array As Array = xml_Settings.xmlRead_Parameter(my_Debug:=False, internal_xml_node:=6)
         Dim xml_Parameters_Bool As Boolean = False
         ' The arrays are read from index 1, so only an upper bound above 0 means at least one data
         ' column exists; otherwise the defaults below stay in force.
@@ -23,13 +23,13 @@ Public Class DWG_Export
         If xml_numberOfData > 0 Then xml_Parameters_Bool = True
 
         'get the settings for Bipslfile
-        Dim xml_Array_Bips As Array = xml_Settings.xmlRead_Parameter(DebugModus:=False, xml_Node:=8)
+        Dim xml_Array_Bips As Array = xml_Settings.xmlRead_Parameter(my_Debug:=False, internal_xml_node:=8)
         Dim xml_Parameters_Bool_Bips As Boolean = False
         Dim xml_numberOfData_Bips As Integer = UBound(xml_Array_Bips, 2)
         If xml_numberOfData_Bips > 0 Then xml_Parameters_Bool_Bips = True
 
         'get the settings for PublishsetFile
-        Dim xml_Array_Pcp As Array = xml_Settings.xmlRead_Parameter(DebugModus:=False, xml_Node:=7)
+        Dim xml_Array_Pcp As Array = xml_Settings.xmlRead_Parameter(my_Debug:=False, internal_xml_node:=7)
         Dim xml_Parameters_Bool_Pcp As Boolean = False
         Dim xml_numberOfData_Pcp As Integer = UBound(xml_Array_Pcp, 2)
         If xml_numberOfData_Pcp > 0 Then xml_Parameters_Bool_Pcp = True

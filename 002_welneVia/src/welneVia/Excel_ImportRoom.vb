@@ -262,6 +262,7 @@ Namespace welneVia
 							'__________________________________________________________________________________________________________________________________
 
 							' Create And Change Elements
+							Dim myTransaction As New Transaction(mDocument, "welneVia - Import rooms") : myTransaction.Start()
 							Dim Boolean001 As Boolean = True
 							Dim Boolean002 As Boolean = True
 							' The first row of the range is the header row, so data starts one row
@@ -274,7 +275,7 @@ Namespace welneVia
 									' Key values from 99 up to 998 pass the first check but stop
 									' the import here. Values of 999 or more import every row.
 									If myReturnInteger < 999 Then
-										MsgBox("In DEMO mode only 10 Rooms/Areas are imported!",,)
+										MsgBox("In DEMO mode only 10 Rooms/Areas are imported!",,) : myTransaction.Commit()
 										Exit Function
 									End If
 								End If
@@ -414,6 +415,7 @@ Namespace welneVia
 
 							Next
 
+							myTransaction.Commit()
 							Return Result.Succeeded
 							'_______________________________________________________________
 						Else
