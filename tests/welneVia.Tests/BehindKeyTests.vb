@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Autodesk.Revit.DB
-Imports Autodesk.Revit.DB.Architecture
 Imports RevitStub
 Imports Xunit
 
