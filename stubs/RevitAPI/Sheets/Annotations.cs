@@ -98,12 +98,14 @@ namespace Autodesk.Revit.DB
             HandFlipped = (bool?)x.Attribute("handFlipped") ?? false;
             FacingFlipped = (bool?)x.Attribute("facingFlipped") ?? false;
             if (x.Attribute("facing") != null) FacingOrientation = ModelFile.Pt((string)x.Attribute("facing"));
+            ReadRooms(x);
         }
         protected internal override void WriteXml(XElement x)
         {
             if (HandFlipped) x.Add(new XAttribute("handFlipped", true));
             if (FacingFlipped) x.Add(new XAttribute("facingFlipped", true));
             x.Add(new XAttribute("facing", ModelFile.Pt(FacingOrientation)));
+            WriteRooms(x);
         }
     }
 }

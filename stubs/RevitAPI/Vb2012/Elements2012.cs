@@ -35,16 +35,14 @@ namespace Autodesk.Revit.DB
             Changing(() => { toRoom = fromRoom; fromRoom = o; });
             fromRoom = toRoom; toRoom = o;
         }
-        protected internal override void ReadXml(XElement x)
+        internal void ReadRooms(XElement x)
         {
-            base.ReadXml(x);
             fromRoom = RevitStub.ModelFile.Id((string)x.Attribute("fromRoom"));
             toRoom = RevitStub.ModelFile.Id((string)x.Attribute("toRoom"));
             room = RevitStub.ModelFile.Id((string)x.Attribute("room"));
         }
-        protected internal override void WriteXml(XElement x)
+        internal void WriteRooms(XElement x)
         {
-            base.WriteXml(x);
             if (fromRoom != ElementId.InvalidElementId) x.SetAttributeValue("fromRoom", fromRoom);
             if (toRoom != ElementId.InvalidElementId) x.SetAttributeValue("toRoom", toRoom);
             if (room != ElementId.InvalidElementId) x.SetAttributeValue("room", room);
