@@ -205,21 +205,21 @@ namespace Autodesk.Revit.UI.Selection
         public SelElementSet Elements { get { var s = new SelElementSet(this); foreach (var id in selected) { var e = Doc.GetElement(id); if (e != null) s.Items.Add(e); } return s; } set { SetElementIds(value.Cast<Element>().Select(e => e.Id).ToList()); } }
         internal void Sync(SelElementSet s) => SetElementIds(s.Items.Select(e => e.Id).ToList());
 
-        Reference Pick(ISelectionFilter filter, string prompt)
+        Reference Pick(ISelectionFilter filter, string prompt, ObjectType type = ObjectType.Element)
         {
             RevitStub.Answers.Log("Pick: " + prompt);
             while (true)
             {
                 var r = RevitStub.Answers.NextPick(Doc) ?? throw new Autodesk.Revit.Exceptions.OperationCanceledException();
                 var e = Doc.GetElement(r);
-                if (filter == null || e != null && filter.AllowElement(e) && filter.AllowReference(r, r.GlobalPoint)) return r;
+                if (filter == null || e != null && filter.AllowElement(e) && (type == ObjectType.Element || filter.AllowReference(r, r.GlobalPoint))) return r;
                 RevitStub.Answers.Log($"Pick refused by the filter: {r.ElementId}");
             }
         }
         public Reference PickObject(ObjectType t) => Pick(null, "");
         public Reference PickObject(ObjectType t, string prompt) => Pick(null, prompt);
-        public Reference PickObject(ObjectType t, ISelectionFilter f) => Pick(f, "");
-        public Reference PickObject(ObjectType t, ISelectionFilter f, string prompt) => Pick(f, prompt);
+        public Reference PickObject(ObjectType t, ISelectionFilter f) => Pick(f, "", t);
+        public Reference PickObject(ObjectType t, ISelectionFilter f, string prompt) => Pick(f, prompt, t);
         /// <summary>Takes picks until the answers' list is used up or holds a "finish" mark.</summary>
         public IList<Reference> PickObjects(ObjectType t, ISelectionFilter f = null, string prompt = "", IList<Reference> preSelected = null)
         {
