@@ -52,4 +52,19 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Empty(doc.AllElements.OfType<TextNote>());
         }
     }
+
+    [Collection("WelneVia.Application")]
+    public class PlochaStrechyUpdaterTests
+    {
+        [Fact]
+        public void AChangedRoofLosesItsComputedArea()
+        {
+            var doc = Models.Open(@"<element id='400' class='FootPrintRoof' category='OST_Roofs' name='Roof'>
+                <p name='Area computed' storage='String' value='Yes' /><p name='Total area' storage='Double' value='12.5' /><p bip='ALL_MODEL_MARK' storage='String' value='R1' /></element>");
+            var roof = doc.GetElement(new ElementId(400));
+            Models.Change(doc, () => roof.get_Parameter(BuiltInParameter.ALL_MODEL_MARK).Set("R2"));
+            Assert.Equal(Application.LocalizationManager.GetString("Ne", Application.currentCulture), roof.LookupParameter("Area computed").AsString());
+            Assert.Equal(0, roof.LookupParameter("Total area").AsDouble());
+        }
+    }
 }
