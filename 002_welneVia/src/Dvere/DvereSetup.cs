@@ -13,6 +13,7 @@ namespace Dvere
         public DvereSetup()
         {
             InitializeComponent();
+            Text = WelneVia.Application.LocalizationManager.GetString("Dvere Setup", WelneVia.Application.currentCulture);
             RegistryKey key = Registry.CurrentUser.CreateSubKey("Software\\RaldeRio WelneVia");
             txtLeft.Text = key.GetValue("Door_Left", "L").ToString();
             txtRight.Text = key.GetValue("Door_Right", "P").ToString();

@@ -24,6 +24,8 @@ namespace LegendaPodlahy
 		public ListOfFloors()
 		{
 			InitializeComponent();
+			Text = WelneVia.Application.LocalizationManager.GetString("Legenda podlahy DialogHeadLine", WelneVia.Application.currentCulture);
+			btnGenerate.Text = WelneVia.Application.LocalizationManager.GetString("Legenda podlahy form5", WelneVia.Application.currentCulture);
 			for (int i = 1; i <= 10; i++)
 			{
 				cbRadky.Items.Add(i.ToString());
