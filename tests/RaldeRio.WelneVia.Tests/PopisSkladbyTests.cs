@@ -57,12 +57,14 @@ namespace RaldeRio.WelneVia.Tests
     public class PlochaStrechyUpdaterTests
     {
         [Fact]
-        public void AChangedRoofLosesItsComputedArea()
+        public void AChangedRoofLosesItsComputedArea_ARoofWithoutOneIsLeftAlone()
         {
             var doc = Models.Open(@"<element id='400' class='FootPrintRoof' category='OST_Roofs' name='Roof'>
-                <p name='Area computed' storage='String' value='Yes' /><p name='Total area' storage='Double' value='12.5' /><p bip='ALL_MODEL_MARK' storage='String' value='R1' /></element>");
+                <p name='Area computed' storage='String' value='Yes' /><p name='Total area' storage='Double' value='12.5' /><p bip='ALL_MODEL_MARK' storage='String' value='R1' /></element>
+                <element id='401' class='FootPrintRoof' category='OST_Roofs' name='Canopy'><p bip='ALL_MODEL_MARK' storage='String' value='R3' /></element>");
             var roof = doc.GetElement(new ElementId(400));
-            Models.Change(doc, () => roof.get_Parameter(BuiltInParameter.ALL_MODEL_MARK).Set("R2"));
+            var canopy = doc.GetElement(new ElementId(401));
+            Models.Change(doc, () => { roof.get_Parameter(BuiltInParameter.ALL_MODEL_MARK).Set("R2"); canopy.get_Parameter(BuiltInParameter.ALL_MODEL_MARK).Set("R4"); });
             Assert.Equal(Application.LocalizationManager.GetString("Ne", Application.currentCulture), roof.LookupParameter("Area computed").AsString());
             Assert.Equal(0, roof.LookupParameter("Total area").AsDouble());
         }
