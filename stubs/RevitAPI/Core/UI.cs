@@ -212,21 +212,12 @@ namespace Autodesk.Revit.UI.Selection
             {
                 var r = RevitStub.Answers.NextPick(Doc) ?? throw new Autodesk.Revit.Exceptions.OperationCanceledException();
                 var e = Doc.GetElement(r);
-<<<<<<< HEAD
-                if (filter == null || e != null && filter.AllowElement(e) && (type == ObjectType.Element || filter.AllowReference(r, r.GlobalPoint))) return r;   // an element pick asks AllowElement only
+                if (filter == null || e != null && filter.AllowElement(e) && (type == ObjectType.Element || filter.AllowReference(r, r.GlobalPoint))) return r;
                 RevitStub.Answers.Log($"Pick refused by the filter: {r.ElementId}");
             }
         }
         public Reference PickObject(ObjectType t) => Pick(null, "", t);
         public Reference PickObject(ObjectType t, string prompt) => Pick(null, prompt, t);
-=======
-                if (filter == null || e != null && filter.AllowElement(e) && (type == ObjectType.Element || filter.AllowReference(r, r.GlobalPoint))) return r;
-                RevitStub.Answers.Log($"Pick refused by the filter: {r.ElementId}");
-            }
-        }
-        public Reference PickObject(ObjectType t) => Pick(null, "");
-        public Reference PickObject(ObjectType t, string prompt) => Pick(null, prompt);
->>>>>>> cs6
         public Reference PickObject(ObjectType t, ISelectionFilter f) => Pick(f, "", t);
         public Reference PickObject(ObjectType t, ISelectionFilter f, string prompt) => Pick(f, prompt, t);
         /// <summary>Takes picks until the answers' list is used up or holds a "finish" mark.</summary>
