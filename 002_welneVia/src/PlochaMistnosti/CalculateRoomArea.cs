@@ -6,7 +6,7 @@ using Autodesk.Revit.UI;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.DB.Architecture;
 
-using LocalizationManager = WelneVia.Application.LocalizationManager;
+using static WelneVia.Application;
 
 
 
@@ -222,8 +222,9 @@ namespace PlochaMistnosti
                 }
                 catch (Autodesk.Revit.Exceptions.ArgumentException)
                 {
-                    // An invalid outline throws here. The wall is then skipped with its
-                    // transaction still open.
+                    // An invalid outline throws here. The wall is then skipped and its
+                    // transaction rolled back.
+                    transaction1.RollBack();
                     continue;
                 }
 
@@ -912,9 +913,9 @@ namespace PlochaMistnosti
             RWData.StoreDataInRoom(red, room);
 
             paramCelkovaPlocha.Set(finalRoomArea);
-            // "Ano" marks the room as calculated, which makes the next run ask before
-            // recalculating.
-            paramVlajkaVyhodnoceno.Set("Ano");
+            // "Ano" (in the current culture, as the check at the start reads it) marks the room as
+            // calculated, which makes the next run ask before recalculating.
+            paramVlajkaVyhodnoceno.Set(LocalizationManager.GetString("Ano", WelneVia.Application.currentCulture));
 
             transaction1.Commit();
 
