@@ -170,7 +170,8 @@ namespace RevitStub
         {
             var parts = line.Split('|').Select(s => s.Trim()).ToList();
             var steps = parts.Skip(1).Where(s => s.Length > 0).ToList();
-            Answer(parts[0], f => { foreach (var s in steps) { var eq = s.IndexOf('='); Set(f, s.Substring(0, eq).Trim(), s.Substring(eq + 1).Trim()); } });
+            // a form still open after its steps (its button does not close it) is closed, as nothing else would
+            Answer(parts[0], f => { foreach (var s in steps) { var eq = s.IndexOf('='); Set(f, s.Substring(0, eq).Trim(), s.Substring(eq + 1).Trim()); } if (f.Visible) f.Close(); });
         }
         public static WinForms.Control Find(WinForms.Control root, string nameOrText) =>
             root.Controls.Find(nameOrText, true).FirstOrDefault() ?? All(root).FirstOrDefault(c => c.Text.Replace("&", "") == nameOrText);
