@@ -38,24 +38,29 @@ namespace RaldeRio.WelneVia.Tests
             Host.RunCommand((IExternalCommand)Activator.CreateInstance(typeof(Optimal.RWData).Assembly.GetType(command, true)), doc);
         static void Answer(string form, Action<Form> action) => Forms.Answer(form, f => { action(f); f.Close(); });
 
+        /// <summary>Creates insulation from the grid's first row, then removes it: the ducts insulated in between.</summary>
         int Insulated(string thickness)
         {
             var doc = Model(SupplySystem);
+            var ins = new System.Collections.Generic.List<DuctInsulation>();
             Answer("DuctTypesForm", f =>
             {
                 var row = ((DataGridView)Forms.Find(f, "dataGridView1")).Rows[0];
                 row.Cells["Izolace"].Value = new ElementId(30);
                 row.Cells["Tloustka"].Value = thickness;
                 Forms.Set(f, "click", "btnCreate");
+                ins.AddRange(doc.AllElements.OfType<DuctInsulation>());
+                Forms.Set(f, "click", "button1");
             });
             Run("Optimal.CommandCreateIzolace", doc);
-            var ins = doc.AllElements.OfType<DuctInsulation>().ToList();
+            Assert.Empty(doc.AllElements.OfType<DuctInsulation>());
             Assert.All(ins, i => Assert.Equal(50 / 304.8, i.Thickness, 6));
-            return ins.Select(i => i.HostId.IntegerValue).Distinct().Count();
+            Assert.Equal(ins.Count, ins.Select(i => i.HostId).Distinct().Count());
+            return ins.Count;
         }
 
         [Fact]
-        public void CreateIzolace_InsulatesEachDuctOfTheSystemOnce() => Assert.Equal(3, Insulated("50"));
+        public void CreateIzolace_InsulatesEachDuctOfTheSystemOnceAndRemovesIt() => Assert.Equal(3, Insulated("50"));
 
         [Fact]
         public void CreateIzolace_ThicknessNotANumber_CreatesNothing() => Assert.Equal(0, Insulated("abc"));
