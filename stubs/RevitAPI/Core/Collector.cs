@@ -93,8 +93,15 @@ namespace Autodesk.Revit.DB
         IEnumerable<Element> items;
         public FilteredElementCollector(Document d) { doc = d; items = d.AllElements; }
         public FilteredElementCollector(Document d, ICollection<ElementId> ids) { doc = d; items = ids.Select(d.GetElement).Where(e => e != null); }
-        /// <summary>Elements visible in a view: the stand-in's view shows every model element and its own annotations.</summary>
-        public FilteredElementCollector(Document d, ElementId viewId) { doc = d; items = d.AllElements.Where(e => !(e is ElementType) && !(e is View) && (e.OwnerViewId == ElementId.InvalidElementId || e.OwnerViewId == viewId)); }
+        /// <summary>Elements visible in a view: the stand-in's view shows every model element and its own annotations
+        /// (a legend, drafting view, sheet or schedule only its own).</summary>
+        public FilteredElementCollector(Document d, ElementId viewId)
+        {
+            doc = d;
+            var t = (d.GetElement(viewId) as View)?.ViewType;
+            bool model = !(t == ViewType.Legend || t == ViewType.DraftingView || t == ViewType.DrawingSheet || t == ViewType.Schedule);
+            items = d.AllElements.Where(e => !(e is ElementType) && !(e is View) && (model && e.OwnerViewId == ElementId.InvalidElementId || e.OwnerViewId == viewId));
+        }
         FilteredElementCollector Where(Func<Element, bool> f) { items = items.Where(f).ToList(); return this; }
         public FilteredElementCollector WherePasses(ElementFilter f) => Where(f.PassesFilter);
         public FilteredElementCollector OfClass(Type t) => Where(t.IsInstanceOfType);

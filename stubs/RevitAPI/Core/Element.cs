@@ -68,7 +68,14 @@ namespace Autodesk.Revit.DB
         public Parameter Parameter(string name) => LookupParameter(name);
         public Parameter Parameter(Guid guid) => get_Parameter(guid);
         public Parameter Parameter(Definition d) => get_Parameter(d);
-        public Parameter LookupParameter(string name) => ParameterList.FirstOrDefault(x => x.Definition.Name == name);
+        /// <summary>By name; a built-in parameter also by the name the host shows for it (UiNames).</summary>
+        public Parameter LookupParameter(string name) => ParameterList.FirstOrDefault(x => x.Definition.Name == name)
+            ?? ParameterList.FirstOrDefault(x => x.Definition is InternalDefinition d && UiNames.TryGetValue(d.BuiltInParameter, out var n) && n == name);
+        /// <summary>The shown names of the built-in parameters that callers look up by name.</summary>
+        static readonly Dictionary<BuiltInParameter, string> UiNames = new Dictionary<BuiltInParameter, string>
+        {
+            [BuiltInParameter.ALL_MODEL_MARK] = "Mark", [BuiltInParameter.RBS_DUCT_SYSTEM_TYPE_PARAM] = "System Type", [BuiltInParameter.RBS_PIPING_SYSTEM_TYPE_PARAM] = "System Type",
+        };
         public IList<Parameter> GetParameters(string name) => ParameterList.Where(x => x.Definition.Name == name).ToList();
         /// <summary>Stand-in: adds (or replaces) a parameter of this element.</summary>
         public Parameter AddParameter(Parameter p)

@@ -165,7 +165,8 @@ namespace RevitStub
             q.Enqueue(action);
         }
         /// <summary>"Name | ctl=value | grid=0,2 | click=btnOK": value sets Text, or Checked (true/false), Value (NumericUpDown),
-        /// SelectedIndex (#n); a DataGridView=rows ticks the first check box column of those rows; click clicks a button by Name or Text.</summary>
+        /// SelectedIndex (#n; a CheckedListBox ticks #n,m); a DataGridView=rows ticks the first check box column of those rows (selects them if it has none); click clicks a button by Name or Text;
+        /// file=path fills a file dialog's name box.</summary>
         public static void AnswerLine(string line)
         {
             var parts = line.Split('|').Select(s => s.Trim()).ToList();
@@ -179,16 +180,20 @@ namespace RevitStub
         public static void Set(WinForms.Form f, string name, string value)
         {
             if (name == "click") { var b = Find(f, value) ?? throw new ArgumentException($"No button {value} on {f.Name}"); if (b is WinForms.Button btn) btn.PerformClick(); else b.GetType().GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(b, new object[] { EventArgs.Empty }); return; }
+            // a file dialog's name box (Mono's has no control names): file=<path>, relative to the working folder
+            if (name == "file") { All(f).OfType<WinForms.ComboBox>().First(x => x.DropDownStyle == WinForms.ComboBoxStyle.DropDown).Text = Path.GetFullPath(value); return; }
             var c = Find(f, name) ?? throw new ArgumentException($"No control {name} on {f.Name}");
             switch (c)
             {
                 case WinForms.CheckBox cb: cb.Checked = bool.Parse(value); break;
                 case WinForms.RadioButton rb: rb.Checked = bool.Parse(value); break;
                 case WinForms.NumericUpDown n: n.Value = decimal.Parse(value, CultureInfo.InvariantCulture); break;
+                case WinForms.CheckedListBox cl when value.StartsWith("#"): foreach (var i in value.Substring(1).Split(',')) cl.SetItemChecked(int.Parse(i), true); break;
                 case WinForms.ListControl lc when value.StartsWith("#"): lc.SelectedIndex = int.Parse(value.Substring(1)); break;
                 case WinForms.DataGridView g:
-                    var col = g.Columns.Cast<WinForms.DataGridViewColumn>().First(x => x is WinForms.DataGridViewCheckBoxColumn).Index;
-                    foreach (var r in value.Split(',')) g.Rows[int.Parse(r)].Cells[col].Value = true;
+                    var col = g.Columns.Cast<WinForms.DataGridViewColumn>().FirstOrDefault(x => x is WinForms.DataGridViewCheckBoxColumn)?.Index;
+                    if (col == null) g.ClearSelection();
+                    foreach (var r in value.Split(',')) if (col == null) g.Rows[int.Parse(r)].Selected = true; else g.Rows[int.Parse(r)].Cells[col.Value].Value = true;
                     g.EndEdit(); break;
                 default: c.Text = value; break;
             }
