@@ -38,15 +38,27 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Equal(21, doc.AllElements.OfType<Duct>().Single().Id.IntegerValue);
         }
 
+        /// <summary>Ducts of 10, 15 and 10 ft joined by two fittings 1 ft wide, 2 and 3 ft deep in the plan.</summary>
+        const string FittedRun = @"<element id='1' class='ViewPlan' category='OST_Views' name='Plan' viewType='FloorPlan'/>
+<element id='21' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='0 0 0' to='10 0 0'/><conn i='1' to='50:0'/></element>
+<element id='50' class='FamilyInstance' category='OST_DuctFitting'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><point at='10 0 0'/></element>
+<element id='22' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='10 0 0' to='25 0 0'/><conn i='0' to='50:1'/><conn i='1' to='51:0'/></element>
+<element id='51' class='FamilyInstance' category='OST_DuctFitting'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><point at='25 0 0'/></element>
+<element id='23' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='25 0 0' to='35 0 0'/><conn i='0' to='51:1'/></element>";
+
         [Fact]
-        public void PopisKonce_NumbersTheRunByTypeAndLength()
+        public void PopisKonce_NumbersTheRunByTypeAndSize_EqualDuctsAlike_FittingsByWidthAndDepth()
         {
-            var doc = Model(SupplySystem);
+            var doc = Model(FittedRun);
+            foreach (int i in new[] { 50, 51 })
+            {
+                var at = ((LocationPoint)doc.GetElement(new ElementId(i)).Location).Point;
+                doc.GetElement(new ElementId(i)).SetBoundingBox(new BoundingBoxXYZ { Min = at - new XYZ(0.5, 1, 0), Max = at + new XYZ(0.5, i - 49, 1) });
+            }
             Answers.Pick(21);
             Forms.AnswerLine("PopisForm | txtIndex=1 | tbxPrefix=D- | numPadding=2 | click=btnSelect");
             Assert.Equal(Result.Succeeded, Run("DuctSplitter.PopisKonce", doc));
-            // ducts 21 and 23 are 10 ft long, 22 is 15 ft
-            Assert.Equal(new[] { "D-01", "D-02", "D-01" }, new[] { 21, 22, 23 }.Select(i => doc.GetElement(new ElementId(i)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString()));
+            Assert.Equal(new[] { "D-01", "D-02", "D-03", "D-04", "D-01" }, new[] { 21, 50, 22, 51, 23 }.Select(i => doc.GetElement(new ElementId(i)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString()));
         }
 
         [Fact]
