@@ -93,5 +93,36 @@ namespace LocalizationManagement.Tests
                 Assert.Equal(new[] { "Hello" }, czech.StringResources.Keys);
             }
         }
+
+        [Fact]
+        public void ImportedResxAndAnEditedCellAreSavedByOK()
+        {
+            var manager = Create("cs-CZ", "Hello");
+            string resx = Path.Combine(Folder, "Strings.resx");
+            using (var writer = new System.Resources.ResXResourceWriter(resx))
+            {
+                writer.AddResource("Hello", "Ahoj");
+                writer.AddResource("Bye", "Nashle");
+            }
+            Assert.True(Edit(manager, true, f =>
+            {
+                When(d => d.GetType().Name.EndsWith("DialogForm"), d =>
+                {
+                    var all = new System.Collections.Generic.List<Control> { d };
+                    for (int i = 0; i < all.Count; i++) all.AddRange(all[i].Controls.Cast<Control>());
+                    all.OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown).Text = resx;
+                    all.OfType<Button>().First(b => b.Text.Contains("Open")).PerformClick();
+                });
+                Field<ToolStripMenuItem>(f, "mi_ImportRESX").PerformClick();
+                var grid = Field<DataGridView>(f, "dg_Translations");
+                var bye = grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == "Bye");
+                bye.Cells[1].Value = "Sbohem";
+                f.GetType().GetMethod("dg_Translations_CellEndEdit", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                    .Invoke(f, new object[] { grid, new DataGridViewCellEventArgs(1, bye.Index) });
+            }));
+            var czech = Reload(FileOf("Main", "cs-CZ"));
+            Assert.Equal("Ahoj", czech.GetString("Hello"));
+            Assert.Equal("Sbohem", czech.GetString("Bye"));
+        }
     }
 }

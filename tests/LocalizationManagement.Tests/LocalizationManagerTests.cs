@@ -26,6 +26,20 @@ namespace LocalizationManagement.Tests
         }
 
         [Fact]
+        public void CreatesItsFileBesideTheCallingAssembly_RefusesOther()
+        {
+            string file = Path.Combine(Path.GetDirectoryName(typeof(LocalizationManagerTests).Assembly.Location), "Localizations", "Beside.cs-CZ.elf");
+            try
+            {
+                new LocalizationManager("Beside", new CultureInfo("cs-CZ"), AssemblyCallType.CallingAssembly, LocalizationLearningMode.DefaultValue).SetString("Hello", "Ahoj");
+                Assert.True(File.Exists(file));
+                Assert.Equal("Ahoj", new LocalizationManager(file, LocalizationLearningMode.ProductionRelease).GetString("Hello"));
+            }
+            finally { File.Delete(file); }
+            Assert.Throws<System.NotSupportedException>(() => new LocalizationManager("Beside", new CultureInfo("cs-CZ"), AssemblyCallType.Other, LocalizationLearningMode.DefaultValue));
+        }
+
+        [Fact]
         public void ProductionReleaseAnswersAMissingKeyWithAPlaceholder()
         {
             Create("cs-CZ", LocalizationLearningMode.DefaultValue);
