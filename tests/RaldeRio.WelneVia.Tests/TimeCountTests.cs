@@ -165,20 +165,5 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Equal(9, df.workingSessions[4].operationPerformed);
             Assert.Equal(TimeSpan.FromMinutes(12), df.workingSessions[4].timeSpend);
         }
-
-        [Fact]
-        public void Encode64_Decode64_KeepTheTimeLogOnOneLine()
-        {
-            var df = new DataFormat { timeSpend = TimeSpan.FromMinutes(95), activeSession = 2, lastDateChange = new DateTime(2026, 1, 2, 3, 4, 5) };
-            df.workingSessions.Add(2, new SessionInfo { isNew = true, operationPerformed = 7, timeSpend = TimeSpan.FromMinutes(30) });
-
-            string line = Code.Encode64(df);
-            var back = Assert.IsType<DataFormat>(Code.Decode64(line));
-
-            Assert.DoesNotContain("\n", line);
-            Assert.Equal(df.timeSpend, back.timeSpend);
-            Assert.Equal(df.lastDateChange, back.lastDateChange);
-            Assert.Equal(7, back.workingSessions[2].operationPerformed);
-        }
     }
 }

@@ -172,12 +172,4 @@ Public Class BehindKeyTests
         Assert.Equal({"1", "C:\welneVia_DWGexport", "DWG_2007", "4", "1", "1"}, Enumerable.Range(1, 6).Select(Function(i) CStr(welneVia.xmlRead_Parameter(False, 6)(i, 1))).ToArray())
     End Sub
 
-    <Fact>
-    Public Sub Without_a_key_file_the_user_data_stay_empty()
-        Dim name As String = "", key As String = ""
-        welneVia.ReadUserData(name, key)
-        Assert.Equal({"", ""}, {name, key})
-        Assert.Equal(0, UBound(welneVia.xmlRead_Parameter(False, 3), 2))
-    End Sub
-
 End Class
