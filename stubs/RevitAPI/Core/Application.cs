@@ -9,12 +9,8 @@ namespace Autodesk.Revit.ApplicationServices
 {
     public partial class ControlledApplication
     {
-        public string VersionNumber { get; set; } = "2015";
-        public string VersionName { get; set; } = "Revit stand-in 2015";
-        public string VersionBuild { get; set; } = "stand-in";
         public string Language => "English_USA";
         public string SharedParametersFilename { get; set; } = "";
-        public string RecordingJournalFilename { get; set; } = "";
         public DocumentSet Documents { get; } = new DocumentSet();
         public AddInId ActiveAddInId { get; set; } = new AddInId(new Guid("00000000-0000-0000-0000-0000000000a1"));
         public Autodesk.Revit.Creation.Application Create => new Autodesk.Revit.Creation.Application();
@@ -26,8 +22,6 @@ namespace Autodesk.Revit.ApplicationServices
         public event EventHandler<DocumentSavingAsEventArgs> DocumentSavingAs;
         public event EventHandler<DocumentSavedAsEventArgs> DocumentSavedAs;
         public event EventHandler<DocumentClosingEventArgs> DocumentClosing;
-        public event EventHandler<DocumentClosedEventArgs> DocumentClosed;
-        public event EventHandler<FailuresProcessingEventArgs> FailuresProcessing;
         internal void RaiseOpened(Document d) => DocumentOpened?.Invoke(this, new DocumentOpenedEventArgs(d));
         internal void RaiseCreated(Document d) => DocumentCreated?.Invoke(this, new DocumentCreatedEventArgs(d));
         internal void RaiseChanged(Document d, TransactionScope s) => DocumentChanged?.Invoke(this, new DocumentChangedEventArgs(d, s));
@@ -36,7 +30,6 @@ namespace Autodesk.Revit.ApplicationServices
         internal void RaiseClosing(Document d) => DocumentClosing?.Invoke(this, new DocumentClosingEventArgs(d));
         /// <summary>Opens a model file (RevitStub.ModelFile format) and raises DocumentOpened.</summary>
         public Document OpenDocumentFile(string path) { var d = RevitStub.ModelFile.Load(path, (Application)this); RaiseOpened(d); return d; }
-        public Document NewProjectDocument(string template) { var d = new Document((Application)this); RaiseCreated(d); return d; }
     }
     public partial class Application : ControlledApplication
     {
@@ -57,8 +50,6 @@ namespace Autodesk.Revit.DB.Events
     public partial class DocumentSavingAsEventArgs : DocumentEventArgs { public DocumentSavingAsEventArgs(Document d) : base(d) { } public string PathName => Document.PathName; }
     public partial class DocumentSavedAsEventArgs : DocumentEventArgs { public DocumentSavedAsEventArgs(Document d, string original = null) : base(d) { OriginalPath = original; } public string PathName => Document.PathName; public string OriginalPath { get; } }
     public partial class DocumentClosingEventArgs : DocumentEventArgs { public DocumentClosingEventArgs(Document d) : base(d) { } }
-    public partial class DocumentClosedEventArgs : RevitAPIEventArgs { }
-    public partial class FailuresProcessingEventArgs : RevitAPIEventArgs { }
     public partial class DocumentChangedEventArgs : RevitAPIEventArgs
     {
         readonly Document doc; readonly TransactionScope s;
@@ -67,7 +58,6 @@ namespace Autodesk.Revit.DB.Events
         public ICollection<ElementId> GetAddedElementIds() => s.Added.ToList();
         public ICollection<ElementId> GetModifiedElementIds() => s.Modified.ToList();
         public ICollection<ElementId> GetDeletedElementIds() => s.Deleted.Keys.ToList();
-        public IList<string> GetTransactionNames() => s.Names.ToList();
     }
 }
 
@@ -76,19 +66,9 @@ namespace Autodesk.Revit.Creation
     /// <summary>Application.Create (2012 code builds geometry and sets through it).</summary>
     public partial class Application
     {
-        public Line NewLineBound(XYZ a, XYZ b) => Line.CreateBound(a, b);
-        public Line NewLineUnbound(XYZ o, XYZ d) => Line.CreateUnbound(o, d);
-        public Line NewLine(XYZ a, XYZ b, bool bound) => bound ? Line.CreateBound(a, b) : Line.CreateUnbound(a, b - a);
-        public Arc NewArc(XYZ end0, XYZ end1, XYZ pointOnCurve) => Arc.Create(end0, end1, pointOnCurve);
-        public XYZ NewXYZ(double x, double y, double z) => new XYZ(x, y, z);
-        public UV NewUV(double u, double v) => new UV(u, v);
-        public Plane NewPlane(XYZ normal, XYZ origin) => Plane.CreateByNormalAndOrigin(normal, origin);
         public ElementSet NewElementSet() => new ElementSet();
         public CategorySet NewCategorySet() => new CategorySet();
-        public ViewSet NewViewSet() => new ViewSet();
         public CurveArray NewCurveArray() => new CurveArray();
-        public ReferenceArray NewReferenceArray() => new ReferenceArray();
-        public ElementArray NewElementArray() => new ElementArray();
         public InstanceBinding NewInstanceBinding(CategorySet c) => new InstanceBinding(c);
         public TypeBinding NewTypeBinding(CategorySet c) => new TypeBinding(c);
         public Options NewGeometryOptions() => new Options();

@@ -44,7 +44,6 @@ namespace Autodesk.Revit.DB
     public enum TextAlignFlags { TEF_ALIGN_TOP = 0, TEF_ALIGN_LEFT = 0x40, TEF_ALIGN_RIGHT = 0x80, TEF_ALIGN_CENTER = 0x100, TEF_ALIGN_MIDDLE = 0x200, TEF_ALIGN_BOTTOM = 0x400 }
     public enum TransactionStatus { Uninitialized, Started, RolledBack, Committed, Pending, Error, Proceed }
     public enum SectionType { Header, Body, Summary, Footer }
-    public enum ElementTypeGroup { WallType, FloorType, TextNoteType, DimensionType }
 }
 
 namespace Autodesk.Revit.UI
@@ -56,7 +55,6 @@ namespace Autodesk.Revit.UI
     public enum ContextualHelpType { None, Url, ContextId, ChmFile }
     public interface IExternalCommand { Result Execute(ExternalCommandData commandData, ref string message, Autodesk.Revit.DB.ElementSet elements); }
     public interface IExternalApplication { Result OnStartup(UIControlledApplication application); Result OnShutdown(UIControlledApplication application); }
-    public interface IExternalCommandAvailability { bool IsCommandAvailable(UIApplication applicationData, Autodesk.Revit.DB.CategorySet selectedCategories); }
 }
 
 namespace Autodesk.Revit.UI.Selection
@@ -81,19 +79,10 @@ namespace Autodesk.Revit.DB
         internal List<FailureMessageAccessor> Messages = new List<FailureMessageAccessor>();
         public IList<FailureMessageAccessor> GetFailureMessages() => Messages;
         public void DeleteWarning(FailureMessageAccessor m) => Messages.Remove(m);
-        public void DeleteAllWarnings() => Messages.Clear();
     }
     public partial class FailureMessageAccessor
     {
         public string Description { get; set; }
-        public string GetDescriptionText() => Description;
-        public FailureSeverity GetSeverity() => FailureSeverity.Warning;
     }
     public enum FailureSeverity { None, Warning, Error, DocumentCorruption }
-    public partial class FailureHandlingOptions
-    {
-        public IFailuresPreprocessor Preprocessor { get; private set; }
-        public FailureHandlingOptions SetFailuresPreprocessor(IFailuresPreprocessor p) { Preprocessor = p; return this; }
-        public FailureHandlingOptions SetClearAfterRollback(bool b) => this;
-    }
 }

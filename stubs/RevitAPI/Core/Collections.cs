@@ -30,7 +30,6 @@ namespace Autodesk.Revit.DB
         public int Size => Items.Count;
         public bool IsEmpty => Items.Count == 0;
         public T get_Item(int index) => Items[index];
-        public void set_Item(int index, T value) => Items[index] = value;
         [IndexerName("ItemAt")] public T this[int index] { get => Items[index]; set => Items[index] = value; }
         public RevitIterator<T> ForwardIterator() => new RevitIterator<T>(Items);
         public IEnumerator<T> GetEnumerator() => Items.GetEnumerator();
@@ -53,7 +52,5 @@ namespace Autodesk.Revit.DB
     public partial class ViewSet : RevitSet<View> { }
     public partial class ElementArray : RevitArray<Element> { }
     public partial class CurveArray : RevitArray<Curve> { }
-    public partial class CurveArrArray : RevitArray<CurveArray> { }
     public partial class ReferenceArray : RevitArray<Reference> { }
-    public partial class DoubleArray : RevitArray<double> { }
 }

@@ -35,24 +35,6 @@ namespace Autodesk.Revit.DB
         public ElementIsElementTypeFilter(bool inverted = false) : base(inverted) { }
         protected override bool Passes(Element e) => e is ElementType;
     }
-    public partial class ElementOwnerViewFilter : ElementQuickFilter
-    {
-        readonly ElementId view;
-        public ElementOwnerViewFilter(ElementId v, bool inverted = false) : base(inverted) { view = v; }
-        protected override bool Passes(Element e) => e.OwnerViewId == view;
-    }
-    public partial class ElementIdSetFilter : ElementQuickFilter
-    {
-        readonly ICollection<ElementId> ids;
-        public ElementIdSetFilter(ICollection<ElementId> ids) : base(false) { this.ids = ids; }
-        protected override bool Passes(Element e) => ids.Contains(e.Id);
-    }
-    public partial class ExclusionFilter : ElementQuickFilter
-    {
-        readonly ICollection<ElementId> ids;
-        public ExclusionFilter(ICollection<ElementId> ids) : base(false) { this.ids = ids; }
-        protected override bool Passes(Element e) => !ids.Contains(e.Id);
-    }
     public partial class Outline
     {
         public Outline(XYZ min, XYZ max) { MinimumPoint = min; MaximumPoint = max; }
@@ -60,7 +42,7 @@ namespace Autodesk.Revit.DB
         public XYZ MaximumPoint { get; set; }
         public bool Intersects(Outline o, double tol) => MinimumPoint.X <= o.MaximumPoint.X + tol && o.MinimumPoint.X <= MaximumPoint.X + tol && MinimumPoint.Y <= o.MaximumPoint.Y + tol && o.MinimumPoint.Y <= MaximumPoint.Y + tol && MinimumPoint.Z <= o.MaximumPoint.Z + tol && o.MinimumPoint.Z <= MaximumPoint.Z + tol;
     }
-    /// <summary>Passes elements whose bounding box (from their location or set box) meets the outline.</summary>
+    /// <summary>Passes elements whose bounding box (from their location) meets the outline.</summary>
     public partial class BoundingBoxIntersectsFilter : ElementQuickFilter
     {
         readonly Outline outline; readonly double tol;
@@ -72,7 +54,6 @@ namespace Autodesk.Revit.DB
     {
         protected readonly List<ElementFilter> Filters;
         protected ElementLogicalFilter(IEnumerable<ElementFilter> f) { Filters = f.ToList(); }
-        public IList<ElementFilter> GetFilters() => Filters;
     }
     public partial class LogicalOrFilter : ElementLogicalFilter
     {
@@ -99,19 +80,10 @@ namespace Autodesk.Revit.DB
         public FilteredElementCollector WherePasses(ElementFilter f) => Where(f.PassesFilter);
         public FilteredElementCollector OfClass(Type t) => Where(t.IsInstanceOfType);
         public FilteredElementCollector OfCategory(BuiltInCategory c) => WherePasses(new ElementCategoryFilter(c));
-        public FilteredElementCollector OfCategoryId(ElementId c) => WherePasses(new ElementCategoryFilter(c));
         public FilteredElementCollector WhereElementIsElementType() => Where(e => e is ElementType);
-        public FilteredElementCollector WhereElementIsNotElementType() => Where(e => !(e is ElementType));
-        public FilteredElementCollector WhereElementIsViewIndependent() => Where(e => !e.ViewSpecific);
-        public FilteredElementCollector OwnedByView(ElementId v) => Where(e => e.OwnerViewId == v);
         public FilteredElementCollector Excluding(ICollection<ElementId> ids) => Where(e => !ids.Contains(e.Id));
-        public FilteredElementCollector UnionWith(FilteredElementCollector o) { items = items.Union(o.items).OrderBy(e => e.Id.IntegerValue).ToList(); return this; }
-        public FilteredElementCollector IntersectWith(FilteredElementCollector o) { items = items.Intersect(o.items).ToList(); return this; }
         public IList<Element> ToElements() => items.ToList();
         public ICollection<ElementId> ToElementIds() => items.Select(e => e.Id).ToList();
-        public Element FirstElement() => items.FirstOrDefault();
-        public ElementId FirstElementId() => items.FirstOrDefault()?.Id ?? ElementId.InvalidElementId;
-        public int GetElementCount() => items.Count();
         public IEnumerator<Element> GetEnumerator() => items.ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }

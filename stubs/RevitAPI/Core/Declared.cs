@@ -115,7 +115,6 @@ namespace Autodesk.Revit.DB
     public abstract partial class DefinitionBindingMap { }
     public partial class Transform
     {
-        public XYZ get_Basis(int i) => i == 0 ? BasisX : i == 1 ? BasisY : BasisZ;
         public void set_Basis(int i, XYZ v) { if (i == 0) BasisX = v; else if (i == 1) BasisY = v; else BasisZ = v; }
     }
     public partial class Document { public PhaseArray Phases { get { var a = new PhaseArray(); foreach (var p in AllElements.OfType<Phase>()) a.Append(p); return a; } } }

@@ -20,7 +20,6 @@ namespace Autodesk.Revit.DB
         string title;
         public string Title { get => title ?? System.IO.Path.GetFileNameWithoutExtension(PathName.Replace('\\', '/')); set => title = value; }
         public bool IsFamilyDocument { get; set; }
-        public bool IsWorkshared { get; set; }
         public bool IsModified { get; set; }
         /// <summary>Stand-in: the project's display units (model file attributes lengthUnit / areaUnit).</summary>
         public DisplayUnitType LengthUnit { get; set; } = DisplayUnitType.DUT_MILLIMETERS;
@@ -30,7 +29,6 @@ namespace Autodesk.Revit.DB
         public bool RequireTransaction { get; set; }
         public bool IsModifiable => Scopes.Any(s => s.Kind != TransactionScope.GroupKind);
         public Autodesk.Revit.Creation.Document Create => new Autodesk.Revit.Creation.Document(this);
-        public Autodesk.Revit.Creation.FamilyItemFactory FamilyCreate => Create;
         public View ActiveView { get; set; }
         public IEnumerable<Element> AllElements => Elements.Values;
 
@@ -66,7 +64,6 @@ namespace Autodesk.Revit.DB
         public ICollection<ElementId> Delete(Element e) => Delete(e.Id);
         public ICollection<ElementId> Delete(ICollection<ElementId> ids) { var all = new List<ElementId>(); foreach (var id in ids.ToList()) if (GetElement(id) != null) all.AddRange(Delete(id)); return all; }
         public void Regenerate() { }
-        public bool AutoJoinElements() => true;
 
         internal enum ChangeKind { Added, Modified, Deleted }
         /// <summary>Every change of the model calls this: checks a transaction is open (when required), keeps the undo action and the change.</summary>
@@ -89,13 +86,10 @@ namespace Autodesk.Revit.DB
         public bool Close(bool saveModified = false) { Application.RaiseClosing(this); if (saveModified) Save(); Application.Documents.Erase(this); return true; }
         public void Save() { Application.RaiseSaving(this, false); RevitStub.ModelFile.Save(this, PathName); IsModified = false; Application.RaiseSaved(this, false); }
         public void SaveAs(string path) { var old = PathName; Application.RaiseSaving(this, true); PathName = path; title = null; RevitStub.ModelFile.Save(this, path); IsModified = false; Application.RaiseSaved(this, true, old); }
-        public void SaveAs(string path, SaveAsOptions options) => SaveAs(path);
-        public ProjectInfo ProjectInformation => Elements.Values.OfType<ProjectInfo>().FirstOrDefault();
         public Settings Settings => settings ?? (settings = new Settings(this));
         Settings settings;
         public override string ToString() => Title;
     }
-    public partial class SaveAsOptions { public bool OverwriteExistingFile { get; set; } }
     public partial class Settings
     {
         readonly Document doc;
@@ -113,7 +107,6 @@ namespace Autodesk.Revit.DB
         internal readonly List<ElementId> Added = new List<ElementId>(), Modified = new List<ElementId>();
         internal readonly Dictionary<ElementId, Element> Deleted = new Dictionary<ElementId, Element>();
         internal readonly Dictionary<ElementId, HashSet<ElementId>> Params = new Dictionary<ElementId, HashSet<ElementId>>();
-        internal readonly List<string> Names = new List<string>();
         internal void Note(Element e, Document.ChangeKind kind, ElementId param)
         {
             var id = e.Id;
@@ -133,7 +126,6 @@ namespace Autodesk.Revit.DB
             foreach (var id in Modified) p.Note(new Element { Id = id }, Document.ChangeKind.Modified, null);
             foreach (var kv in Params) foreach (var pid in kv.Value) p.Note(new Element { Id = kv.Key }, Document.ChangeKind.Modified, pid);
             foreach (var kv in Deleted) p.Note(kv.Value, Document.ChangeKind.Deleted, null);
-            p.Names.AddRange(Names);
         }
     }
 }

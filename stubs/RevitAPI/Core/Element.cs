@@ -49,7 +49,6 @@ namespace Autodesk.Revit.DB
         Location location;
         public Location Location { get => location; set { location = value; if (value != null) value.Owner = this; } }
         public bool IsValidObject => Document?.GetElement(Id) == this;
-        public bool Pinned { get; set; }
         public void Dispose() { }
         public override string ToString() => GetType().Name + " " + Id + " " + Name;
 
@@ -59,7 +58,6 @@ namespace Autodesk.Revit.DB
         // parameters
         internal readonly List<Parameter> ParameterList = new List<Parameter>();
         public ParameterSet Parameters { get { var s = new ParameterSet(); foreach (var p in ParameterList) s.Insert(p); return s; } }
-        public IList<Parameter> GetOrderedParameters() => ParameterList.ToList();
         public Parameter get_Parameter(BuiltInParameter p) => ParameterList.FirstOrDefault(x => x.Definition is InternalDefinition d && d.BuiltInParameter == p && p != BuiltInParameter.INVALID);
         public Parameter get_Parameter(string name) => LookupParameter(name);
         public Parameter get_Parameter(Guid guid) => ParameterList.FirstOrDefault(x => x.IsShared && x.GUID == guid);
@@ -69,7 +67,6 @@ namespace Autodesk.Revit.DB
         public Parameter Parameter(Guid guid) => get_Parameter(guid);
         public Parameter Parameter(Definition d) => get_Parameter(d);
         public Parameter LookupParameter(string name) => ParameterList.FirstOrDefault(x => x.Definition.Name == name);
-        public IList<Parameter> GetParameters(string name) => ParameterList.Where(x => x.Definition.Name == name).ToList();
         /// <summary>Stand-in: adds (or replaces) a parameter of this element.</summary>
         public Parameter AddParameter(Parameter p)
         {
@@ -85,23 +82,18 @@ namespace Autodesk.Revit.DB
         protected internal virtual void ReadXml(XElement x) { }
         protected internal virtual void WriteXml(XElement x) { }
 
-        // geometry: the stand-in answers from the element's location and bounding box
-        BoundingBoxXYZ box;
-        public virtual BoundingBoxXYZ get_BoundingBox(View view) => box ?? Location?.Box();
-        public BoundingBoxXYZ BoundingBox(View view) => get_BoundingBox(view);
-        public void SetBoundingBox(BoundingBoxXYZ b) => box = b;
+        // geometry: the stand-in answers from the element's location
+        public virtual BoundingBoxXYZ get_BoundingBox(View view) => Location?.Box();
 
         public static ChangeType GetChangeTypeAny() => new ChangeType(ChangeType.Any);
         public static ChangeType GetChangeTypeElementAddition() => new ChangeType(ChangeType.Addition);
         public static ChangeType GetChangeTypeElementDeletion() => new ChangeType(ChangeType.Deletion);
-        public static ChangeType GetChangeTypeGeometry() => new ChangeType(ChangeType.Any);
         public static ChangeType GetChangeTypeParameter(ElementId parameterId) => new ChangeType(ChangeType.ParameterChange) { ParameterId = parameterId };
         public static ChangeType GetChangeTypeParameter(Parameter p) => GetChangeTypeParameter(p.Id);
     }
     public partial class ElementType : Element
     {
         public string FamilyName { get; set; } = "";
-        public virtual bool CanBeDeleted => true;
     }
 
     public partial class Category
@@ -232,7 +224,6 @@ namespace Autodesk.Revit.DB
         /// <summary>The display unit of a length or area parameter: the document's (Document.LengthUnit / AreaUnit).</summary>
         public DisplayUnitType DisplayUnitType => Definition.ParameterType == ParameterType.Length ? Element?.Document?.LengthUnit ?? DisplayUnitType.DUT_MILLIMETERS
             : Definition.ParameterType == ParameterType.Area ? Element?.Document?.AreaUnit ?? DisplayUnitType.DUT_SQUARE_METERS : DisplayUnitType.DUT_UNDEFINED;
-        public bool SetValueString(string s) { DisplayText = null; return StorageType == StorageType.Double && double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, out var d) ? Set(UnitUtils.ConvertToInternalUnits(d, DisplayUnitType)) : StorageType == StorageType.Integer && int.TryParse(s, out var i) ? Set(i) : StorageType == StorageType.String && Set(s); }
         public bool Set(string s) => StorageType == StorageType.String && Store(s);
         public bool Set(double d) => StorageType == StorageType.Double && Store(d);
         public bool Set(int i) => StorageType == StorageType.Integer && Store(i);

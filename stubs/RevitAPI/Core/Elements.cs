@@ -8,28 +8,23 @@ namespace Autodesk.Revit.DB
     public partial class Level : Element
     {
         public double Elevation { get => get_Parameter(BuiltInParameter.LEVEL_ELEV)?.AsDouble() ?? 0; set => (get_Parameter(BuiltInParameter.LEVEL_ELEV) ?? AddParameter(BuiltInParameter.LEVEL_ELEV, 0.0)).Set(value); }
-        public double ProjectElevation => Elevation;
     }
     public partial class View : Element
     {
         public ViewType ViewType { get; set; } = ViewType.FloorPlan;
-        public string ViewName { get => Name; set => Name = value; }
         public int Scale { get; set; } = 100;
         public bool IsTemplate { get; set; }
-        public Level GenLevel => Level;
         public XYZ Origin { get; set; } = XYZ.Zero;
         public XYZ ViewDirection { get; set; } = XYZ.BasisZ;
         public XYZ RightDirection { get; set; } = XYZ.BasisX;
         public XYZ UpDirection { get; set; } = XYZ.BasisY;
         public BoundingBoxXYZ CropBox { get; set; }
-        public bool CropBoxActive { get; set; }
         public SketchPlane SketchPlane { get; set; }
         public bool CanBePrinted => !IsTemplate;
     }
     public partial class ViewPlan : View { }
     public partial class ViewSection : View { }
     public partial class View3D : View { }
-    public partial class ViewDrafting : View { }
     public partial class ViewSheet : View
     {
         public string SheetNumber { get => get_Parameter(BuiltInParameter.SHEET_NUMBER)?.AsString() ?? ""; set => (get_Parameter(BuiltInParameter.SHEET_NUMBER) ?? AddParameter(BuiltInParameter.SHEET_NUMBER, "")).Set(value); }
@@ -52,11 +47,9 @@ namespace Autodesk.Revit.DB
     public partial class Ceiling : CeilingAndFloor { }
     public partial class RoofBase : HostObject { public RoofType RoofType => Document?.GetElement(GetTypeId()) as RoofType; }
     public partial class FootPrintRoof : RoofBase { }
-    public partial class ExtrusionRoof : RoofBase { }
 
     public partial class Instance : Element
     {
-        public Transform GetTransform() { var p = Location as LocationPoint; var t = Transform.CreateRotation(XYZ.BasisZ, p?.Rotation ?? 0); t.Origin = p?.Point ?? XYZ.Zero; return t; }
     }
     public partial class FamilyInstance : Instance
     {
@@ -65,9 +58,6 @@ namespace Autodesk.Revit.DB
         public bool HandFlipped { get; set; }
         public bool FacingFlipped { get; set; }
         public XYZ FacingOrientation { get; set; } = XYZ.BasisY;
-        public XYZ HandOrientation { get; set; } = XYZ.BasisX;
-        public ElementId SuperComponentId { get; set; } = ElementId.InvalidElementId;
-        public Element SuperComponent => Document?.GetElement(SuperComponentId);
     }
     public partial class ImportInstance : Instance { public bool IsLinked { get; set; } }
     public partial class InsertableObject : ElementType { }
@@ -82,8 +72,6 @@ namespace Autodesk.Revit.DB
     public partial class WallType : HostObjAttributes { public double Width { get => get_Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)?.AsDouble() ?? 0; } public WallKind Kind { get; set; } = WallKind.Basic; }
     public partial class FloorType : HostObjAttributes { }
     public partial class RoofType : HostObjAttributes { }
-    public partial class CeilingType : HostObjAttributes { }
-    public partial class CADLinkType : ElementType { }
     public partial class GroupType : ElementType { }
     public partial class Group : Element { public GroupType GroupType => Document?.GetElement(GetTypeId()) as GroupType; public IList<ElementId> GetMemberIds() => Document.AllElements.Where(e => e.GroupId == Id).Select(e => e.Id).ToList(); }
 
@@ -111,12 +99,10 @@ namespace Autodesk.Revit.DB
     public partial class Phase : Element { }
     public partial class ProjectInfo : Element { }
     public partial class ParameterElement : Element { }
-    public partial class SharedParameterElement : ParameterElement { }
 
     public partial class SpatialElement : Element
     {
         public double Area => get_Parameter(BuiltInParameter.ROOM_AREA)?.AsDouble() ?? 0;
-        public double Perimeter => get_Parameter(BuiltInParameter.ROOM_PERIMETER)?.AsDouble() ?? 0;
         public string Number { get => get_Parameter(BuiltInParameter.ROOM_NUMBER)?.AsString() ?? ""; set => (get_Parameter(BuiltInParameter.ROOM_NUMBER) ?? AddParameter(BuiltInParameter.ROOM_NUMBER, "")).Set(value); }
         public override string Name { get => get_Parameter(BuiltInParameter.ROOM_NAME)?.AsString() ?? base.Name; set { if (get_Parameter(BuiltInParameter.ROOM_NAME) is Parameter p) p.Set(value); else base.Name = value; } }
     }
@@ -133,7 +119,6 @@ namespace Autodesk.Revit.DB
 namespace Autodesk.Revit.DB.Architecture
 {
     public partial class Room : SpatialElement { }
-    public partial class RoomTag : Element { }
 }
 namespace Autodesk.Revit.DB.Mechanical
 {
@@ -144,12 +129,10 @@ namespace Autodesk.Revit.DB.Mechanical
     public partial class DuctInsulation : InsulationLiningBase { }
     public partial class DuctInsulationType : ElementType { }
     public partial class MechanicalSystem : MEPSystem { }
-    public partial class MechanicalFitting : MEPModel { }
 }
 namespace Autodesk.Revit.DB.Plumbing
 {
     public partial class Pipe : MEPCurve { }
-    public partial class PipeType : MEPCurveType { }
     public partial class PipeInsulation : InsulationLiningBase { }
     public partial class PipeInsulationType : ElementType { }
     public partial class PipingSystem : MEPSystem { }

@@ -27,15 +27,9 @@ namespace Autodesk.Revit.DB
         public XYZ Normalize() { var l = GetLength(); return l < 1e-12 ? Zero : Divide(l); }
         public double DistanceTo(XYZ o) => Subtract(o).GetLength();
         public bool IsZeroLength() => GetLength() < 1e-9;
-        public bool IsUnitLength() => Math.Abs(GetLength() - 1) < 1e-9;
         public bool IsAlmostEqualTo(XYZ o) => IsAlmostEqualTo(o, 1e-9);
         public bool IsAlmostEqualTo(XYZ o, double tol) => DistanceTo(o) <= tol;
         public double AngleTo(XYZ o) { var c = DotProduct(o) / (GetLength() * o.GetLength()); return Math.Acos(Math.Max(-1, Math.Min(1, c))); }
-        public double AngleOnPlaneTo(XYZ right, XYZ normal)
-        {
-            double a = Math.Atan2(normal.DotProduct(CrossProduct(right)), DotProduct(right));
-            a = -a; return a < 0 ? a + 2 * Math.PI : a;
-        }
         public static XYZ operator +(XYZ a, XYZ b) => a.Add(b);
         public static XYZ operator -(XYZ a, XYZ b) => a.Subtract(b);
         public static XYZ operator -(XYZ a) => a.Negate();
@@ -74,13 +68,10 @@ namespace Autodesk.Revit.DB
         public bool IsBound { get; protected set; } = true;
         public abstract XYZ GetEndPoint(int i);
         public XYZ EndPoint(int i) => GetEndPoint(i);
-        public XYZ get_EndPoint(int i) => GetEndPoint(i);
         public abstract double Length { get; }
-        public double ApproximateLength => Length;
         /// <summary>Point at a parameter: normalized 0..1 from end 0 to end 1, else the raw parameter (length along the curve).</summary>
         public XYZ Evaluate(double p, bool normalized) => At(normalized ? p : p / Length);
         protected abstract XYZ At(double t);
-        public double GetEndParameter(int i) => i == 0 ? 0 : Length;
         public virtual IList<XYZ> Tessellate() => Enumerable.Range(0, 17).Select(i => At(i / 16.0)).ToList();
         public virtual IntersectionResult Project(XYZ p)
         {
@@ -92,12 +83,8 @@ namespace Autodesk.Revit.DB
         }
         public double Distance(XYZ p) => Project(p).Distance;
         public abstract Curve CreateTransformed(Transform t);
-        public Curve get_Transformed(Transform t) => CreateTransformed(t);
         public Curve Clone() => CreateTransformed(Transform.Identity);
-        public void MakeBound(double a, double b) { }
-        public void MakeUnbound() { IsBound = false; }
         public Reference Reference { get; set; }
-        public Reference GetEndPointReference(int i) => Reference;
         /// <summary>Lines are intersected for real; other curves by their tessellation.</summary>
         public SetComparisonResult Intersect(Curve other) => Intersect(other, out _);
         public SetComparisonResult Intersect(Curve other, out IntersectionResultArray results)
@@ -195,9 +182,7 @@ namespace Autodesk.Revit.DB
         public Transform() { }
         public Transform(Transform t) { Origin = t.Origin; BasisX = t.BasisX; BasisY = t.BasisY; BasisZ = t.BasisZ; }
         public static Transform Identity => new Transform();
-        public bool IsIdentity => Origin.IsZeroLength() && BasisX.IsAlmostEqualTo(XYZ.BasisX) && BasisY.IsAlmostEqualTo(XYZ.BasisY) && BasisZ.IsAlmostEqualTo(XYZ.BasisZ);
         public static Transform CreateTranslation(XYZ v) => new Transform { Origin = v };
-        public static Transform get_Translation(XYZ v) => CreateTranslation(v);
         /// <summary>Rotation by angle (radians, right hand) about an axis through a point.</summary>
         public static Transform CreateRotationAtPoint(XYZ axis, double angle, XYZ origin)
         {
@@ -208,7 +193,6 @@ namespace Autodesk.Revit.DB
             return t;
         }
         public static Transform CreateRotation(XYZ axis, double angle) => CreateRotationAtPoint(axis, angle, XYZ.Zero);
-        public static Transform get_Rotation(XYZ origin, XYZ axis, double angle) => CreateRotationAtPoint(axis, angle, origin);
         public XYZ OfVector(XYZ v) => BasisX * v.X + BasisY * v.Y + BasisZ * v.Z;
         public XYZ OfPoint(XYZ p) => Origin + OfVector(p);
         public Transform Multiply(Transform r) => new Transform { Origin = OfPoint(r.Origin), BasisX = OfVector(r.BasisX), BasisY = OfVector(r.BasisY), BasisZ = OfVector(r.BasisZ) };
@@ -240,7 +224,6 @@ namespace Autodesk.Revit.DB
             return new Plane { Origin = origin, Normal = n, XVec = x, YVec = n.CrossProduct(x) };
         }
         public static Plane CreateByOriginAndBasis(XYZ origin, XYZ x, XYZ y) => new Plane { Origin = origin, XVec = x.Normalize(), YVec = y.Normalize(), Normal = x.CrossProduct(y).Normalize() };
-        public static Plane CreateByThreePoints(XYZ a, XYZ b, XYZ c) => CreateByNormalAndOrigin((b - a).CrossProduct(c - a), a);
         public static Plane Create(Frame f) => CreateByOriginAndBasis(f.Origin, f.BasisX, f.BasisY);
         public void Project(XYZ p, out UV uv, out double distance) { var v = p - Origin; uv = new UV(v.DotProduct(XVec), v.DotProduct(YVec)); distance = Math.Abs(v.DotProduct(Normal)); }
     }

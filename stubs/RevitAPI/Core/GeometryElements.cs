@@ -30,8 +30,6 @@ namespace Autodesk.Revit.DB
     {
         public Transform Transform { get; set; } = Transform.Identity;
         public GeometryElement SymbolGeometry { get; set; } = new GeometryElement();
-        public GeometryElement GetInstanceGeometry() => SymbolGeometry.GetTransformed(Transform);
-        public GeometryElement GetSymbolGeometry() => SymbolGeometry;
     }
     public partial class Solid : GeometryObject { public double Volume { get; set; } public double SurfaceArea { get; set; } public FaceArray Faces { get; } = new FaceArray(); public EdgeArray Edges { get; } = new EdgeArray(); }
     public partial class Face : GeometryObject { public double Area { get; set; } public Reference Reference { get; set; } }

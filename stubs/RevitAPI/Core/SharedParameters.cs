@@ -135,7 +135,6 @@ namespace Autodesk.Revit.DB
             }
         }
         public DefinitionBindingMapIterator ForwardIterator() => new DefinitionBindingMapIterator(Map);
-        public DefinitionBindingMapIterator ReverseIterator() => new DefinitionBindingMapIterator(Enumerable.Reverse(Map).ToList());
         public IEnumerator GetEnumerator() => Map.Select(kv => kv.Value).GetEnumerator();
     }
     public partial class DefinitionBindingMapIterator

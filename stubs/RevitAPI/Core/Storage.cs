@@ -22,9 +22,6 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public static Schema Lookup(Guid g) => All.TryGetValue(g, out var s) ? s : null;
         public static IList<Schema> ListSchemas() => All.Values.ToList();
         public Field GetField(string name) => Fields.FirstOrDefault(f => f.FieldName == name);
-        public IList<Field> ListFields() => Fields.ToList();
-        public bool ReadAccessGranted() => true;
-        public bool WriteAccessGranted() => true;
     }
     public partial class SchemaBuilder
     {
@@ -35,11 +32,9 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public SchemaBuilder SetVendorId(string v) { s.VendorId = v; return this; }
         public SchemaBuilder SetReadAccessLevel(AccessLevel a) { s.ReadAccessLevel = a; return this; }
         public SchemaBuilder SetWriteAccessLevel(AccessLevel a) { s.WriteAccessLevel = a; return this; }
-        public SchemaBuilder SetApplicationGUID(Guid g) => this;
         FieldBuilder Add(string n, Type t, ContainerType c) { var f = new Field { FieldName = n, ValueType = t, ContainerType = c, Schema = s }; s.Fields.Add(f); return new FieldBuilder(f); }
         public FieldBuilder AddSimpleField(string name, Type t) => Add(name, t, ContainerType.Simple);
         public FieldBuilder AddArrayField(string name, Type t) => Add(name, t, ContainerType.Array);
-        public FieldBuilder AddMapField(string name, Type key, Type value) => Add(name, value, ContainerType.Map);
         public Schema Finish()
         {
             if (Schema.All.ContainsKey(s.GUID)) throw new Autodesk.Revit.Exceptions.InvalidOperationException("A schema with this GUID already exists.");
@@ -97,12 +92,5 @@ namespace Autodesk.Revit.DB
             Changing(() => { if (had) Entities[g] = old; else Entities.Remove(g); });
             Entities[g] = new Entity(e);
         }
-        public bool DeleteEntity(Schema s)
-        {
-            if (!Entities.TryGetValue(s.GUID, out var old)) return false;
-            Changing(() => Entities[s.GUID] = old);
-            return Entities.Remove(s.GUID);
-        }
-        public IList<Guid> GetEntitySchemaGuids() => Entities.Keys.ToList();
     }
 }

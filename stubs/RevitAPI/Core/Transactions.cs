@@ -13,9 +13,7 @@ namespace Autodesk.Revit.DB
         internal TransactionBase(Document d, int kind, string name) { doc = d; this.kind = kind; Name = name; }
         public string Name { get; set; }
         TransactionStatus status = TransactionStatus.Uninitialized;
-        public TransactionStatus GetStatus() => status;
         public bool HasStarted() => status == TransactionStatus.Started;
-        public bool HasEnded() => status == TransactionStatus.Committed || status == TransactionStatus.RolledBack;
         public TransactionStatus Start()
         {
             if (status == TransactionStatus.Started) throw new Autodesk.Revit.Exceptions.InvalidOperationException("The transaction has already been started.");
@@ -35,14 +33,13 @@ namespace Autodesk.Revit.DB
         public TransactionStatus Commit()
         {
             CheckTop();
-            if (kind == TransactionScope.TransactionKind) { Scope.Names.Add(Name); Updaters.Run(doc, Scope); }
+            if (kind == TransactionScope.TransactionKind) Updaters.Run(doc, Scope);
             doc.Scopes.Remove(Scope);
             var parent = doc.Scopes.LastOrDefault();
             if (parent != null) Scope.MergeInto(parent);
             if (kind == TransactionScope.TransactionKind) doc.Application.RaiseChanged(doc, Scope);
             return status = TransactionStatus.Committed;
         }
-        public TransactionStatus Assimilate() => Commit();
         public TransactionStatus RollBack()
         {
             CheckTop();
@@ -56,9 +53,6 @@ namespace Autodesk.Revit.DB
     {
         public Transaction(Document d) : base(d, TransactionScope.TransactionKind, "") { }
         public Transaction(Document d, string name) : base(d, TransactionScope.TransactionKind, name) { }
-        FailureHandlingOptions options = new FailureHandlingOptions();
-        public FailureHandlingOptions GetFailureHandlingOptions() => options;
-        public void SetFailureHandlingOptions(FailureHandlingOptions o) => options = o;
     }
     public partial class SubTransaction : TransactionBase { public SubTransaction(Document d) : base(d, TransactionScope.SubKind, "") { } }
     public partial class TransactionGroup : TransactionBase
@@ -73,7 +67,6 @@ namespace Autodesk.Revit.DB
         public AddInId AddInId { get; }
         public Guid Guid { get; }
         public Guid GetGUID() => Guid;
-        public AddInId GetAddInId() => AddInId;
         public override bool Equals(object o) => o is UpdaterId u && u.Guid == Guid;
         public override int GetHashCode() => Guid.GetHashCode();
     }
@@ -82,7 +75,6 @@ namespace Autodesk.Revit.DB
         public AddInId(Guid g) { Guid = g; }
         public Guid Guid { get; }
         public Guid GetGUID() => Guid;
-        public string GetAddInName() => Guid.ToString();
     }
     public partial class ChangeType
     {
@@ -90,7 +82,6 @@ namespace Autodesk.Revit.DB
         internal readonly int Kind;
         internal ElementId ParameterId;
         internal ChangeType(int kind) { Kind = kind; }
-        public static ChangeType ConcatenateChangeTypes(ChangeType a, ChangeType b) => new ChangeType(Math.Min(a.Kind, b.Kind));
     }
     public partial class UpdaterData
     {
@@ -100,7 +91,6 @@ namespace Autodesk.Revit.DB
         public ICollection<ElementId> GetAddedElementIds() => added;
         public ICollection<ElementId> GetModifiedElementIds() => modified;
         public ICollection<ElementId> GetDeletedElementIds() => deleted;
-        public bool IsChangeTriggered(ElementId id, ChangeType t) => triggered.Any(c => c.Kind == t.Kind && c.ParameterId == t.ParameterId);
     }
 
     /// <summary>The updater registry: updaters run on Transaction.Commit with the changes that match their triggers.</summary>
@@ -126,10 +116,8 @@ namespace Autodesk.Revit.DB
         public static void AddTrigger(UpdaterId id, Document d, ElementFilter f, ChangeType c) => Get(id).Triggers.Add(new Trigger { Filter = f, Change = c, Doc = d });
         public static void AddTrigger(UpdaterId id, Document d, ICollection<ElementId> ids, ChangeType c) => Get(id).Triggers.Add(new Trigger { Ids = ids, Change = c, Doc = d });
         public static void RemoveAllTriggers(UpdaterId id) => Get(id).Triggers.Clear();
-        public static void RemoveDocumentTriggers(UpdaterId id, Document d) => Get(id).Triggers.RemoveAll(t => t.Doc == d);
         public static void EnableUpdater(UpdaterId id) => Get(id).Enabled = true;
         public static void DisableUpdater(UpdaterId id) => Get(id).Enabled = false;
-        public static bool IsUpdaterEnabled(UpdaterId id) => Get(id).Enabled;
     }
     static class Updaters
     {

@@ -12,7 +12,6 @@ namespace Autodesk.Revit.UI
     {
         public UIApplication Application { get; set; }
         public View View => Application?.ActiveUIDocument?.Document.ActiveView;
-        public IDictionary<string, string> JournalData { get; set; } = new Dictionary<string, string>();
     }
     public partial class UIApplication
     {
@@ -20,7 +19,6 @@ namespace Autodesk.Revit.UI
         public Autodesk.Revit.ApplicationServices.Application Application { get; }
         public UIDocument ActiveUIDocument { get; set; }
         public IntPtr MainWindowHandle => IntPtr.Zero;
-        public UIDocument OpenAndActivateDocument(string path) => ActiveUIDocument = new UIDocument(Application.OpenDocumentFile(path));
     }
     public partial class UIDocument
     {
@@ -28,7 +26,6 @@ namespace Autodesk.Revit.UI
         public Document Document { get; }
         public Selection.Selection Selection { get; }
         public View ActiveView { get => Document.ActiveView; set => Document.ActiveView = value; }
-        public void RefreshActiveView() { }
         public void ShowElements(ElementId id) { }
         public void ShowElements(ICollection<ElementId> ids) { }
     }
@@ -40,10 +37,6 @@ namespace Autodesk.Revit.UI
         public string Title { get; set; }
         public string MainInstruction { get; set; }
         public string MainContent { get; set; }
-        public string ExpandedContent { get; set; }
-        public string FooterText { get; set; }
-        public string VerificationText { get; set; }
-        public bool AllowCancellation { get; set; } = true;
         public bool TitleAutoPrefix { get; set; } = true;
         public TaskDialogIcon MainIcon { get; set; }
         public TaskDialogCommonButtons CommonButtons { get; set; } = TaskDialogCommonButtons.Ok;
@@ -51,7 +44,6 @@ namespace Autodesk.Revit.UI
         readonly Dictionary<TaskDialogResult, string> links = new Dictionary<TaskDialogResult, string>();
         public void AddCommandLink(TaskDialogCommandLinkId id, string text) => links[(TaskDialogResult)(int)id] = text;
         public void AddCommandLink(TaskDialogCommandLinkId id, string text, string more) => AddCommandLink(id, text);
-        public bool WasVerificationChecked() => false;
         public TaskDialogResult Show()
         {
             var text = string.Join(" | ", new[] { MainInstruction, MainContent }.Where(s => !string.IsNullOrEmpty(s)));
@@ -106,7 +98,6 @@ namespace Autodesk.Revit.UI
         public IList<RibbonItem> AddStackedItems(RibbonItemData a, RibbonItemData b, RibbonItemData c) => Stack(a, b, c);
         IList<RibbonItem> Stack(params RibbonItemData[] d) { foreach (var x in d) Check(x); var l = d.Select(x => x.Build()).ToList(); foreach (var i in l) i.Stacked = true; Items.AddRange(l); return l; }
         public void AddSeparator() => Items.Add(new RibbonItem { Name = "---", ItemText = "---" });
-        public void AddSlideOut() => Items.Add(new RibbonItem { Name = "slide-out", ItemText = "slide-out" });
     }
     public abstract partial class RibbonItemData
     {
@@ -115,7 +106,6 @@ namespace Autodesk.Revit.UI
         public string Text { get; set; }
         public string ToolTip { get; set; }
         public string LongDescription { get; set; }
-        public object ToolTipImage { get; set; }
         public ContextualHelp Help { get; internal set; }
         public void SetContextualHelp(ContextualHelp h) => Help = h;
         internal abstract RibbonItem Build();
@@ -156,7 +146,6 @@ namespace Autodesk.Revit.UI
         public bool Stacked { get; set; }
         public ContextualHelp Help { get; internal set; }
         public void SetContextualHelp(ContextualHelp h) => Help = h;
-        public ContextualHelp GetContextualHelp() => Help;
     }
     public partial class RibbonButton : RibbonItem
     {
@@ -178,15 +167,12 @@ namespace Autodesk.Revit.UI
     }
     public partial class SplitButton : PulldownButton
     {
-        public PushButton CurrentButton { get; set; }
-        public bool IsSynchronizedWithCurrentItem { get; set; } = true;
     }
     public partial class ContextualHelp
     {
         public ContextualHelp(ContextualHelpType type, string path) { HelpType = type; HelpPath = path; }
         public ContextualHelpType HelpType { get; }
         public string HelpPath { get; set; }
-        public string HelpTopicUrl { get; set; }
     }
 }
 
@@ -199,7 +185,6 @@ namespace Autodesk.Revit.UI.Selection
         internal Selection(UIDocument u) { uidoc = u; }
         Document Doc => uidoc.Document;
         readonly List<ElementId> selected = new List<ElementId>();
-        public ICollection<ElementId> GetElementIds() => selected.ToList();
         public void SetElementIds(ICollection<ElementId> ids) { selected.Clear(); selected.AddRange(ids); }
         /// <summary>2012 form: the selected elements as an ElementSet (adding to it selects).</summary>
         public SelElementSet Elements { get { var s = new SelElementSet(this); foreach (var id in selected) { var e = Doc.GetElement(id); if (e != null) s.Items.Add(e); } return s; } set { SetElementIds(value.Cast<Element>().Select(e => e.Id).ToList()); } }
@@ -233,9 +218,7 @@ namespace Autodesk.Revit.UI.Selection
         public IList<Element> PickElementsByRectangle(ISelectionFilter f = null, string prompt = "") => PickObjects(ObjectType.Element, f, prompt).Select(Doc.GetElement).ToList();
         public IList<Element> PickElementsByRectangle(string prompt) => PickElementsByRectangle(null, prompt);
         public XYZ PickPoint(string prompt = "") { RevitStub.Answers.Log("PickPoint: " + prompt); return RevitStub.Answers.NextPoint() ?? throw new Autodesk.Revit.Exceptions.OperationCanceledException(); }
-        public XYZ PickPoint(ObjectSnapTypes snap, string prompt = "") => PickPoint(prompt);
     }
-    [Flags] public enum ObjectSnapTypes { None = 0, Endpoints = 1, Midpoints = 2, Nearest = 4, WorkPlaneGrid = 8, Intersections = 16, Centers = 32, Perpendicular = 64, Tangents = 128, Quadrants = 256, Points = 512 }
     /// <summary>The 2012 selection set: changes made to it change the selection.</summary>
     public partial class SelElementSet : ElementSet
     {
@@ -262,6 +245,5 @@ namespace Autodesk.Revit.DB
         public ElementReferenceType ElementReferenceType { get; set; } = ElementReferenceType.REFERENCE_TYPE_NONE;
         public GeometryObject GeometryObject { get; set; }
         public Element Element { get; set; }
-        public string ConvertToStableRepresentation(Document d) => d.GetElement(ElementId)?.UniqueId ?? ElementId.ToString();
     }
 }

@@ -89,11 +89,6 @@ namespace Autodesk.Revit.DB
             Owner.Document.Record(Owner, () => links.Remove(l));
             links.Add(l);
         }
-        public void DisconnectFrom(Connector c)
-        {
-            var links = Net.Links;
-            foreach (var l in links.Where(x => x == (Key, c.Key) || x == (c.Key, Key)).ToList()) { Owner.Document.Record(Owner, () => links.Add(l)); links.Remove(l); }
-        }
         public override bool Equals(object o) => o is Connector c && c.Key == Key;
         public override int GetHashCode() => Key.GetHashCode();
 
@@ -121,7 +116,6 @@ namespace Autodesk.Revit.DB
                 return s;
             }
         }
-        public ConnectorSet UnusedConnectors { get { var s = new ConnectorSet(); foreach (Connector c in Connectors) if (!c.IsConnected) s.Insert(c); return s; } }
         public Connector Lookup(int index) => Connectors.FirstOrDefault(c => c.Id == index);
     }
 

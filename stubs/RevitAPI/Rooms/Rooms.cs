@@ -40,7 +40,6 @@ namespace Autodesk.Revit.DB
     public partial class BoundarySegment
     {
         public Curve Curve { get; internal set; }
-        public Curve GetCurve() => Curve;
         /// <summary>The wall the segment runs along (InvalidElementId when none).</summary>
         public ElementId ElementId { get; internal set; } = ElementId.InvalidElementId;
     }

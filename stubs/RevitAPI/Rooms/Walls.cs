@@ -122,7 +122,6 @@ namespace Autodesk.Revit.DB
         internal Reference Reference;
         public double Proximity { get; internal set; }
         public Reference GetReference() => Reference;
-        public Transform GetInstanceTransform() => Transform.Identity;
     }
     /// <summary>Casts rays against the stand-in's walls and door/window panels: every face crossed ahead of the origin.</summary>
     public partial class ReferenceIntersector
