@@ -23,7 +23,6 @@ namespace Autodesk.Revit.ApplicationServices
         public event EventHandler<DocumentSavedAsEventArgs> DocumentSavedAs;
         public event EventHandler<DocumentClosingEventArgs> DocumentClosing;
         internal void RaiseOpened(Document d) => DocumentOpened?.Invoke(this, new DocumentOpenedEventArgs(d));
-        internal void RaiseCreated(Document d) => DocumentCreated?.Invoke(this, new DocumentCreatedEventArgs(d));
         internal void RaiseChanged(Document d, TransactionScope s) => DocumentChanged?.Invoke(this, new DocumentChangedEventArgs(d, s));
         internal void RaiseSaving(Document d, bool asNew) { if (asNew) DocumentSavingAs?.Invoke(this, new DocumentSavingAsEventArgs(d)); else DocumentSaving?.Invoke(this, new DocumentSavingEventArgs(d)); }
         internal void RaiseSaved(Document d, bool asNew, string original = null) { if (asNew) DocumentSavedAs?.Invoke(this, new DocumentSavedAsEventArgs(d, original)); else DocumentSaved?.Invoke(this, new DocumentSavedEventArgs(d)); }
@@ -41,7 +40,7 @@ namespace Autodesk.Revit.ApplicationServices
 
 namespace Autodesk.Revit.DB.Events
 {
-    public partial class RevitAPIEventArgs : EventArgs { public bool Cancellable => false; }
+    public partial class RevitAPIEventArgs : EventArgs { }
     public partial class DocumentEventArgs : RevitAPIEventArgs { public DocumentEventArgs(Document d) { Document = d; } public Document Document { get; } }
     public partial class DocumentOpenedEventArgs : DocumentEventArgs { public DocumentOpenedEventArgs(Document d) : base(d) { } }
     public partial class DocumentCreatedEventArgs : DocumentEventArgs { public DocumentCreatedEventArgs(Document d) : base(d) { } }

@@ -84,5 +84,4 @@ namespace Autodesk.Revit.DB
     {
         public string Description { get; set; }
     }
-    public enum FailureSeverity { None, Warning, Error, DocumentCorruption }
 }

@@ -24,7 +24,7 @@ namespace Autodesk.Revit.DB
         public byte Red { get; set; } public byte Green { get; set; } public byte Blue { get; set; }
         public bool IsValid => true;
     }
-    public partial class LinkElementId { public LinkElementId(ElementId id) { HostElementId = id; } public ElementId HostElementId { get; } public ElementId LinkedElementId => ElementId.InvalidElementId; public ElementId LinkInstanceId => ElementId.InvalidElementId; }
+    public partial class LinkElementId { public LinkElementId(ElementId id) { HostElementId = id; } public ElementId HostElementId { get; } public ElementId LinkedElementId => ElementId.InvalidElementId; }
     public partial class FailureDefinitionId { public FailureDefinitionId(Guid g) { Guid = g; } public Guid Guid { get; } public override bool Equals(object o) => o is FailureDefinitionId f && f.Guid == Guid; public override int GetHashCode() => Guid.GetHashCode(); public static bool operator ==(FailureDefinitionId a, FailureDefinitionId b) => Equals(a, b); public static bool operator !=(FailureDefinitionId a, FailureDefinitionId b) => !Equals(a, b); }
     public static partial class BuiltInFailures
     {
@@ -89,7 +89,7 @@ namespace Autodesk.Revit.DB
     }
 
     /// <summary>2012 iteration over a collector.</summary>
-    public partial class FilteredElementIterator : RevitIterator<Element> { internal FilteredElementIterator(List<Element> l) : base(l) { } public Element GetCurrentElement() => Current; }
+    public partial class FilteredElementIterator : RevitIterator<Element> { internal FilteredElementIterator(List<Element> l) : base(l) { } }
     public partial class FilteredElementCollector { public FilteredElementIterator GetElementIterator() => new FilteredElementIterator(ToElements().ToList()); }
     public partial class ElementSetIterator : RevitIterator<Element> { internal ElementSetIterator(List<Element> l) : base(l) { } }
     public partial class ElementSet { public new ElementSetIterator ForwardIterator() => new ElementSetIterator(Items); }

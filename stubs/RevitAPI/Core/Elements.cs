@@ -59,7 +59,7 @@ namespace Autodesk.Revit.DB
         public bool FacingFlipped { get; set; }
         public XYZ FacingOrientation { get; set; } = XYZ.BasisY;
     }
-    public partial class ImportInstance : Instance { public bool IsLinked { get; set; } }
+    public partial class ImportInstance : Instance { }
     public partial class InsertableObject : ElementType { }
     public partial class FamilySymbol : InsertableObject
     {
@@ -67,7 +67,7 @@ namespace Autodesk.Revit.DB
         public bool IsActive { get; set; } = true;
         public void Activate() => IsActive = true;
     }
-    public partial class Family : Element { public IEnumerable<ElementId> GetFamilySymbolIds() => Document.AllElements.OfType<FamilySymbol>().Where(s => s.FamilyName == Name).Select(s => s.Id).ToList(); }
+    public partial class Family : Element { }
     public partial class HostObjAttributes : ElementType { }
     public partial class WallType : HostObjAttributes { public double Width { get => get_Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)?.AsDouble() ?? 0; } public WallKind Kind { get; set; } = WallKind.Basic; }
     public partial class FloorType : HostObjAttributes { }
@@ -92,13 +92,11 @@ namespace Autodesk.Revit.DB
     }
     public partial class TextNoteType : ElementType { }
     public partial class Dimension : Element { }
-    public partial class DimensionType : ElementType { }
     public partial class IndependentTag : Element { public ElementId TaggedLocalElementId { get; set; } = ElementId.InvalidElementId; }
     public partial class Material : Element { }
-    public partial class GraphicsStyle : Element { public Category GraphicsStyleCategory => Category; }
+    public partial class GraphicsStyle : Element { }
     public partial class Phase : Element { }
     public partial class ProjectInfo : Element { }
-    public partial class ParameterElement : Element { }
 
     public partial class SpatialElement : Element
     {
@@ -139,7 +137,7 @@ namespace Autodesk.Revit.DB.Plumbing
 }
 namespace Autodesk.Revit.DB
 {
-    public partial class CompoundStructure : APIObject { public IList<CompoundStructureLayer> GetLayers() => Layers; public List<CompoundStructureLayer> Layers { get; } = new List<CompoundStructureLayer>(); public int LayerCount => Layers.Count; public double GetWidth() => Layers.Sum(l => l.Width); }
+    public partial class CompoundStructure : APIObject { public IList<CompoundStructureLayer> GetLayers() => Layers; public List<CompoundStructureLayer> Layers { get; } = new List<CompoundStructureLayer>(); }
     public partial class CompoundStructureLayer : APIObject { public double Width { get; set; } public ElementId MaterialId { get; set; } = ElementId.InvalidElementId; public MaterialFunctionAssignment Function { get; set; } }
     public enum MaterialFunctionAssignment { None, Structure, Substrate, Insulation, Finish1, Finish2, Membrane, StructuralDeck }
     public partial class ScheduleDefinition : APIObject { }

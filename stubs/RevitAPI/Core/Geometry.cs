@@ -51,7 +51,7 @@ namespace Autodesk.Revit.DB
     }
 
     public abstract partial class APIObject : IDisposable { public void Dispose() { } public bool IsReadOnly => false; }
-    public abstract partial class GeometryObject : APIObject { public ElementId GraphicsStyleId { get; set; } = ElementId.InvalidElementId; public bool Visibility => true; }
+    public abstract partial class GeometryObject : APIObject { public bool Visibility => true; }
 
     public enum SetComparisonResult { Disjoint = 2, Overlap = 4, Subset = 8, Superset = 16, Equal = 64, BothEmpty = 1, LeftEmpty = 32, RightEmpty = 128 }
     public partial class IntersectionResult
@@ -113,7 +113,6 @@ namespace Autodesk.Revit.DB
             if (a.IsAlmostEqualTo(b, 1e-6)) throw new Autodesk.Revit.Exceptions.ArgumentsInconsistentException("Curve length is too small for Revit's tolerance.");
             return new Line { p0 = a, p1 = b };
         }
-        public static Line CreateUnbound(XYZ origin, XYZ dir) => new Line { p0 = origin, p1 = origin + dir.Normalize(), IsBound = false };
         public override XYZ GetEndPoint(int i) => i == 0 ? p0 : p1;
         public override double Length => p0.DistanceTo(p1);
         public XYZ Direction => (p1 - p0).Normalize();
@@ -192,7 +191,6 @@ namespace Autodesk.Revit.DB
             t.Origin = origin - t.OfVector(origin);
             return t;
         }
-        public static Transform CreateRotation(XYZ axis, double angle) => CreateRotationAtPoint(axis, angle, XYZ.Zero);
         public XYZ OfVector(XYZ v) => BasisX * v.X + BasisY * v.Y + BasisZ * v.Z;
         public XYZ OfPoint(XYZ p) => Origin + OfVector(p);
         public Transform Multiply(Transform r) => new Transform { Origin = OfPoint(r.Origin), BasisX = OfVector(r.BasisX), BasisY = OfVector(r.BasisY), BasisZ = OfVector(r.BasisZ) };

@@ -23,7 +23,6 @@ namespace Autodesk.Revit.DB
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
         /// <summary>2012 form: For Each o In geomElem.Objects.</summary>
         public GeometryObjectArray Objects { get { var a = new GeometryObjectArray(); foreach (var o in Items) a.Append(o); return a; } }
-        public GeometryElement GetTransformed(Transform t) => new GeometryElement(Items.Select(o => o is Curve c ? c.CreateTransformed(t) : o));
     }
     public partial class GeometryObjectArray : RevitArray<GeometryObject> { }
     public partial class GeometryInstance : GeometryObject
@@ -31,10 +30,10 @@ namespace Autodesk.Revit.DB
         public Transform Transform { get; set; } = Transform.Identity;
         public GeometryElement SymbolGeometry { get; set; } = new GeometryElement();
     }
-    public partial class Solid : GeometryObject { public double Volume { get; set; } public double SurfaceArea { get; set; } public FaceArray Faces { get; } = new FaceArray(); public EdgeArray Edges { get; } = new EdgeArray(); }
+    public partial class Solid : GeometryObject { public double Volume { get; set; } public FaceArray Faces { get; } = new FaceArray(); public EdgeArray Edges { get; } = new EdgeArray(); }
     public partial class Face : GeometryObject { public double Area { get; set; } public Reference Reference { get; set; } }
     public partial class PlanarFace : Face { public XYZ FaceNormal { get; set; } = XYZ.BasisZ; public XYZ Origin { get; set; } = XYZ.Zero; }
-    public partial class Edge : GeometryObject { public Curve AsCurve() => Curve; public Curve Curve { get; set; } public Reference Reference { get; set; } }
+    public partial class Edge : GeometryObject { public Curve Curve { get; set; } public Reference Reference { get; set; } }
     public partial class Mesh : GeometryObject { }
     public partial class Point : GeometryObject { public XYZ Coord { get; set; } }
     public partial class FaceArray : RevitArray<Face> { }
