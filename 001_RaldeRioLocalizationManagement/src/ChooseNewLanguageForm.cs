@@ -10,8 +10,6 @@ namespace RaldeRio.LocalizationManagement
     /// </summary>
     public partial class ChooseNewLanguageForm : Form
     {
-        public Dictionary<string, LocalizationManager> DefinedLanguages { get; private set; }
-
         /// <summary>
         /// Culture names (CultureInfo.Name) of the chosen cultures.
         /// </summary>
@@ -24,7 +22,6 @@ namespace RaldeRio.LocalizationManagement
         {
             InitializeComponent();
 
-            DefinedLanguages = definedLanguages;
             foreach (CultureInfo culture in CultureInfo.GetCultures(CultureTypes.AllCultures).OrderBy(p => p.DisplayName))
             {
                 if ((culture.Name != "") && (!definedLanguages.ContainsKey(culture.Name)))

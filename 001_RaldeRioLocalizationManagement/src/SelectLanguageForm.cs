@@ -8,8 +8,6 @@ namespace RaldeRio.LocalizationManagement
     /// </summary>
     public partial class SelectLanguageForm : Form
     {
-        public LocalizationManager Manager { get; private set; }
-
         /// <summary>
         /// Culture name of the chosen language, or null when none is chosen.
         /// </summary>
@@ -26,7 +24,6 @@ namespace RaldeRio.LocalizationManagement
         {
             InitializeComponent();
 
-            Manager = manager;
             foreach (KeyValuePair<string, LocalizationManager> item in manager.GetDefinedLanguages())
             {
                 cb_Languages.Items.Add(item.Value);

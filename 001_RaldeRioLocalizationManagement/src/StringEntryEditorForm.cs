@@ -8,8 +8,6 @@ namespace RaldeRio.LocalizationManagement
     /// </summary>
     public partial class StringEntryEditorForm : Form
     {
-        public LocalizationManager Manager { get; private set; }
-
         public string ResourceValue
         {
             get { return txt_Value.Text; }
@@ -27,7 +25,6 @@ namespace RaldeRio.LocalizationManagement
         {
             InitializeComponent();
 
-            Manager = manager;
             txt_CultureCode.Text = cultureCode;
             txt_Key.Text = key;
             txt_Value.Text = value;
