@@ -14,7 +14,7 @@ namespace Autodesk.Revit.DB
     /// <summary>Stand-in: the document's connectors beyond the ends of ducts and pipes, their directions and the links.</summary>
     internal class MepNet
     {
-        internal class Data { public XYZ Origin; public ConnectorType Type = ConnectorType.End; public FlowDirectionType? Dir; }
+        internal class Data { public XYZ Origin; public ConnectorType Type = ConnectorType.End; }
         static readonly ConditionalWeakTable<Document, MepNet> nets = new ConditionalWeakTable<Document, MepNet>();
         internal static MepNet Of(Document d) => nets.GetValue(d, _ => new MepNet());
         internal readonly Dictionary<int, List<Data>> Extra = new Dictionary<int, List<Data>>();
