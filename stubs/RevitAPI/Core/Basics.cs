@@ -29,21 +29,21 @@ namespace Autodesk.Revit.DB
 {
     public enum StorageType { None, Integer, Double, String, ElementId }
     public enum ParameterType { Invalid, Text, Integer, Number, Length, Area, Volume, Angle, URL, Material, YesNo }
-    public enum BuiltInParameterGroup { INVALID = -1, PG_GEOMETRY = -5000000, PG_IDENTITY_DATA, PG_PLUMBING, PG_DATA, PG_TEXT, PG_CONSTRAINTS }
-    public enum ViewType { Undefined, FloorPlan, CeilingPlan, Elevation, ThreeD, Schedule, DrawingSheet, ProjectBrowser, Report, DraftingView, Legend, EngineeringPlan, AreaPlan, Section, Detail, CostReport, LoadsReport, PresureLossReport, ColumnSchedule, PanelSchedule, Walkthrough, Rendering, SystemBrowser, Internal }
-    public enum ViewFamily { Invalid, ThreeDimensional, Walkthrough, ImageView, Schedule, CostReport, LoadsReport, PressureLossReport, PanelSchedule, GraphicalColumnSchedule, StructuralPlanAreas, FloorPlan, CeilingPlan, AreaPlan, StructuralPlan, Section, Detail, Elevation, Drafting, Sheet, Legend }
-    public enum UnitType { UT_Undefined = -2, UT_Custom = -1, UT_Length = 0, UT_Area, UT_Volume, UT_Angle }
-    public enum DisplayUnitType { DUT_UNDEFINED = -2, DUT_CUSTOM = -1, DUT_METERS = 0, DUT_CENTIMETERS, DUT_MILLIMETERS, DUT_DECIMAL_FEET, DUT_FEET_FRACTIONAL_INCHES, DUT_FRACTIONAL_INCHES, DUT_DECIMAL_INCHES, DUT_SQUARE_METERS, DUT_SQUARE_FEET, DUT_SQUARE_CENTIMETERS, DUT_SQUARE_MILLIMETERS, DUT_METERS_CENTIMETERS, DUT_DECIMETERS }
-    public enum ChangePriority { Annotations, DoorsOpeningsWindows, FloorsRoofsStructuralWalls, FreeStanding, GridsLevelsReferencePlanes, MEPAccessoriesFittingsSegmentsWires, MEPFixtures, MEPSystems, Rooms, RoofsCeilings, Structure, Views }
-    public enum FailureProcessingResult { Continue, ProceedWithCommit, ProceedWithRollBack, WaitForUserInput }
-    public enum ConnectorType { Invalid = 0, End = 1, Curve = 2, Physical = 19, Logical = 128, Reference = 252, AnyEnd = 129, NodeReference = 4, MasterSurface = 8, BlankEnd = 16, AllModes = 16777215 }
+    public enum BuiltInParameterGroup { INVALID = -1, PG_GEOMETRY = -5000000, PG_IDENTITY_DATA, PG_PLUMBING, PG_DATA }
+    public enum ViewType { Undefined, FloorPlan, CeilingPlan, Elevation, ThreeD, Schedule, DrawingSheet, Report, Legend, AreaPlan, Section, Detail, CostReport, LoadsReport, PanelSchedule, Walkthrough, Internal }
+    public enum ViewFamily { Invalid, ThreeDimensional, Walkthrough, Schedule, CostReport, LoadsReport, PanelSchedule, FloorPlan, CeilingPlan, AreaPlan, Section, Detail, Elevation, Sheet, Legend }
+    public enum UnitType { UT_Undefined = -2, UT_Custom = -1, UT_Length = 0, UT_Area }
+    public enum DisplayUnitType { DUT_UNDEFINED = -2, DUT_CUSTOM = -1, DUT_METERS = 0, DUT_CENTIMETERS, DUT_MILLIMETERS, DUT_FRACTIONAL_INCHES, DUT_DECIMAL_INCHES, DUT_SQUARE_METERS, DUT_SQUARE_CENTIMETERS, DUT_SQUARE_MILLIMETERS, DUT_METERS_CENTIMETERS, DUT_DECIMETERS }
+    public enum ChangePriority { Annotations, DoorsOpeningsWindows, FloorsRoofsStructuralWalls, FreeStanding, Rooms, Structure, Views }
+    public enum FailureProcessingResult { Continue, ProceedWithRollBack }
+    public enum ConnectorType { Invalid = 0, End = 1, Curve = 2, Physical = 19, Reference = 252, AllModes = 16777215 }
     public enum FlowDirectionType { Bidirectional, In, Out }
     public enum ExportUnit { Default, Inch, Foot, Millimeter, Centimeter, Meter }
-    public enum ACADVersion { Default, R2000, R2004, R2007, R2010, R2013 }
+    public enum ACADVersion { Default, R2000, R2004, R2007 }
     public enum WallKind { Unknown = -1, Basic, Curtain, Stacked }
-    public enum TextAlignFlags { TEF_ALIGN_TOP = 0, TEF_ALIGN_LEFT = 0x40, TEF_ALIGN_RIGHT = 0x80, TEF_ALIGN_CENTER = 0x100, TEF_ALIGN_MIDDLE = 0x200, TEF_ALIGN_BOTTOM = 0x400 }
-    public enum TransactionStatus { Uninitialized, Started, RolledBack, Committed, Pending, Error, Proceed }
-    public enum SectionType { Header, Body, Summary, Footer }
+    public enum TextAlignFlags { TEF_ALIGN_LEFT = 0x40, TEF_ALIGN_RIGHT = 0x80, TEF_ALIGN_CENTER = 0x100 }
+    public enum TransactionStatus { Uninitialized, Started, RolledBack, Committed, Pending, Error }
+    public enum SectionType { Header, Body, Summary }
 }
 
 namespace Autodesk.Revit.UI
@@ -51,15 +51,15 @@ namespace Autodesk.Revit.UI
     public enum Result { Failed = -1, Succeeded = 0, Cancelled = 1 }
     public enum TaskDialogResult { None = 0, Ok = 1, Cancel = 2, Retry = 4, Yes = 6, No = 7, Close = 8, CommandLink1 = 1001, CommandLink2, CommandLink3, CommandLink4 }
     [Flags] public enum TaskDialogCommonButtons { None = 0, Ok = 1, Yes = 2, No = 4, Cancel = 8, Retry = 16, Close = 32 }
-    public enum TaskDialogIcon { TaskDialogIconNone, TaskDialogIconWarning, TaskDialogIconError, TaskDialogIconInformation, TaskDialogIconShield }
-    public enum ContextualHelpType { None, Url, ContextId, ChmFile }
+    public enum TaskDialogIcon { TaskDialogIconNone, TaskDialogIconWarning }
+    public enum ContextualHelpType { None, Url, ChmFile }
     public interface IExternalCommand { Result Execute(ExternalCommandData commandData, ref string message, Autodesk.Revit.DB.ElementSet elements); }
     public interface IExternalApplication { Result OnStartup(UIControlledApplication application); Result OnShutdown(UIControlledApplication application); }
 }
 
 namespace Autodesk.Revit.UI.Selection
 {
-    public enum ObjectType { Nothing, Element, PointOnElement, Edge, Face, LinkedElement, Subelement }
+    public enum ObjectType { Nothing, Element, Edge, Face }
     public interface ISelectionFilter { bool AllowElement(Autodesk.Revit.DB.Element elem); bool AllowReference(Autodesk.Revit.DB.Reference reference, Autodesk.Revit.DB.XYZ position); }
 }
 

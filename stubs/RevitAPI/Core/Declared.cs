@@ -8,10 +8,10 @@ using System.Linq;
 namespace Autodesk.Revit.DB
 {
     public enum ExportColumnHeaders { None, OneRow, MultipleRows }
-    public enum ExportTextQualifier { None, Quote, DoubleQuote }
-    public enum TagMode { TM_ADDBY_CATEGORY, TM_ADDBY_MULTICATEGORY, TM_ADDBY_MATERIAL }
+    public enum ExportTextQualifier { None, DoubleQuote }
+    public enum TagMode { TM_ADDBY_CATEGORY }
     public enum TagOrientation { Horizontal, Vertical }
-    public enum ViewDuplicateOption { Duplicate, AsDependent, WithDetailing }
+    public enum ViewDuplicateOption { Duplicate, WithDetailing }
     public enum PropOverrideMode { ByEntity, ByLayer, NewLayer }
     public enum LineScaling { ModelSpace, PaperSpace, ViewScale }
     public enum SolidGeometry { Polymesh, ACIS }
@@ -121,7 +121,7 @@ namespace Autodesk.Revit.DB
 }
 namespace Autodesk.Revit.DB.Structure
 {
-    public enum AnalyticalCurveType { RawCurves, ActiveCurves, ApproximatedCurves, BaseCurve, RigidLinkHead, RigidLinkTail }
+    public enum AnalyticalCurveType { RawCurves }
     public partial class AnalyticalModel : Element { }
 }
 namespace Autodesk.Revit.DB.Plumbing { public partial class FlexPipe : MEPCurve { } }

@@ -138,8 +138,7 @@ namespace Autodesk.Revit.DB.Plumbing
 namespace Autodesk.Revit.DB
 {
     public partial class CompoundStructure : APIObject { public IList<CompoundStructureLayer> GetLayers() => Layers; public List<CompoundStructureLayer> Layers { get; } = new List<CompoundStructureLayer>(); }
-    public partial class CompoundStructureLayer : APIObject { public double Width { get; set; } public ElementId MaterialId { get; set; } = ElementId.InvalidElementId; public MaterialFunctionAssignment Function { get; set; } }
-    public enum MaterialFunctionAssignment { None, Structure, Substrate, Insulation, Finish1, Finish2, Membrane, StructuralDeck }
+    public partial class CompoundStructureLayer : APIObject { public double Width { get; set; } public ElementId MaterialId { get; set; } = ElementId.InvalidElementId; }
     public partial class ScheduleDefinition : APIObject { }
     public partial class ScheduleField : APIObject { }
     public partial class TableData : APIObject { }

@@ -53,7 +53,7 @@ namespace Autodesk.Revit.DB
     public abstract partial class APIObject : IDisposable { public void Dispose() { } public bool IsReadOnly => false; }
     public abstract partial class GeometryObject : APIObject { public bool Visibility => true; }
 
-    public enum SetComparisonResult { Disjoint = 2, Overlap = 4, Subset = 8, Superset = 16, Equal = 64, BothEmpty = 1, LeftEmpty = 32, RightEmpty = 128 }
+    public enum SetComparisonResult { Disjoint = 2, Overlap = 4, Equal = 64 }
     public partial class IntersectionResult
     {
         public XYZ XYZPoint { get; set; }
