@@ -9,7 +9,6 @@ namespace Autodesk.Revit.ApplicationServices
 {
     public partial class ControlledApplication
     {
-        public string Language => "English_USA";
         public string SharedParametersFilename { get; set; } = "";
         public DocumentSet Documents { get; } = new DocumentSet();
         public AddInId ActiveAddInId { get; set; } = new AddInId(new Guid("00000000-0000-0000-0000-0000000000a1"));

@@ -38,7 +38,6 @@ namespace Autodesk.Revit.DB
         ElementId typeId = ElementId.InvalidElementId, levelId = ElementId.InvalidElementId;
         public ElementId GetTypeId() => typeId;
         public void ChangeTypeId(ElementId id) { var o = typeId; Changing(() => typeId = o); typeId = id; }
-        public ElementId TypeId { get => typeId; set => ChangeTypeId(value); }
         public ElementId LevelId { get => levelId; set { var o = levelId; Changing(() => levelId = o); levelId = value; } }
         public Level Level => Document?.GetElement(levelId) as Level;
         /// <summary>Stand-in: the host element (door in wall), the owner view (annotations), the group.</summary>

@@ -31,7 +31,7 @@ namespace Autodesk.Revit.DB
     }
     public partial class TableView : View { }
     public partial class ViewSchedule : TableView { }
-    public partial class Viewport : Element { public ElementId ViewId { get; set; } = ElementId.InvalidElementId; public ElementId SheetId => OwnerViewId; }
+    public partial class Viewport : Element { public ElementId ViewId { get; set; } = ElementId.InvalidElementId; }
     public partial class SketchPlane : Element { public Plane Plane { get; set; } = new Plane(); public Plane GetPlane() => Plane; }
 
     public partial class HostObject : Element { }
@@ -39,8 +39,6 @@ namespace Autodesk.Revit.DB
     {
         public WallType WallType { get => Document?.GetElement(GetTypeId()) as WallType; set => ChangeTypeId(value.Id); }
         public double Width { get => get_Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)?.AsDouble() ?? WallType?.Width ?? 0; }
-        public bool Flipped { get; set; }
-        public XYZ Orientation { get { var c = (Location as LocationCurve)?.Curve as Line; var d = c?.Direction ?? XYZ.BasisX; var o = new XYZ(d.Y, -d.X, 0); return Flipped ? o.Negate() : o; } }
     }
     public partial class CeilingAndFloor : HostObject { }
     public partial class Floor : CeilingAndFloor { public FloorType FloorType => Document?.GetElement(GetTypeId()) as FloorType; }
@@ -64,8 +62,6 @@ namespace Autodesk.Revit.DB
     public partial class FamilySymbol : InsertableObject
     {
         public Family Family => Document?.AllElements.OfType<Family>().FirstOrDefault(f => f.Name == FamilyName);
-        public bool IsActive { get; set; } = true;
-        public void Activate() => IsActive = true;
     }
     public partial class Family : Element { }
     public partial class HostObjAttributes : ElementType { }

@@ -51,7 +51,7 @@ namespace Autodesk.Revit.DB
     }
 
     public abstract partial class APIObject : IDisposable { public void Dispose() { } public bool IsReadOnly => false; }
-    public abstract partial class GeometryObject : APIObject { public bool Visibility => true; }
+    public abstract partial class GeometryObject : APIObject { }
 
     public enum SetComparisonResult { Disjoint = 2, Overlap = 4, Equal = 64 }
     public partial class IntersectionResult
@@ -83,7 +83,6 @@ namespace Autodesk.Revit.DB
         }
         public double Distance(XYZ p) => Project(p).Distance;
         public abstract Curve CreateTransformed(Transform t);
-        public Curve Clone() => CreateTransformed(Transform.Identity);
         public Reference Reference { get; set; }
         /// <summary>Lines are intersected for real; other curves by their tessellation.</summary>
         public SetComparisonResult Intersect(Curve other) => Intersect(other, out _);

@@ -40,10 +40,8 @@ namespace Autodesk.Revit.DB
     public partial class EdgeArray : RevitArray<Edge> { }
     public partial class Element
     {
-        /// <summary>The element's geometry: a set geometry (see SetGeometry) or its location curve.</summary>
-        public virtual GeometryElement get_Geometry(Options o) => geometry ?? new GeometryElement((Location as LocationCurve)?.Curve is Curve c ? new GeometryObject[] { c } : new GeometryObject[0]);
+        /// <summary>The element's geometry: its location curve.</summary>
+        public virtual GeometryElement get_Geometry(Options o) => new GeometryElement((Location as LocationCurve)?.Curve is Curve c ? new GeometryObject[] { c } : new GeometryObject[0]);
         public GeometryElement Geometry(Options o) => get_Geometry(o);
-        GeometryElement geometry;
-        public void SetGeometry(GeometryElement g) => geometry = g;
     }
 }
