@@ -97,10 +97,10 @@ namespace Autodesk.Revit.DB
         public Categories Categories => new Categories(doc);
     }
 
-    /// <summary>One open Transaction / SubTransaction / TransactionGroup: its undo actions and what it changed.</summary>
+    /// <summary>One open Transaction / TransactionGroup: its undo actions and what it changed.</summary>
     public class TransactionScope
     {
-        public const int TransactionKind = 0, SubKind = 1, GroupKind = 2;
+        public const int TransactionKind = 0, GroupKind = 2;
         internal int Kind;
         internal string Name;
         internal List<Action> Undo = new List<Action>();

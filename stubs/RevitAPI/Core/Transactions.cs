@@ -19,7 +19,6 @@ namespace Autodesk.Revit.DB
             if (status == TransactionStatus.Started) throw new Autodesk.Revit.Exceptions.InvalidOperationException("The transaction has already been started.");
             if (kind == TransactionScope.TransactionKind && doc.Scopes.Any(s => s.Kind != TransactionScope.GroupKind))
                 throw new Autodesk.Revit.Exceptions.InvalidOperationException("Starting a new transaction is not permitted. It could be because another transaction already started and has not been completed yet.");
-            if (kind == TransactionScope.SubKind && !doc.IsModifiable) throw new Autodesk.Revit.Exceptions.InvalidOperationException("A sub-transaction can only be active inside an open transaction.");
             Scope = new TransactionScope { Kind = kind, Name = Name };
             doc.Scopes.Add(Scope);
             return status = TransactionStatus.Started;
@@ -54,7 +53,6 @@ namespace Autodesk.Revit.DB
         public Transaction(Document d) : base(d, TransactionScope.TransactionKind, "") { }
         public Transaction(Document d, string name) : base(d, TransactionScope.TransactionKind, name) { }
     }
-    public partial class SubTransaction : TransactionBase { public SubTransaction(Document d) : base(d, TransactionScope.SubKind, "") { } }
     public partial class TransactionGroup : TransactionBase
     {
         public TransactionGroup(Document d) : base(d, TransactionScope.GroupKind, "") { }
