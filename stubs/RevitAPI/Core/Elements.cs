@@ -140,6 +140,5 @@ namespace Autodesk.Revit.DB
     public partial class TableData : APIObject { }
     public partial class TableSectionData : APIObject { }
 }
-namespace Autodesk.Revit.DB.Structure { public enum StructuralType { NonStructural, Beam, Brace, Column, Footing, UnknownFraming } }
 namespace Autodesk.Revit.DB.IFC { public partial class ExporterIFC { } }
 namespace Autodesk.Revit.UI.Events { public partial class DialogBoxShowingEventArgs : Autodesk.Revit.DB.Events.RevitAPIEventArgs { } }
