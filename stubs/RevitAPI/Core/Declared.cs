@@ -8,10 +8,10 @@ using System.Linq;
 namespace Autodesk.Revit.DB
 {
     public enum ExportColumnHeaders { None, OneRow, MultipleRows }
-    public enum ExportTextQualifier { None, Quote, DoubleQuote }
-    public enum TagMode { TM_ADDBY_CATEGORY, TM_ADDBY_MULTICATEGORY, TM_ADDBY_MATERIAL }
+    public enum ExportTextQualifier { None, DoubleQuote }
+    public enum TagMode { TM_ADDBY_CATEGORY }
     public enum TagOrientation { Horizontal, Vertical }
-    public enum ViewDuplicateOption { Duplicate, AsDependent, WithDetailing }
+    public enum ViewDuplicateOption { Duplicate, WithDetailing }
     public enum PropOverrideMode { ByEntity, ByLayer, NewLayer }
     public enum LineScaling { ModelSpace, PaperSpace, ViewScale }
     public enum SolidGeometry { Polymesh, ACIS }
@@ -24,7 +24,7 @@ namespace Autodesk.Revit.DB
         public byte Red { get; set; } public byte Green { get; set; } public byte Blue { get; set; }
         public bool IsValid => true;
     }
-    public partial class LinkElementId { public LinkElementId(ElementId id) { HostElementId = id; } public ElementId HostElementId { get; } public ElementId LinkedElementId => ElementId.InvalidElementId; public ElementId LinkInstanceId => ElementId.InvalidElementId; }
+    public partial class LinkElementId { public LinkElementId(ElementId id) { HostElementId = id; } public ElementId HostElementId { get; } public ElementId LinkedElementId => ElementId.InvalidElementId; }
     public partial class FailureDefinitionId { public FailureDefinitionId(Guid g) { Guid = g; } public Guid Guid { get; } public override bool Equals(object o) => o is FailureDefinitionId f && f.Guid == Guid; public override int GetHashCode() => Guid.GetHashCode(); public static bool operator ==(FailureDefinitionId a, FailureDefinitionId b) => Equals(a, b); public static bool operator !=(FailureDefinitionId a, FailureDefinitionId b) => !Equals(a, b); }
     public static partial class BuiltInFailures
     {
@@ -89,7 +89,7 @@ namespace Autodesk.Revit.DB
     }
 
     /// <summary>2012 iteration over a collector.</summary>
-    public partial class FilteredElementIterator : RevitIterator<Element> { internal FilteredElementIterator(List<Element> l) : base(l) { } public Element GetCurrentElement() => Current; }
+    public partial class FilteredElementIterator : RevitIterator<Element> { internal FilteredElementIterator(List<Element> l) : base(l) { } }
     public partial class FilteredElementCollector { public FilteredElementIterator GetElementIterator() => new FilteredElementIterator(ToElements().ToList()); }
     public partial class ElementSetIterator : RevitIterator<Element> { internal ElementSetIterator(List<Element> l) : base(l) { } }
     public partial class ElementSet { public new ElementSetIterator ForwardIterator() => new ElementSetIterator(Items); }
@@ -115,14 +115,13 @@ namespace Autodesk.Revit.DB
     public abstract partial class DefinitionBindingMap { }
     public partial class Transform
     {
-        public XYZ get_Basis(int i) => i == 0 ? BasisX : i == 1 ? BasisY : BasisZ;
         public void set_Basis(int i, XYZ v) { if (i == 0) BasisX = v; else if (i == 1) BasisY = v; else BasisZ = v; }
     }
     public partial class Document { public PhaseArray Phases { get { var a = new PhaseArray(); foreach (var p in AllElements.OfType<Phase>()) a.Append(p); return a; } } }
 }
 namespace Autodesk.Revit.DB.Structure
 {
-    public enum AnalyticalCurveType { RawCurves, ActiveCurves, ApproximatedCurves, BaseCurve, RigidLinkHead, RigidLinkTail }
+    public enum AnalyticalCurveType { RawCurves }
     public partial class AnalyticalModel : Element { }
 }
 namespace Autodesk.Revit.DB.Plumbing { public partial class FlexPipe : MEPCurve { } }

@@ -14,7 +14,7 @@ namespace Autodesk.Revit.DB
     /// <summary>Stand-in: the document's connectors beyond the ends of ducts and pipes, their directions and the links.</summary>
     internal class MepNet
     {
-        internal class Data { public XYZ Origin; public ConnectorType Type = ConnectorType.End; public FlowDirectionType? Dir; }
+        internal class Data { public XYZ Origin; public ConnectorType Type = ConnectorType.End; }
         static readonly ConditionalWeakTable<Document, MepNet> nets = new ConditionalWeakTable<Document, MepNet>();
         internal static MepNet Of(Document d) => nets.GetValue(d, _ => new MepNet());
         internal readonly Dictionary<int, List<Data>> Extra = new Dictionary<int, List<Data>>();
@@ -89,11 +89,6 @@ namespace Autodesk.Revit.DB
             Owner.Document.Record(Owner, () => links.Remove(l));
             links.Add(l);
         }
-        public void DisconnectFrom(Connector c)
-        {
-            var links = Net.Links;
-            foreach (var l in links.Where(x => x == (Key, c.Key) || x == (c.Key, Key)).ToList()) { Owner.Document.Record(Owner, () => links.Add(l)); links.Remove(l); }
-        }
         public override bool Equals(object o) => o is Connector c && c.Key == Key;
         public override int GetHashCode() => Key.GetHashCode();
 
@@ -121,7 +116,6 @@ namespace Autodesk.Revit.DB
                 return s;
             }
         }
-        public ConnectorSet UnusedConnectors { get { var s = new ConnectorSet(); foreach (Connector c in Connectors) if (!c.IsConnected) s.Insert(c); return s; } }
         public Connector Lookup(int index) => Connectors.FirstOrDefault(c => c.Id == index);
     }
 
