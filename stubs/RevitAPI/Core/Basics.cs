@@ -30,7 +30,7 @@ namespace Autodesk.Revit.DB
     public enum StorageType { None, Integer, Double, String, ElementId }
     public enum ParameterType { Invalid, Text, Integer, Number, Length, Area, Volume, Angle, URL, Material, YesNo }
     public enum BuiltInParameterGroup { INVALID = -1, PG_GEOMETRY = -5000000, PG_IDENTITY_DATA, PG_PLUMBING, PG_DATA }
-    public enum ViewType { Undefined, FloorPlan, CeilingPlan, Elevation, ThreeD, Schedule, DrawingSheet, Report, Legend, AreaPlan, Section, Detail, CostReport, LoadsReport, PanelSchedule, Walkthrough, Internal }
+    public enum ViewType { Undefined, FloorPlan, CeilingPlan, Elevation, ThreeD, Schedule, DrawingSheet, Report, Legend, DraftingView, AreaPlan, Section, Detail, CostReport, LoadsReport, PanelSchedule, Walkthrough, Internal }
     public enum ViewFamily { Invalid, ThreeDimensional, Walkthrough, Schedule, CostReport, LoadsReport, PanelSchedule, FloorPlan, CeilingPlan, AreaPlan, Section, Detail, Elevation, Sheet, Legend }
     public enum UnitType { UT_Undefined = -2, UT_Custom = -1, UT_Length = 0, UT_Area }
     public enum DisplayUnitType { DUT_UNDEFINED = -2, DUT_CUSTOM = -1, DUT_METERS = 0, DUT_CENTIMETERS, DUT_MILLIMETERS, DUT_FRACTIONAL_INCHES, DUT_DECIMAL_INCHES, DUT_SQUARE_METERS, DUT_SQUARE_CENTIMETERS, DUT_SQUARE_MILLIMETERS, DUT_METERS_CENTIMETERS, DUT_DECIMETERS }

@@ -88,8 +88,10 @@ namespace Autodesk.Revit.DB
         protected internal virtual void ReadXml(XElement x) { }
         protected internal virtual void WriteXml(XElement x) { }
 
-        // geometry: the stand-in answers from the element's location
-        public virtual BoundingBoxXYZ get_BoundingBox(View view) => Location?.Box();
+        // geometry: the stand-in answers from the element's location and bounding box
+        BoundingBoxXYZ box;
+        public virtual BoundingBoxXYZ get_BoundingBox(View view) => box ?? Location?.Box();
+        public void SetBoundingBox(BoundingBoxXYZ b) => box = b;
 
         public static ChangeType GetChangeTypeAny() => new ChangeType(ChangeType.Any);
         public static ChangeType GetChangeTypeElementAddition() => new ChangeType(ChangeType.Addition);
