@@ -7,7 +7,6 @@ using System;
 using System.IO;
 using System.Reflection;
 using Autodesk.Revit.UI;
-using Microsoft.Win32;
 using RevitStub;
 
 static class Program
@@ -16,7 +15,7 @@ static class Program
     static int Main(string[] args)
     {
         if (args.Length < 2) { Console.WriteLine("RevitHost <add-in dll> <class> [model file] [answers file]"); return 2; }
-        WindowsSettings();
+        Host.WindowsSettings();
         // loaded from its own folder, so the files shipped beside the DLL (settings, icons) are found
         var asm = Assembly.LoadFrom(Path.GetFullPath(args[0]));
         var type = asm.GetType(args[1], true);
@@ -47,12 +46,5 @@ static class Program
         else { Console.WriteLine(args[1] + " is neither an IExternalCommand nor an IExternalApplication"); rc = 2; }
         Environment.Exit(rc);
         return rc;
-    }
-
-    /// <summary>What Windows gives every user and the add-ins read: a keyboard layout in HKCU\Keyboard Layout\Preload.</summary>
-    static void WindowsSettings()
-    {
-        using (var k = Registry.CurrentUser.CreateSubKey(@"Keyboard Layout\Preload"))
-            if (k.GetValueNames().Length == 0) k.SetValue("1", "00000409");
     }
 }

@@ -14,6 +14,9 @@ namespace LocalizationManagement.Tests
     /// </summary>
     public abstract class FolderTest : IDisposable
     {
+        /// <summary>What Windows gives every user: a Desktop folder (Mono's file dialog reopens the folder it last showed).</summary>
+        static FolderTest() => Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify));
+
         protected readonly string Folder = Path.Combine(Path.GetTempPath(), "lmtest-" + Guid.NewGuid().ToString("N"));
 
         protected string FileOf(string name, string culture) => Path.Combine(Folder, "Localizations", name + "." + culture + ".elf");

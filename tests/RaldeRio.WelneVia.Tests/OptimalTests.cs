@@ -26,8 +26,7 @@ namespace RaldeRio.WelneVia.Tests
 
         internal static Document Model(string elements)
         {
-            // what Windows gives every user; lengths typed in mm
-            using (var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"Keyboard Layout\Preload")) if (k.GetValueNames().Length == 0) k.SetValue("1", "00000409");
+            // lengths typed in mm
             new global::WelneVia.Application().GetSettings();
             global::WelneVia.Application.Unit = "mm";
             Answers.Reset();

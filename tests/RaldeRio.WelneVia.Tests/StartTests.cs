@@ -1,13 +1,16 @@
 using System;
 using Microsoft.Win32;
+using RevitStub;
 using Xunit;
 using Application = WelneVia.Application;
 
 namespace RaldeRio.WelneVia.Tests
 {
-    /// <summary>WelneVia.Application keeps its settings and time log in statics: these tests run alone.</summary>
+    /// <summary>WelneVia.Application keeps its settings and time log in statics: these tests run alone, on what Windows
+    /// gives every user (as the host gives it).</summary>
     [CollectionDefinition("WelneVia.Application", DisableParallelization = true)]
-    public class ApplicationCollection { }
+    public class ApplicationCollection : ICollectionFixture<WindowsUser> { }
+    public class WindowsUser { public WindowsUser() => Host.WindowsSettings(); }
 
     [Collection("WelneVia.Application")]
     public class StartTests

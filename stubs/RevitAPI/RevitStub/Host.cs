@@ -11,6 +11,7 @@ using Autodesk.Revit.ApplicationServices;
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
+using Microsoft.Win32;
 using WinForms = System.Windows.Forms;
 
 namespace RevitStub
@@ -55,6 +56,15 @@ namespace RevitStub
             }
         }
         public static Result RunCommand(IExternalCommand cmd, Document doc) => RunCommand(cmd, doc, out _);
+
+        /// <summary>What Windows gives every user and the add-ins rely on: a keyboard layout in HKCU\Keyboard Layout\Preload
+        /// (Mono keeps HKCU in ~/.mono/registry), and a Desktop folder (Mono's file dialogs reopen the folder they last showed).</summary>
+        public static void WindowsSettings()
+        {
+            using (var k = Registry.CurrentUser.CreateSubKey(@"Keyboard Layout\Preload"))
+                if (k.GetValueNames().Length == 0) k.SetValue("1", "00000409");
+            Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify));
+        }
 
         /// <summary>Calls OnStartup on a new UIControlledApplication; what it throws is returned, the ribbon stays as built so far.</summary>
         public static UIControlledApplication Start(IExternalApplication app, out Result result, out Exception error)
