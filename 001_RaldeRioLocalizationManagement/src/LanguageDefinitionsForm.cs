@@ -329,6 +329,8 @@ namespace RaldeRio.LocalizationManagement
                 {
                     LocalizationManager delete = item.Cells[2].Value as LocalizationManager;
                     delete.Destroy();
+                    // the row goes with its language: a row still selected when the grid reloads is looked up
+                    dg_Languages.Rows.Remove(item);
                     DefinedLanguages.Remove(delete.CultureCode);
                 }
                 LoadDefinedLanguages();

@@ -505,8 +505,8 @@ namespace RaldeRio.LocalizationManagement {
             // zjistim si vsechny lokalizace
             DirectoryInfo d = new DirectoryInfo(this.LocalizationsFolder);
             foreach (FileInfo item in d.GetFiles("*.elf")) {
-                // pridam ty, ktere zacinaji nazvem lokalizace
-                if (item.Name.StartsWith(this.LocalizationName)) {
+                // pridam ty s nazvem lokalizace (<nazev>.<kultura>.elf)
+                if (Path.GetFileNameWithoutExtension(Path.GetFileNameWithoutExtension(item.Name)) == this.LocalizationName) {
                     try {
                         // Each file gets its own manager. Its learning mode is applied only if
                         // this library's caller check in that constructor finds a debuggable

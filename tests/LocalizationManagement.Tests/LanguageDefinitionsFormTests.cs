@@ -53,20 +53,21 @@ namespace LocalizationManagement.Tests
         }
 
         [Fact]
-        public void RemovedLanguageIsNotWrittenBackByOK()
+        public void RemovedLanguagesAreNotWrittenBackByOK()
         {
             var manager = Create("cs-CZ", "Hello");
             Create("en-US", "Hello");
+            Create("de-DE", "Hello");
             Assert.True(Edit(manager, true, f =>
             {
                 var grid = Field<DataGridView>(f, "dg_Languages");
                 grid.ClearSelection();
-                grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == "en-US").Selected = true;
+                foreach (var row in grid.Rows.Cast<DataGridViewRow>().Where(r => (string)r.Cells[0].Value != "cs-CZ")) row.Selected = true;
                 When(m => m.GetType().Name == "MessageBoxForm", m => m.DialogResult = DialogResult.Yes);
                 Field<ToolStripMenuItem>(f, "MenuItemRemoveSelectedLanguage").PerformClick();
-                Assert.False(File.Exists(FileOf("Main", "en-US")));
+                Assert.Equal(new[] { "cs-CZ" }, grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells[0].Value));
             }));
-            Assert.False(File.Exists(FileOf("Main", "en-US")));
+            Assert.False(File.Exists(FileOf("Main", "en-US")) || File.Exists(FileOf("Main", "de-DE")));
             Assert.Equal(new[] { "cs-CZ" }, manager.GetDefinedLanguages().Keys);
         }
 

@@ -122,7 +122,7 @@ namespace LocalizationManagement.Tests
         public void ListsTheLanguagesOfItsOwnName()
         {
             Create("en-US", LocalizationLearningMode.DefaultValue);
-            Create("de-DE", LocalizationLearningMode.DefaultValue, "Other");
+            Create("de-DE", LocalizationLearningMode.DefaultValue, "MainOther");
             var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
 
             var languages = manager.GetDefinedLanguages();
