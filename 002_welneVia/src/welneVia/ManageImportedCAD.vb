@@ -206,13 +206,9 @@ CreateNewForm_BIM360_MEP_QTO_ROOMs:
                             GoTo NoKeyExit
                         End If
 
-                        my_Answer = myManageImportedCAD_FORM.ListView_Dwg.SelectedItems.Item(j - 1).ToString
-
-                        ' ListViewItem.ToString gives "ListViewItem: {text}". Starting at position
-                        ' 16 and dropping the closing brace leaves the Id. For "ListViewItem:
-                        ' {12345}" (length 21), Mid(s, 16, 5) returns "12345".
-                        myManageImportedCAD_Info = Mid(my_Answer, 16, Len(my_Answer) - 16)
-                        myManageImportedCAD_Id = Val(myManageImportedCAD_Info)
+                        ' The item's text is the element Id.
+                        my_Answer = myManageImportedCAD_FORM.ListView_Dwg.SelectedItems.Item(j - 1).Text
+                        myManageImportedCAD_Id = Val(my_Answer)
 
                         tElemId = New ElementId(myManageImportedCAD_Id)
                         RevitDocument.Delete(tElemId)
