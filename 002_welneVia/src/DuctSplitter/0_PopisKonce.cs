@@ -285,7 +285,12 @@ namespace DuctSplitter
                 double height = 0;
                 double length = 0;
 
-                if (airEl is FamilyInstance) { BoundingBoxXYZ b = airEl.get_BoundingBox(view); width = Math.Abs(b.Max.X - b.Min.X); height = Math.Abs(b.Max.Y - b.Min.Y); }
+                if (airEl is FamilyInstance)
+                {
+                    BoundingBoxXYZ bbox = airEl.get_BoundingBox(view);
+                    width = Math.Abs(bbox.Max.X - bbox.Min.X);
+                    height = Math.Abs(bbox.Max.Y - bbox.Min.Y);
+                }
                 else if (airEl.get_Parameter("Length") != null) length = airEl.get_Parameter("Length").AsDouble();
                 // Elements are grouped when they have the same type id and size within a tolerance
                 // of -0.00001 to 0.0001 internal units. For fittings the size comes from the view

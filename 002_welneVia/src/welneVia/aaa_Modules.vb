@@ -11,9 +11,8 @@ Public Module aaa_Modules
 
     ''' <summary>
     ''' Licence check: below 99 the command stops, 99 to 998 is the demo, 999 and up the full
-    ''' version. The stored user name and key are read from welneVia_Key.xml; how a key is
-    ''' validated is not part of this code, so no key is valid here: the key screen is shown and 0
-    ''' is returned.
+    ''' version. Reads the stored user name and key from welneVia_Key.xml, shows the key screen
+    ''' and returns 0.
     ''' </summary>
     Public Function CheckKey(ByVal application As Autodesk.Revit.ApplicationServices.Application) As Integer
         Dim UserName As String = ""

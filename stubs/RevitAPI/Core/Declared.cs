@@ -22,9 +22,8 @@ namespace Autodesk.Revit.DB
     {
         public Color(byte red, byte green, byte blue) { Red = red; Green = green; Blue = blue; }
         public byte Red { get; set; } public byte Green { get; set; } public byte Blue { get; set; }
-        public bool IsValid => true;
     }
-    public partial class LinkElementId { public LinkElementId(ElementId id) { HostElementId = id; } public ElementId HostElementId { get; } public ElementId LinkedElementId => ElementId.InvalidElementId; }
+    public partial class LinkElementId { public LinkElementId(ElementId id) { HostElementId = id; } public ElementId HostElementId { get; } }
     public partial class FailureDefinitionId { public FailureDefinitionId(Guid g) { Guid = g; } public Guid Guid { get; } public override bool Equals(object o) => o is FailureDefinitionId f && f.Guid == Guid; public override int GetHashCode() => Guid.GetHashCode(); public static bool operator ==(FailureDefinitionId a, FailureDefinitionId b) => Equals(a, b); public static bool operator !=(FailureDefinitionId a, FailureDefinitionId b) => !Equals(a, b); }
     public static partial class BuiltInFailures
     {

@@ -96,8 +96,6 @@ namespace Autodesk.Revit.DB
         public static ChangeType GetChangeTypeAny() => new ChangeType(ChangeType.Any);
         public static ChangeType GetChangeTypeElementAddition() => new ChangeType(ChangeType.Addition);
         public static ChangeType GetChangeTypeElementDeletion() => new ChangeType(ChangeType.Deletion);
-        public static ChangeType GetChangeTypeParameter(ElementId parameterId) => new ChangeType(ChangeType.ParameterChange) { ParameterId = parameterId };
-        public static ChangeType GetChangeTypeParameter(Parameter p) => GetChangeTypeParameter(p.Id);
     }
     public partial class ElementType : Element
     {
@@ -185,7 +183,6 @@ namespace Autodesk.Revit.DB
         public Guid GUID { get; set; } = Guid.NewGuid();
         public string Description { get; set; } = "";
         public bool Visible { get; set; } = true;
-        public DefinitionGroup OwnerGroup { get; set; }
     }
 
     public partial class Parameter
@@ -204,7 +201,6 @@ namespace Autodesk.Revit.DB
         public Element Element { get; internal set; }
         public StorageType StorageType { get; set; }
         public bool IsReadOnly { get; set; }
-        public bool UserModifiable => !IsReadOnly;
         public bool IsShared => Definition is ExternalDefinition;
         public Guid GUID => (Definition as ExternalDefinition)?.GUID ?? throw new Autodesk.Revit.Exceptions.InvalidOperationException("The parameter is not shared.");
         public ElementId Id => Definition.Id;

@@ -30,7 +30,7 @@ namespace Autodesk.Revit.DB
         public Transform Transform { get; set; } = Transform.Identity;
         public GeometryElement SymbolGeometry { get; set; } = new GeometryElement();
     }
-    public partial class Solid : GeometryObject { public double Volume { get; set; } public FaceArray Faces { get; } = new FaceArray(); public EdgeArray Edges { get; } = new EdgeArray(); }
+    public partial class Solid : GeometryObject { public FaceArray Faces { get; } = new FaceArray(); public EdgeArray Edges { get; } = new EdgeArray(); }
     public partial class Face : GeometryObject { public double Area { get; set; } public Reference Reference { get; set; } }
     public partial class PlanarFace : Face { public XYZ FaceNormal { get; set; } = XYZ.BasisZ; public XYZ Origin { get; set; } = XYZ.Zero; }
     public partial class Edge : GeometryObject { public Curve Curve { get; set; } public Reference Reference { get; set; } }

@@ -23,7 +23,7 @@ namespace Autodesk.Revit.DB
             {
                 if (l[0] == "GROUP") ids[l[1]] = f.Groups.Add(l[2]);
                 if (l[0] == "PARAM")
-                    ids[l[5]].Definitions.Items.Add(new ExternalDefinition { GUID = Guid.Parse(l[1]), Name = l[2], ParameterType = TypeOf(l[3]), OwnerGroup = ids[l[5]], Visible = l.Length < 7 || l[6] != "0", Description = l.Length > 7 ? l[7] : "" });
+                    ids[l[5]].Definitions.Items.Add(new ExternalDefinition { GUID = Guid.Parse(l[1]), Name = l[2], ParameterType = TypeOf(l[3]), Visible = l.Length < 7 || l[6] != "0", Description = l.Length > 7 ? l[7] : "" });
             }
             return f;
         }
@@ -67,7 +67,7 @@ namespace Autodesk.Revit.DB
         public Definition Create(ExternalDefinitonCreationOptions o)
         {
             if (get_Item(o.Name) != null) throw new Autodesk.Revit.Exceptions.ArgumentException("A definition with this name already exists.");
-            var d = new ExternalDefinition { Name = o.Name, ParameterType = o.Type, GUID = o.GUID ?? Guid.NewGuid(), Visible = o.Visible, Description = o.Description ?? "", OwnerGroup = group };
+            var d = new ExternalDefinition { Name = o.Name, ParameterType = o.Type, GUID = o.GUID ?? Guid.NewGuid(), Visible = o.Visible, Description = o.Description ?? "" };
             Items.Add(d); file?.Write(); return d;
         }
         public Definition Create(string name, ParameterType t) => Create(new ExternalDefinitonCreationOptions(name, t));
@@ -115,8 +115,6 @@ namespace Autodesk.Revit.DB
             foreach (var e in doc.AllElements.ToList()) Apply(e);
             return true;
         }
-        public bool ReInsert(Definition d, Binding b) => ReInsert(d, b, d.ParameterGroup);
-        public bool ReInsert(Definition d, Binding b, BuiltInParameterGroup g) { var i = IndexOf(d); if (i >= 0) Map.RemoveAt(i); return Insert(d, b, g); }
         public bool Remove(Definition d) { var i = IndexOf(d); if (i < 0) return false; Map.RemoveAt(i); return true; }
         public int Size => Map.Count;
         public bool IsEmpty => Map.Count == 0;

@@ -14,11 +14,6 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         internal readonly List<Field> Fields = new List<Field>();
         public Guid GUID { get; internal set; }
         public string SchemaName { get; internal set; }
-        public string Documentation { get; internal set; }
-        public string VendorId { get; internal set; }
-        public AccessLevel ReadAccessLevel { get; internal set; }
-        public AccessLevel WriteAccessLevel { get; internal set; }
-        public bool IsValidObject => true;
         public static Schema Lookup(Guid g) => All.TryGetValue(g, out var s) ? s : null;
         public static IList<Schema> ListSchemas() => All.Values.ToList();
         public Field GetField(string name) => Fields.FirstOrDefault(f => f.FieldName == name);
@@ -28,10 +23,9 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         readonly Schema s;
         public SchemaBuilder(Guid g) { s = new Schema { GUID = g }; }
         public SchemaBuilder SetSchemaName(string n) { s.SchemaName = n; return this; }
-        public SchemaBuilder SetDocumentation(string d) { s.Documentation = d; return this; }
-        public SchemaBuilder SetVendorId(string v) { s.VendorId = v; return this; }
-        public SchemaBuilder SetReadAccessLevel(AccessLevel a) { s.ReadAccessLevel = a; return this; }
-        public SchemaBuilder SetWriteAccessLevel(AccessLevel a) { s.WriteAccessLevel = a; return this; }
+        public SchemaBuilder SetVendorId(string v) => this;
+        public SchemaBuilder SetReadAccessLevel(AccessLevel a) => this;
+        public SchemaBuilder SetWriteAccessLevel(AccessLevel a) => this;
         FieldBuilder Add(string n, Type t, ContainerType c) { var f = new Field { FieldName = n, ValueType = t, ContainerType = c, Schema = s }; s.Fields.Add(f); return new FieldBuilder(f); }
         public FieldBuilder AddSimpleField(string name, Type t) => Add(name, t, ContainerType.Simple);
         public FieldBuilder AddArrayField(string name, Type t) => Add(name, t, ContainerType.Array);
@@ -66,8 +60,6 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public Entity(Entity e) { Schema = e.Schema; foreach (var kv in e.Values) Values[kv.Key] = kv.Value; }
         public Schema Schema { get; }
         public Guid SchemaGUID => Schema?.GUID ?? Guid.Empty;
-        public bool IsValid() => Schema != null;
-        public bool IsValidObject => true;
         public T Get<T>(string field) => Values.TryGetValue(field, out var v) && v is T t ? t : default;
         public T Get<T>(Field field) => Get<T>(field.FieldName);
         public T Get<T>(string field, DisplayUnitType u) => Get<T>(field);

@@ -64,7 +64,6 @@ namespace Autodesk.Revit.DB
         public UpdaterId(AddInId addInId, Guid guid) { AddInId = addInId; Guid = guid; }
         public AddInId AddInId { get; }
         public Guid Guid { get; }
-        public Guid GetGUID() => Guid;
         public override bool Equals(object o) => o is UpdaterId u && u.Guid == Guid;
         public override int GetHashCode() => Guid.GetHashCode();
     }
@@ -72,7 +71,6 @@ namespace Autodesk.Revit.DB
     {
         public AddInId(Guid g) { Guid = g; }
         public Guid Guid { get; }
-        public Guid GetGUID() => Guid;
     }
     public partial class ChangeType
     {

@@ -36,28 +36,22 @@ namespace Autodesk.Revit.UI
         public TaskDialog(string title) { Title = title; }
         public string Title { get; set; }
         public string MainInstruction { get; set; }
-        public string MainContent { get; set; }
         public bool TitleAutoPrefix { get; set; } = true;
         public TaskDialogIcon MainIcon { get; set; }
         public TaskDialogCommonButtons CommonButtons { get; set; } = TaskDialogCommonButtons.Ok;
         public TaskDialogResult DefaultButton { get; set; }
-        readonly Dictionary<TaskDialogResult, string> links = new Dictionary<TaskDialogResult, string>();
-        public void AddCommandLink(TaskDialogCommandLinkId id, string text) => links[(TaskDialogResult)(int)id] = text;
-        public void AddCommandLink(TaskDialogCommandLinkId id, string text, string more) => AddCommandLink(id, text);
         public TaskDialogResult Show()
         {
-            var text = string.Join(" | ", new[] { MainInstruction, MainContent }.Where(s => !string.IsNullOrEmpty(s)));
-            RevitStub.Answers.Log($"TaskDialog [{Title}] {text}");
+            RevitStub.Answers.Log($"TaskDialog [{Title}] {MainInstruction}");
             var a = RevitStub.Answers.NextDialog();
             if (a != null) return a.Value;
             if (DefaultButton != TaskDialogResult.None) return DefaultButton;
-            return CommonButtons.HasFlag(TaskDialogCommonButtons.Ok) ? TaskDialogResult.Ok : CommonButtons.HasFlag(TaskDialogCommonButtons.Yes) ? TaskDialogResult.Yes : links.Keys.FirstOrDefault() is var k && k != TaskDialogResult.None ? k : TaskDialogResult.Close;
+            return CommonButtons.HasFlag(TaskDialogCommonButtons.Ok) ? TaskDialogResult.Ok : CommonButtons.HasFlag(TaskDialogCommonButtons.Yes) ? TaskDialogResult.Yes : TaskDialogResult.Close;
         }
         public static TaskDialogResult Show(string title, string instruction) => new TaskDialog(title) { MainInstruction = instruction }.Show();
         public static TaskDialogResult Show(string title, string instruction, TaskDialogCommonButtons buttons) => new TaskDialog(title) { MainInstruction = instruction, CommonButtons = buttons }.Show();
         public static TaskDialogResult Show(string title, string instruction, TaskDialogCommonButtons buttons, TaskDialogResult defaultButton) => new TaskDialog(title) { MainInstruction = instruction, CommonButtons = buttons, DefaultButton = defaultButton }.Show();
     }
-    public enum TaskDialogCommandLinkId { CommandLink1 = 1001, CommandLink2, CommandLink3, CommandLink4 }
 
     // ribbon
     public partial class UIControlledApplication
@@ -91,7 +85,6 @@ namespace Autodesk.Revit.UI
         public bool Enabled { get; set; } = true;
         public bool Visible { get; set; } = true;
         public readonly List<RibbonItem> Items = new List<RibbonItem>();
-        public IList<RibbonItem> GetItems() => Items;
         void Check(RibbonItemData d) { if (Items.Any(i => i.Name == d.Name)) throw new Autodesk.Revit.Exceptions.ArgumentException($"An item named {d.Name} already exists in the panel."); }
         public RibbonItem AddItem(RibbonItemData d) { Check(d); var i = d.Build(); Items.Add(i); return i; }
         public IList<RibbonItem> AddStackedItems(RibbonItemData a, RibbonItemData b) => Stack(a, b);
@@ -162,7 +155,6 @@ namespace Autodesk.Revit.UI
     {
         public readonly List<PushButton> Buttons = new List<PushButton>();
         public PushButton AddPushButton(PushButtonData d) { var b = (PushButton)d.Build(); Buttons.Add(b); return b; }
-        public IList<PushButton> GetItems() => Buttons;
         public void AddSeparator() { }
     }
     public partial class SplitButton : PulldownButton
@@ -215,8 +207,6 @@ namespace Autodesk.Revit.UI.Selection
             return l;
         }
         public IList<Reference> PickObjects(ObjectType t, string prompt) => PickObjects(t, null, prompt);
-        public IList<Element> PickElementsByRectangle(ISelectionFilter f = null, string prompt = "") => PickObjects(ObjectType.Element, f, prompt).Select(Doc.GetElement).ToList();
-        public IList<Element> PickElementsByRectangle(string prompt) => PickElementsByRectangle(null, prompt);
         public XYZ PickPoint(string prompt = "") { RevitStub.Answers.Log("PickPoint: " + prompt); return RevitStub.Answers.NextPoint() ?? throw new Autodesk.Revit.Exceptions.OperationCanceledException(); }
     }
     /// <summary>The 2012 selection set: changes made to it change the selection.</summary>
@@ -239,9 +229,7 @@ namespace Autodesk.Revit.DB
         public Reference(Element e) { ElementId = e.Id; }
         public Reference(ElementId id) { ElementId = id; }
         public ElementId ElementId { get; }
-        public ElementId LinkedElementId => ElementId.InvalidElementId;
         public XYZ GlobalPoint { get; set; }
-        public UV UVPoint { get; set; }
         public ElementReferenceType ElementReferenceType { get; set; } = ElementReferenceType.REFERENCE_TYPE_NONE;
         public GeometryObject GeometryObject { get; set; }
         public Element Element { get; set; }

@@ -73,7 +73,6 @@ namespace Autodesk.Revit.DB
             r.Add(new PlanarFace { Origin = room.Boundary[0], FaceNormal = XYZ.BasisZ }, new ElementId[0]);
             var floors = doc.AllElements.OfType<Floor>().Where(f => f.LevelId == room.LevelId && f.Boundary.Count > 2 && Polygon.Overlap(f.Boundary, room.Boundary));
             r.Add(new PlanarFace { Origin = room.Boundary[0], FaceNormal = XYZ.BasisZ.Negate() }, floors.Select(f => f.Id));
-            r.Solid.Volume = room.Area * room.Height;
             return r;
         }
     }

@@ -49,7 +49,7 @@ namespace Autodesk.Revit.DB
         {
             var b = WallBox.Of(this);
             if (b == null) return base.get_Geometry(o);
-            var s = new Solid { Volume = b.Length * 2 * b.HalfWidth * (b.Z1 - b.Z0) };
+            var s = new Solid();
             foreach (var (origin, normal) in new[] { (b.World(0, 0, b.Z0), b.D.Negate()), (b.World(b.Length, 0, b.Z0), b.D), (b.World(0, b.HalfWidth, b.Z0), b.N), (b.World(0, -b.HalfWidth, b.Z0), b.N.Negate()), (b.World(0, 0, b.Z0), XYZ.BasisZ.Negate()), (b.World(0, 0, b.Z1), XYZ.BasisZ) })
                 s.Faces.Append(new PlanarFace { Origin = origin, FaceNormal = normal, Reference = new Reference(this) { ElementReferenceType = ElementReferenceType.REFERENCE_TYPE_SURFACE } });
             return new GeometryElement(new GeometryObject[] { s });
