@@ -38,10 +38,10 @@ namespace RaldeRio.LocalizationManagement {
                 if (StringResources != null) {
                     var i = 0;
                     foreach (var str in this.StringResources) {
-                        // A value that still begins with "@" counts as an untranslated entry. The
-                        // count is -1 only when no dictionary exists, so 0 means every entry is
-                        // translated.
-                        if (str.Value.StartsWith("@")) { i++; }
+                        // A value that still begins with "@" (added from another language) or "#"
+                        // (stored by DefaultValue) counts as an untranslated entry. The count is -1
+                        // only when no dictionary exists, so 0 means every entry is translated.
+                        if (str.Value.StartsWith("@") || str.Value.StartsWith("#")) { i++; }
                     }
                     return i;
                 }
@@ -304,10 +304,12 @@ namespace RaldeRio.LocalizationManagement {
             {
                 MessageBox.Show("Localization file load error: " + e.Message);
                 // Only ProductionRelease rethrows. In the learning modes the error is shown in a
-                // message box and the method returns a document that may be null or partly read.
+                // message box and the method returns null, so no save writes the partly read
+                // dictionary over the file.
                 if (this.LearningMode == LocalizationLearningMode.ProductionRelease) {
                     throw e;
                 }
+                xlocda = null;
             }
             return xlocda;
         }
@@ -487,14 +489,21 @@ namespace RaldeRio.LocalizationManagement {
         /// <param name="localizationcode">Kod jazyka, na ktery chceme prejit.</param>
         public bool SwitchToLanguage(string localizationcode) {
             // An invalid culture code makes the CultureInfo constructor throw. A failed load lands
-            // here too, and the caller only sees false.
+            // here too: the caller sees false and the manager stays on its language.
+            var culture = this.Culture;
+            var strings = new Dictionary<string, string>(this.StringResources);
             try { // if there's a problem with the culture code specified, quit
                 this.Culture = new CultureInfo(localizationcode);
                 this.LocalizationFileName = this.LocalizationsFolder + "\\" + this.LocalizationName + "." + this.CultureCode + ".elf";
                 this.LoadOrCreate();
                 return true;
             }
-            catch { return false; }
+            catch {
+                this.Culture = culture;
+                this.LocalizationFileName = this.LocalizationsFolder + "\\" + this.LocalizationName + "." + this.CultureCode + ".elf";
+                this.StringResources = strings;
+                return false;
+            }
         }
 
         /// <summary>
@@ -538,11 +547,13 @@ namespace RaldeRio.LocalizationManagement {
         /// </summary>
         public bool Save() {
             bool rs = true;
-            XmlNode stringsnode = Xml.SelectSingleNode("Resources/Strings");
+            // no document or no Strings element (nothing loaded): nothing is written
+            XmlNode stringsnode = Xml?.SelectSingleNode("Resources/Strings");
             if (stringsnode != null) {
                 // smazu obsah existujiciho
                 stringsnode.RemoveAll();
             }
+            else { return false; }
             // serad je podle AZ
             foreach (var item in StringResources.OrderBy (p => p.Key)) {
                 var node = Xml.CreateElement("StringEntry");

@@ -99,6 +99,28 @@ namespace LocalizationManagement.Tests
 
             Assert.False(manager.SwitchToLanguage("xx-invalid"));
             Assert.Equal("Hello", manager.GetString("Hello"));
+
+            // Release: a language with no file is refused, and the manager keeps its language and strings.
+            var release = Create("en-US", LocalizationLearningMode.ProductionRelease);
+            When(f => f.GetType().Name == "MessageBoxForm", f => f.Close());
+            Assert.False(release.SwitchToLanguage("de-DE"));
+            Assert.Equal("en-US", release.CultureCode);
+            Assert.Equal("Hello", release.GetString("Hello"));
+        }
+
+        [Fact]
+        public void ABrokenFileIsNotOverwrittenInALearningMode()
+        {
+            Create("cs-CZ", LocalizationLearningMode.DefaultValue).SetString("Title", "#Title");
+            string broken = File.ReadAllText(FileOf("Main", "cs-CZ")).Replace("<Strings>",
+                "<Strings><StringEntry Key=\"A\">1</StringEntry><StringEntry Key=\"A\">2</StringEntry><StringEntry Key=\"B\">3</StringEntry>");
+            File.WriteAllText(FileOf("Main", "cs-CZ"), broken);
+
+            When(f => f.GetType().Name == "MessageBoxForm", f => f.Close());
+            var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
+            Assert.False(manager.Save());
+            manager.SetString("C", "4");
+            Assert.Equal(broken, File.ReadAllText(FileOf("Main", "cs-CZ")));
         }
 
         [Fact]
