@@ -40,6 +40,25 @@ Public Class BehindKeyTests
     End Sub
 
     <Fact>
+    Public Sub Door_update_applies_every_swing_rule()
+        Dim doc As Document = TestModel.Load()
+        Dim door As FamilyInstance = doc.Element(New ElementId(300))
+        Dim type As Element = doc.Element(New ElementId(120))
+        For Each name As String In {"Swing", "Swing reversed", "Handle", "Handle reversed"}
+            type.AddParameter(name, name & " value")
+        Next
+        door.AddParameter("RT_Swing", "")
+        door.AddParameter("RT_Handle", "")
+        Dim rules(3, 2) As String
+        rules(1, 1) = "Swing" : rules(2, 1) = "Swing reversed" : rules(3, 1) = "RT_Swing"
+        rules(1, 2) = "Handle" : rules(2, 2) = "Handle reversed" : rules(3, 2) = "RT_Handle"
+        Call_(New welneVia.Door_UpdateDoorParameter, GetType(welneVia.Door_UpdateDoorParameter), "myFUNCTION_DoUpdate",
+            TestModel.CommandData(doc), door, 1, 1, False, Nothing, True, rules)
+
+        Assert.Equal({"Swing value", "Handle value"}, {Value(door, "RT_Swing"), Value(door, "RT_Handle")})
+    End Sub
+
+    <Fact>
     Public Sub Shared_parameters_are_created_and_bound_to_doors_windows_and_sheets()
         Dim doc As Document = TestModel.Load()
         doc.Application.SharedParametersFilename = Path.GetTempFileName()

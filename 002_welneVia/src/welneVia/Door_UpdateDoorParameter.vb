@@ -436,56 +436,55 @@ ErrorHandler:
 					Dim param_nameDE As String = "---xxx---"
 					Dim param_revitName As String = "---xxx---"
 
-					Dim paramEN_value As String = "---xxx---"
-					Dim paramDE_value As String = "---xxx---"
-					Dim paramEN_found As Boolean = False
-					Dim paramDE_found As Boolean = False
-
-					' After this loop the three names hold only the last row of the second
-					' setting.
+					' Every row of the second setting is applied in turn, each with its own type values.
 					For q As Integer = 1 To updateParameter_2_AnzahlNames
+						Dim paramEN_value As String = "---xxx---"
+						Dim paramDE_value As String = "---xxx---"
+						Dim paramEN_found As Boolean = False
+						Dim paramDE_found As Boolean = False
+
 						param_nameEN = xml_2_Parameters(1, q)
 						param_nameDE = xml_2_Parameters(2, q)
 						param_revitName = xml_2_Parameters(3, q)
+
+						'Source: Get parameter value from Element Type
+						If myParameter.Definition.Name.Equals(param_revitName) And (myParameter.StorageType = StorageType.String) Then 'String
+							Dim doorFamilyType As Autodesk.Revit.DB.ElementType = my_Element.ObjectType
+
+							If Not doorFamilyType Is Nothing Then
+								Dim doorFamilyParameters As ParameterSet = doorFamilyType.Parameters
+
+								If Not my_Element.Document Is Nothing Or Not doorFamilyParameters Is Nothing Or Not doorFamilyParameters.IsEmpty Then
+									For Each pFTParam As Parameter In doorFamilyParameters
+										'Lese Namen aus Parameter 
+										Dim pFTParamName As String = pFTParam.Definition.Name
+										Dim pFTParamType As StorageType = pFTParam.StorageType
+
+										If pFTParamType = StorageType.String Then 'String
+											If pFTParamName = param_nameEN Then
+												paramEN_value = pFTParam.AsString
+												paramEN_found = True
+											End If
+											If pFTParamName = param_nameDE Then
+												paramDE_value = pFTParam.AsString
+												paramDE_found = True
+											End If
+										End If
+									Next
+								End If
+							End If
+
+							' A value is written only when both type values exist: the DE value for
+							' reversed elements, the EN value otherwise.
+							If paramEN_found = True And paramDE_found = True Then
+								If myReversed = True Then
+									myParameter.Set(paramDE_value)
+								Else
+									myParameter.Set(paramEN_value)
+								End If
+							End If
+						End If
 					Next
-
-					'Source: Get parameter value from Element Type
-					If myParameter.Definition.Name.Equals(param_revitName) And (myParameter.StorageType = StorageType.String) Then 'String
-						Dim doorFamilyType As Autodesk.Revit.DB.ElementType = my_Element.ObjectType
-
-						If Not doorFamilyType Is Nothing Then
-							Dim doorFamilyParameters As ParameterSet = doorFamilyType.Parameters
-
-							If Not my_Element.Document Is Nothing Or Not doorFamilyParameters Is Nothing Or Not doorFamilyParameters.IsEmpty Then
-								For Each pFTParam As Parameter In doorFamilyParameters
-									'Lese Namen aus Parameter 
-									Dim pFTParamName As String = pFTParam.Definition.Name
-									Dim pFTParamType As StorageType = pFTParam.StorageType
-
-									If pFTParamType = StorageType.String Then 'String
-										If pFTParamName = param_nameEN Then
-											paramEN_value = pFTParam.AsString
-											paramEN_found = True
-										End If
-										If pFTParamName = param_nameDE Then
-											paramDE_value = pFTParam.AsString
-											paramDE_found = True
-										End If
-									End If
-								Next
-							End If
-						End If
-
-						' A value is written only when both type values exist: the DE value for
-						' reversed elements, the EN value otherwise.
-						If paramEN_found = True And paramDE_found = True Then
-							If myReversed = True Then
-								myParameter.Set(paramDE_value)
-							Else
-								myParameter.Set(paramEN_value)
-							End If
-						End If
-					End If
 				End If
 			Next
 
