@@ -59,6 +59,20 @@ Public Class BehindKeyTests
     End Sub
 
     <Fact>
+    Public Sub Door_update_with_one_room_skips_only_the_rules_of_the_missing_side()
+        Dim doc As Document = TestModel.Load()
+        Dim door As FamilyInstance = doc.Element(New ElementId(300))
+        door.ToRoom = Nothing
+        Dim rules(5, 2) As String
+        rules(1, 1) = "Name" : rules(2, 1) = "Comments" : rules(3, 1) = "0" : rules(4, 1) = "" : rules(5, 1) = ""
+        rules(1, 2) = "Name" : rules(2, 2) = "Comments" : rules(3, 2) = "1" : rules(4, 2) = "" : rules(5, 2) = ""
+        Call_(New welneVia.Door_UpdateDoorParameter, GetType(welneVia.Door_UpdateDoorParameter), "myFUNCTION_DoUpdate",
+            TestModel.CommandData(doc), door, 1, 1, True, rules, False, Nothing)
+
+        Assert.Equal("Hall 102", Value(door, "Comments"))
+    End Sub
+
+    <Fact>
     Public Sub Shared_parameters_are_created_and_bound_to_doors_windows_and_sheets()
         Dim doc As Document = TestModel.Load()
         doc.Application.SharedParametersFilename = Path.GetTempFileName()

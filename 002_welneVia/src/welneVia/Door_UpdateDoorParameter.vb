@@ -522,14 +522,13 @@ ErrorHandler:
 
 					Select Case i_currentFromTo
 						Case "0"
-							' Exit For ends all remaining rules for this element, not just this
-							' row, when the rule's side has no room.
-							If roomA = False Then Exit For
+							' A rule whose side has no room is skipped; the next rules still apply.
+							If roomA = False Then Continue For
 
 							myCurrentRoom = myRoom
 							myCurrentRoomId = myRoomId
 						Case "1"
-							If roomB = False Then Exit For
+							If roomB = False Then Continue For
 
 							myCurrentRoom = myRoom2
 							myCurrentRoomId = myRoomId2
