@@ -173,6 +173,23 @@ Public Class BehindKeyTests
     End Sub
 
     <Fact>
+    Public Sub Excel_export_cancelled_gives_back_the_culture()
+        Dim doc As Document = TestModel.Load()
+        Dim doors As New ElementSet
+        doors.Insert(doc.Element(New ElementId(300)))
+        Dim before As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim form As New welneVia.Excel_Export_FORM
+            form.Button_CancelClick(Nothing, EventArgs.Empty)
+            form.myFUNCTION_CreateExcel(doc, New ElementSet, doors, New ElementSet, New ElementSet)
+            Assert.Equal("de-DE", Threading.Thread.CurrentThread.CurrentCulture.Name)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = before
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Room_import_dialog_offers_the_phases_and_element_types()
         Dim form As New welneVia.Excel_ImportRoom_FORM
         form.SetFormValue({"Existing", "New Construction"}, {"Rooms", "Areas"})

@@ -187,7 +187,8 @@ Partial Public Class Excel_Export_FORM
 
         ' Set Language - Culture 1033 = EN / 1031 = DE
         Dim xlsCultureInfo As System.Globalization.CultureInfo
-        ' Switched for the Excel session and restored just before Excel is made visible.
+        ' Switched for the Excel session and restored just before Excel is made visible, or when
+        ' the export is cancelled.
         xlsCultureInfo = myFUNCTION_XlsCultureInfo_Set()
 
         ' Set visiblility
@@ -305,6 +306,7 @@ Partial Public Class Excel_Export_FORM
                     ' Close Excel without saving
                     xlApp.DisplayAlerts = False
                     xlApp.Quit()
+                    myFUNCTION_XlsCultureInfo_Restore(xlsCultureInfo)
                     Exit Function
                 End If
             End If
@@ -438,6 +440,7 @@ Partial Public Class Excel_Export_FORM
                         ' Close Excel without saving
                         xlApp.DisplayAlerts = False
                         xlApp.Quit()
+                        myFUNCTION_XlsCultureInfo_Restore(xlsCultureInfo)
                         Exit Function
                     End If
                 End If
