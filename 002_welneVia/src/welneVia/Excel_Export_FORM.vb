@@ -509,6 +509,7 @@ Partial Public Class Excel_Export_FORM
         ' every element has been written.
         Me.Close()
 
+        Return FUNCTION_OUTPUT
 
     End Function
 
