@@ -29,7 +29,7 @@ Public Class Excel_ImportRoom_FORM
         OpenFileDialog.Title = "welneVia - Open Excel File"
         OpenFileDialog.Filter = "All Excel Spreadsheets (*.xls;*.xlsx)|*.xls;*.xlsx|Excel Spreadsheets (*.xls)|*.xls|Excel Spreadsheets x (*.xlsx)|*.xlsx|AllFiles (*.*)|*.*"
         OpenFileDialog.FilterIndex = 1
-        OpenFileDialog.ShowDialog()
+        If OpenFileDialog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 
         Dim my_FileName As String
         my_FileName = OpenFileDialog.FileName
