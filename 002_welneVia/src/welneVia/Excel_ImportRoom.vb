@@ -374,6 +374,8 @@ Namespace welneVia
 																	MyParameterInteger = CInt(myRange(i, j))
 																ElseIf TypeOf myRange(i, j) Is Double Then
 																	MyParameterInteger = CInt(myRange(i, j))
+																Else
+																	Exit Select
 																End If
 																myParameter.Set(MyParameterInteger) : myParameterlengthString = MyParameterInteger.ToString
 
