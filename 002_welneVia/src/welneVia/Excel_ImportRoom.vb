@@ -396,7 +396,7 @@ Namespace welneVia
 																If TypeOf myRange(i, j) Is Double Then
 																	myParameterDouble = CDbl(myRange(i, j))
 																Else
-																	myParameterDouble = -1111111
+																	Exit Select
 																End If
 
 																myParameter.Set(myParameterDouble / myParameterUnitDouble)
