@@ -150,6 +150,9 @@ Namespace welneVia
 									myWorksheets = myWorkbook.Sheets(1)
 								Else
 									message = "Room Worksheet doesn't exist in the Excel file."
+									myExcelApplication.DisplayAlerts = False
+									myFUNCTION_XlsCultureInfo_Restore(myCultureInfo)
+									myExcelApplication.Quit()
 									Return Result.Failed
 								End If
 							End If
