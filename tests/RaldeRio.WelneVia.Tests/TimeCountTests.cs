@@ -91,14 +91,29 @@ namespace RaldeRio.WelneVia.Tests
                 Assert.Equal(30, saved.timeSpend.TotalMinutes);
 
                 string copy = Path.Combine(dir, "copy.rvt");
+                DataFormat log = Application.timerLog[id];
                 doc.SaveAs(copy);
                 string newId = ProjectInfo.ReadProjectInfo(doc).projectID;
                 Assert.NotEqual(id, newId);
                 Assert.Equal(id, ProjectInfo.ReadProjectInfo(new Document(revit) { PathName = rvt }).projectID);
-                Assert.Same(Application.timerLog[id], Application.timerLog[newId]);
+                Assert.Same(log, Application.timerLog[newId]);
+                Assert.False(Application.timerLog.ContainsKey(id));
                 Assert.True(File.Exists(copy + ".cstime"));
             }
             finally { doc.Close(); Application.timerLog.Remove(id); }
+        }
+
+        [Fact]
+        public void SaveAs_CopyClosed_TheOriginalOpensAgain()
+        {
+            var revit = StartHandlers();
+            string rvt = Model(revit);
+            var doc = revit.OpenDocumentFile(rvt);
+            doc.SaveAs(Path.Combine(dir, "copy.rvt"));
+            doc.Close();
+            var original = revit.OpenDocumentFile(rvt);
+            try { Assert.True(Application.timerLog.ContainsKey(id)); }
+            finally { original.Close(); }
         }
 
         [Fact]

@@ -152,16 +152,19 @@ namespace WelneVia
 					TimeCount.RWData rw = new TimeCount.RWData(e.Document);
 					rw.Save(item1);
 
-					// The entry stays under the old ID as well, so both IDs refer to the same
-					// DataFormat value until DocumentClosing removes one. Dictionary.Add throws if
-					// the new ID is already present.
+					// Dictionary.Add throws if the new ID is already present.
 					timerLog.Add(newprojectID, item1);
 				}
 
 				// Only a true Save As copy gets a fresh project ID, so it stops sharing a time log
 				// and project info with the document it was copied from. An empty OriginalPath
-				// keeps the existing ID.
-				if (e.OriginalPath != "") item.projectID = newprojectID;
+				// keeps the existing ID. The old ID's entry is dropped, as the document now goes by
+				// the new one, so reopening the original adds it again in DocumentOpened.
+				if (e.OriginalPath != "")
+				{
+					timerLog.Remove(item.projectID);
+					item.projectID = newprojectID;
+				}
 				ProjectInfo.SaveProjectInfo(item, e.Document);
 			}
 		}
