@@ -14,12 +14,20 @@ namespace RaldeRio.WelneVia.Tests
     /// add-in's messages in English.</summary>
     internal static class RoomsModel
     {
-        internal static Document Open()
+        /// <summary>extra: more elements, added to a copy of the model.</summary>
+        internal static Document Open(string extra = "")
         {
             global::WelneVia.Application.currentCulture = new CultureInfo("en-US");
             global::WelneVia.Application.LocalizationManager = new ResourceManager("WelneVia.Messages", typeof(global::WelneVia.Application).Assembly);
             Answers.Reset();
-            return Host.Open(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "rooms.rvt.xml"));
+            string path = System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "rooms.rvt.xml");
+            if (extra != "")
+            {
+                string copy = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "rooms-" + System.Guid.NewGuid() + ".rvt.xml");
+                System.IO.File.WriteAllText(copy, System.IO.File.ReadAllText(path).Replace("</model>", extra + "</model>"));
+                path = copy;
+            }
+            return Host.Open(path);
         }
         internal static Result Run(string command, Document doc, out string message) =>
             Host.RunCommand((IExternalCommand)System.Activator.CreateInstance(typeof(PlochaMistnosti.Command).Assembly.GetType(command)), doc, out message);
@@ -33,10 +41,11 @@ namespace RaldeRio.WelneVia.Tests
 
         /// <summary>Picks the room with the door niche and ticks the niche in SelectOpenings; the room's area is registered
         /// as the add-in registers it for each document.</summary>
-        static Document Computed(out Room room, out Result result)
+        static Document Computed(out Room room, out Result result, System.Action<Document> before = null)
         {
             var doc = RoomsModel.Open();
             if (!UpdaterRegistry.IsUpdaterRegistered(roomUpdater.GetUpdaterId())) UpdaterRegistry.RegisterUpdater(roomUpdater, true);
+            before?.Invoke(doc);
             room = (Room)doc.GetElement(new ElementId(40));
             Answers.Pick(40);
             Forms.Answer("SelectOpenings", f => { ((CheckedListBox)Forms.Find(f, "cbList")).SetItemChecked(0, true); Forms.Set(f, "click", "btnSelect"); });
@@ -56,6 +65,23 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Equal(82.2, area.Area, 6);
             Assert.Equal("101", area.Number);
             Assert.Equal(8, doc.AllElements.OfType<ModelCurve>().Count(c => c.OwnerViewId == new ElementId(7)));
+        }
+
+        [Fact]
+        public void Command_DoorNicheStillNamingADeletedRoom_IsTickedAndAdded()
+        {
+            var doc = Computed(out var room, out var result, d =>
+            {
+                using (var t = new Transaction(d, "room deleted"))
+                {
+                    t.Start();
+                    PlochaMistnosti.RWData.StoreDataInModelCurve(new ElementId(41), d.GetElement(new ElementId(20)));
+                    d.Delete(new ElementId(41));
+                    t.Commit();
+                }
+            });
+            Assert.Equal(Result.Succeeded, result);
+            Assert.Equal(82.2, room.LookupParameter("Total area").AsDouble(), 3);
         }
 
         [Fact]

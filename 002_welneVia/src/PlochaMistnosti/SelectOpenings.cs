@@ -134,7 +134,9 @@ namespace PlochaMistnosti
                         {
                             Autodesk.Revit.DB.Architecture.Room room = document.GetElement(value) as Autodesk.Revit.DB.Architecture.Room;
 
-                            TaskDialog.Show(Application.LocalizationManager.GetString("PlochaMistnosti Otvor", Application.currentCulture), Application.LocalizationManager.GetString("PlochaMistnosti Otvor", Application.currentCulture) + " " + str + Application.LocalizationManager.GetString("PlochaMistnosti PatriDoMistnosti", Application.currentCulture) + " " + room.Name);
+                            // A room deleted since then no longer holds the opening.
+                            if (room != null)
+                                TaskDialog.Show(Application.LocalizationManager.GetString("PlochaMistnosti Otvor", Application.currentCulture), Application.LocalizationManager.GetString("PlochaMistnosti Otvor", Application.currentCulture) + " " + str + Application.LocalizationManager.GetString("PlochaMistnosti PatriDoMistnosti", Application.currentCulture) + " " + room.Name);
                         }
                     }
                 }
