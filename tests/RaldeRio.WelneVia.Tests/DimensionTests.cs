@@ -29,6 +29,36 @@ namespace RaldeRio.WelneVia.Tests
         }
 
         [Fact]
+        public void DimensionWalls_WindowTypeWithoutThickness_IsTaggedBesideTheDoor()
+        {
+            var doc = RoomsModel.Open(@"
+                <element id='21' class='FamilySymbol' category='OST_Windows' name='1200 x 1500' family='Window'>
+                  <p bip='DOOR_WIDTH' storage='Double' value='4' /><p bip='DOOR_HEIGHT' storage='Double' value='5' /></element>
+                <element id='22' class='FamilyInstance' category='OST_Windows' name='1200 x 1500' type='21' level='1' host='10'><point at='15 0 3' /></element>
+                <element id='23' class='Family' category='OST_WindowTags' name='CS_Popis_vysky_okna_parapetu' />
+                <element id='24' class='FamilySymbol' category='OST_WindowTags' name='Sill' family='CS_Popis_vysky_okna_parapetu' />");
+            doc.ActiveView = (View)doc.GetElement(new ElementId(6));
+            Answers.Pick(10);
+            Answers.Pick(12); Answers.Finish();
+            Answers.Point(new XYZ(5, 5, 0));
+            Forms.AnswerLine("Setup | click=_btnSet");
+            Assert.Equal(Result.Succeeded, RoomsModel.Run("Dimension.DimensionWalls", doc, out _));
+            Assert.Equal(3, doc.AllElements.OfType<Autodesk.Revit.DB.Dimension>().Count());
+            Assert.Equal(new[] { 20, 22 }, doc.AllElements.OfType<IndependentTag>().Select(t => t.TaggedLocalElementId.IntegerValue).OrderBy(i => i));
+        }
+
+        [Fact]
+        public void DimensionWalls_PointPickCancelled_FailsAndClosesItsTransaction()
+        {
+            var doc = RoomsModel.Open();
+            doc.ActiveView = (View)doc.GetElement(new ElementId(6));
+            Answers.Pick(10);
+            Answers.Pick(12); Answers.Finish();     // then Escape instead of a point
+            Assert.Equal(Result.Failed, RoomsModel.Run("Dimension.DimensionWalls", doc, out _));
+            Assert.DoesNotContain(Answers.Logged, l => l.Contains("left open"));
+        }
+
+        [Fact]
         public void DimensionWalls_CurvedWall_IsNotTaken()
         {
             var doc = RoomsModel.Open();

@@ -131,7 +131,16 @@ namespace Dimension
                     }
                 }
 
-                this.pb1 = this.uiDoc.Selection.PickPoint(WelneVia.Application.LocalizationManager.GetString("Koty Zdi Msg3", WelneVia.Application.currentCulture));
+                try
+                {
+                    this.pb1 = this.uiDoc.Selection.PickPoint(WelneVia.Application.LocalizationManager.GetString("Koty Zdi Msg3", WelneVia.Application.currentCulture));
+                }
+                catch
+                {
+                    // The pick was cancelled, e.g. with Escape.
+                    newPlaneTx.RollBack();
+                    return Result.Failed;
+                }
 
                 newPlaneTx.RollBack();
             }
@@ -354,8 +363,9 @@ namespace Dimension
                         Autodesk.Revit.DB.FamilySymbol winType = elemType as Autodesk.Revit.DB.FamilySymbol;
 
                         // Move the window tag half the window type's thickness along the main
-                        // wall's direction.
-                        double thickShift = (winType.get_Parameter(Autodesk.Revit.DB.BuiltInParameter.DOOR_THICKNESS).AsDouble() / 2);
+                        // wall's direction, or not at all when the type has no thickness.
+                        Autodesk.Revit.DB.Parameter pWinThic = winType.get_Parameter(Autodesk.Revit.DB.BuiltInParameter.DOOR_THICKNESS);
+                        double thickShift = pWinThic != null ? (pWinThic.AsDouble() / 2) : 0;
 
                         Autodesk.Revit.DB.IndependentTag indep4 = this.document.Create.NewTag(this.view, fiWin.Key, false, tgmode, tgoro, fiWin.Value);
                         indep4.ChangeTypeId(winTag.Id);
