@@ -343,9 +343,9 @@ namespace PodlahyvMistnosti
 
 			FilteredElementCollector col = new FilteredElementCollector(document);
 
-			// The collector is filtered only when pElem is a Floor; for any other element it has
-			// no filter applied.
-			if (pElem is Floor)
+			// The collector is filtered for the floor and for every floor or ceiling the search
+			// reaches from it.
+			if (pElem is CeilingAndFloor)
 			{
 				BoundingBoxIntersectsFilter bbif = new BoundingBoxIntersectsFilter(myOutLn);
 				ElementClassFilter floorFilter = new ElementClassFilter(typeof(Floor));
