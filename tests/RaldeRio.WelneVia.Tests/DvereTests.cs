@@ -87,6 +87,12 @@ namespace RaldeRio.WelneVia.Tests
         }
 
         [Fact]
+        public void WallInfoFailure_RemovesTheGroupWarnings_AndLetsTheTransactionCommit()
+        {
+            Assert.Equal(FailureProcessingResult.Continue, new Dvere.clsWallInfoFailure().PreprocessFailures(new FailuresAccessor()));
+        }
+
+        [Fact]
         public void Setup_ChangesTheTextOfTheLabels()
         {
             var doc = Models.Open(Plans);

@@ -28,9 +28,9 @@ namespace Dvere
                     failuresAccessor.DeleteWarning(failure);
             }
 
-            // After deleting the group warnings, this result asks Revit to roll back the
-            // transaction rather than commit it.
-            return FailureProcessingResult.ProceedWithRollBack;
+            // After deleting the group warnings, this result lets Revit go on and commit the
+            // transaction.
+            return FailureProcessingResult.Continue;
         }
     }
 }
