@@ -51,5 +51,24 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Equal("D2", doc.GetElement(new ElementId(301)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString());
             Assert.Contains(Answers.Logged, l => l.Contains("999-Gone"));
         }
+
+        [Fact]
+        public void ImportSchedule_ARowThatCannotBeWritten_IsNamedToTheUser()
+        {
+            var doc = Models.Open(Doors);
+            string xlsx = Path.Combine(Path.GetDirectoryName(doc.PathName), "doors.xlsx");
+            using (var excel = new ExcelPackage(new FileInfo(xlsx)))
+            {
+                var rows = new[] { new object[] { "Mark/Label/1", "CS_SCHEDULEID/2", "CS_SCHEDULETYPEID/3" }, new object[] { "Mark/Label", "CS_SCHEDULEID", "CS_SCHEDULETYPEID" },
+                                   new object[] { "D1-new", 300, 120 }, new object[] { "D9", 399, 120 } };   // door 399 was deleted since the export
+                var sheet = excel.Workbook.Worksheets.Add("500-Doors");
+                for (int r = 0; r < rows.Length; r++) for (int c = 0; c < 3; c++) sheet.Cells[r + 1, c + 1].Value = rows[r][c];
+                excel.Save();
+            }
+            Choose(xlsx);
+            Assert.Equal(Result.Succeeded, Models.Run("WelneVia.CommandImportSchedule", doc));
+            Assert.Equal("D1-new", doc.GetElement(new ElementId(300)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString());
+            Assert.Contains(Answers.Logged, l => l.Contains("500-Doors: 4") && !l.Contains(": 2"));
+        }
     }
 }

@@ -31,9 +31,12 @@ namespace WelneVia
         public UIDocument uiDoc;
         public Autodesk.Revit.DB.Document doc;
         public Autodesk.Revit.DB.View view;
+        // "sheet: row" of each row that could not be written, named to the user at the end.
+        private List<string> notImported = new List<string>();
         /// <summary>
         /// The whole import runs in one transaction. Sheets that cannot be matched are skipped with
-        /// a message, and the changes from all other sheets are committed together.
+        /// a message, rows that cannot be written are named in one message, and the changes from
+        /// all other sheets and rows are committed together.
         /// </summary>
         public Result Execute(ExternalCommandData commandData, ref string message, Autodesk.Revit.DB.ElementSet elements)
         {
@@ -131,6 +134,10 @@ namespace WelneVia
                 }
 
             }
+            if (notImported.Count > 0)
+            {
+                System.Windows.Forms.MessageBox.Show("Unable to import rows " + string.Join(", ", notImported.Distinct()));
+            }
             trs.Commit();
             return Result.Succeeded;
         }
@@ -153,7 +160,7 @@ namespace WelneVia
         /// Walks the data rows from startRow until a cell read throws or row 100000 is reached.
         /// Empty value cells are skipped. The columnID column holds the element id, columnID+1 the
         /// type id and columnID+2 an optional original element id. Any exception inside a row skips
-        /// only that row.
+        /// only that row, which is added to notImported.
         /// </summary>
         private void updateValueParam(ViewSchedule vs, KeyValuePair<int, string> column, ExcelWorksheet sheet, int startRow, ElementId paramID, int columnID, TableSectionData tsd)
         {
@@ -174,6 +181,11 @@ namespace WelneVia
                 {
                     string newValue = sheet.Cells[i, column.Key].Value.ToString();
                     string id = (sheet.Cells[i, columnID].Value).ToString();
+                    // A heading row of the schedule's body holds no element.
+                    if (id.Contains("CS_SCHEDULEID"))
+                    {
+                        continue;
+                    }
                     string elementTypeID = sheet.Cells[i, columnID + 1].Value.ToString();
                     string originalElementID = "-1";
                     if (sheet.Cells[i, columnID + 2].Value != null)
@@ -278,7 +290,7 @@ namespace WelneVia
                 }
                 catch
                 {
-
+                    notImported.Add(sheet.Name + ": " + i);
                 }
             }
 
