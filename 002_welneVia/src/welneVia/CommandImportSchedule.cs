@@ -134,6 +134,7 @@ namespace WelneVia
                 }
 
             }
+            excelPackage.Dispose();
             if (notImported.Count > 0)
             {
                 System.Windows.Forms.MessageBox.Show("Unable to import rows " + string.Join(", ", notImported.Distinct()));
