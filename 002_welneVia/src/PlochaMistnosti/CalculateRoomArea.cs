@@ -286,10 +286,9 @@ namespace PlochaMistnosti
                                 {
                                     curve = curve.CreateTransformed(geomInstance.Transform);
 
-                                    // Both points come from end point 0. The extent is therefore
-                                    // built from curve start points only.
+                                    // The extent is built from both end points of each curve.
                                     var pt1 = curve.GetEndPoint(0);
-                                    var pt2 = curve.GetEndPoint(0);
+                                    var pt2 = curve.GetEndPoint(1);
                                     if (pt1.X > maxx) maxx = pt1.X;
                                     if (pt1.X < minx) minx = pt1.X;
 
