@@ -68,10 +68,10 @@ namespace TimeCount
                     DataFormat df = Application.timerLog[info.projectID];
                     timeDetailForm.cbEnabled.Checked = info.trackingEnabled;
                     timeDetailForm.txtTime.Text = info.delayTimeCounter.ToString();
-                    int sec = df.timeSpend.Seconds;
-                    if (df.timeSpend.Milliseconds > 500)
-                        sec++;
-                    timeDetailForm.lblTotalTime.Text = df.timeSpend.Days.ToString("00")+ ":"+ df.timeSpend.Hours.ToString("00") + ":" + df.timeSpend.Minutes.ToString("00") + ":" + sec.ToString("00");
+                    TimeSpan total = df.timeSpend;
+                    if (total.Milliseconds > 500)
+                        total = total.Add(TimeSpan.FromSeconds(1));
+                    timeDetailForm.lblTotalTime.Text = total.Days.ToString("00")+ ":"+ total.Hours.ToString("00") + ":" + total.Minutes.ToString("00") + ":" + total.Seconds.ToString("00");
                     DataTable dt = new DataTable();
                     dt.Columns.Add("startTime");
                     dt.Columns.Add("timeSpend");
@@ -80,10 +80,10 @@ namespace TimeCount
                     {
                         DataRow r = dt.NewRow();
                         r["startTime"] = s.Value.startWorkingTime.ToShortDateString() + " " + s.Value.startWorkingTime.ToLongTimeString();
-                        int sec1 = s.Value.timeSpend.Seconds;
-                        if (s.Value.timeSpend.Milliseconds > 500)
-                            sec1++;
-                        r["timeSpend"] = ((int)s.Value.timeSpend.TotalHours).ToString("00")+":"+ s.Value.timeSpend.Minutes.ToString("00") +":"+ sec1.ToString("00");
+                        TimeSpan spend = s.Value.timeSpend;
+                        if (spend.Milliseconds > 500)
+                            spend = spend.Add(TimeSpan.FromSeconds(1));
+                        r["timeSpend"] = ((int)spend.TotalHours).ToString("00")+":"+ spend.Minutes.ToString("00") +":"+ spend.Seconds.ToString("00");
                         r["operationPerformed"] = s.Value.operationPerformed.ToString();
                         dt.Rows.Add(r);
                     }
