@@ -205,8 +205,9 @@ namespace RevitTest2015
         {
             String originalFile = app.SharedParametersFilename;
             // GetTempFileName itself creates an empty .tmp file. The name with ".txt" appended is
-            // a second file, which is created empty on the next line.
-            String tempFile = System.IO.Path.GetTempFileName() + ".txt";
+            // a second file, which is created empty on the next line. Both are deleted below.
+            String tempName = System.IO.Path.GetTempFileName();
+            String tempFile = tempName + ".txt";
             using(File.Create(tempFile))
             {
 
@@ -220,6 +221,7 @@ namespace RevitTest2015
             // after its temporary file is deleted.
             app.SharedParametersFilename = originalFile;
             System.IO.File.Delete(tempFile);
+            System.IO.File.Delete(tempName);
             Binding myBinding = app.Create.NewTypeBinding(cats);
             if (inst) myBinding = app.Create.NewInstanceBinding(cats);
 
