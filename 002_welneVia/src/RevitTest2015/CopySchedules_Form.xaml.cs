@@ -187,11 +187,14 @@ namespace RevitTest2015 {
                             }
                         } catch {
                             System.Windows.MessageBox.Show ( "Element \"" + item2.Name + "\" from table \"" + ss.Name + "\" does not contain ID. Schedule cannot be imported back to Revit" );
+                            tryagain = true;
                             break;
                         }
                     }
 
+                    // The schedule is skipped and its field changes are undone.
                     if ( tryagain ) {
+                        t.RollBack ();
                         continue;
                     }
 
