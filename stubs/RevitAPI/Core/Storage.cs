@@ -25,13 +25,15 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public SchemaBuilder SetSchemaName(string n) { s.SchemaName = n; return this; }
         public SchemaBuilder SetVendorId(string v) => this;
         public SchemaBuilder SetReadAccessLevel(AccessLevel a) => this;
-        public SchemaBuilder SetWriteAccessLevel(AccessLevel a) => this;
+        AccessLevel write;
+        public SchemaBuilder SetWriteAccessLevel(AccessLevel a) { write = a; return this; }
         FieldBuilder Add(string n, Type t, ContainerType c) { var f = new Field { FieldName = n, ValueType = t, ContainerType = c, Schema = s }; s.Fields.Add(f); return new FieldBuilder(f); }
         public FieldBuilder AddSimpleField(string name, Type t) => Add(name, t, ContainerType.Simple);
         public FieldBuilder AddArrayField(string name, Type t) => Add(name, t, ContainerType.Array);
         public Schema Finish()
         {
             if (Schema.All.ContainsKey(s.GUID)) throw new Autodesk.Revit.Exceptions.InvalidOperationException("A schema with this GUID already exists.");
+            if (write == AccessLevel.Application) throw new Autodesk.Revit.Exceptions.InvalidOperationException("Application write access needs an application GUID, and none is set.");
             return Schema.All[s.GUID] = s;
         }
     }

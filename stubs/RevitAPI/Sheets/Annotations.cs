@@ -51,7 +51,12 @@ namespace Autodesk.Revit.DB
             return true;
         }
     }
-    public partial class GroupType { internal List<ElementId> Template = new List<ElementId>(); internal XYZ Origin = XYZ.Zero; }
+    public partial class GroupType
+    {
+        internal List<ElementId> Template = new List<ElementId>(); internal XYZ Origin = XYZ.Zero;
+        /// <summary>Unique among the document's group types.</summary>
+        public override string Name { get => base.Name; set { if (Document != null && Document.AllElements.OfType<GroupType>().Any(t => t != this && t.Name == value)) throw new Autodesk.Revit.Exceptions.ArgumentException("The name is already in use."); base.Name = value; } }
+    }
     public partial class Group
     {
         /// <summary>The members' boxes together (the group's point when it has none).</summary>
@@ -116,9 +121,10 @@ namespace Autodesk.Revit.Creation
 
     public partial class Document
     {
-        /// <summary>A text note in the view at origin, of the document's first text type.</summary>
+        /// <summary>A text note in the view at origin, of the document's first text type; its base direction lies in the view plane.</summary>
         public TextNote NewTextNote(View view, XYZ origin, XYZ baseVec, XYZ upVec, double lineWidth, TextAlignFlags align, string text)
         {
+            if (System.Math.Abs(baseVec.DotProduct(view.ViewDirection)) > 1e-9) throw new Autodesk.Revit.Exceptions.ArgumentException("The base direction is not in the view plane.");
             var note = Doc.AddElement(new TextNote { Name = text, Category = Category.Of(BuiltInCategory.OST_TextNotes), OwnerViewId = view.Id, Location = new LocationPoint(origin) });
             note.Text = text; note.Width = lineWidth;
             var type = Doc.AllElements.OfType<TextNoteType>().FirstOrDefault();
