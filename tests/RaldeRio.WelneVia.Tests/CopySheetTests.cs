@@ -59,6 +59,27 @@ namespace RaldeRio.WelneVia.Tests
         }
 
         [Fact]
+        public void CopySheet_ASheetWithoutATitleBlock_IsCopiedWithoutOne()
+        {
+            var doc = Models.Open(Sheets);
+            Forms.Answer("CopySheetForm", f =>
+            {
+                ((DataGridView)Forms.Find(f, "dgVykresy")).Rows[0].Cells["Select"].Value = true;
+                Forms.Set(f, "txtPrefix", "N-");
+                Forms.Set(f, "txtprefixSheet", "N ");
+                Forms.Set(f, "txtSheetPrefix", "B");
+                Forms.Set(f, "txtSheetNum", "201");
+                Forms.Set(f, "click", "btnCopy");
+            });
+            Assert.Equal(Result.Succeeded, Models.Run("CopySheet.CopySheetCommand", doc));
+
+            var copy = doc.AllElements.OfType<ViewSheet>().Single(s => s.Id.IntegerValue >= 1000);
+            Assert.Equal("N Details", copy.Name);
+            Assert.Equal("B201", copy.SheetNumber);
+            Assert.DoesNotContain(doc.AllElements.OfType<FamilyInstance>(), e => e.OwnerViewId == copy.Id);
+        }
+
+        [Fact]
         public void CopySheet_WithoutAViewPrefix_ShowsTheErrorAndCopiesNothing()
         {
             var doc = Models.Open(Sheets);

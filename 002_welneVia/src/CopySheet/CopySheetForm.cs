@@ -183,8 +183,8 @@ namespace CopySheet
                 }
                 int pocet = int.Parse(txtSheetNum.Text);
                 // All selected sheets are made inside this one transaction. Nothing is kept unless
-                // the loop finishes and reaches the commit.
-                Transaction t = new Transaction(uidoc.Document, "typ podlahy");
+                // the loop finishes and reaches the commit; an exception rolls it back.
+                using Transaction t = new Transaction(uidoc.Document, "typ podlahy");
                 t.Start();
 
                 foreach (DataGridViewRow row in dgVykresy.Rows)
@@ -204,8 +204,10 @@ namespace CopySheet
                             ViewSheet sheet = document.GetElement(new ElementId(int.Parse(row.Cells["ID"].Value.ToString()))) as ViewSheet;
                             DataGridViewComboBoxCell rozpiska = row.Cells["Rozpiska"] as DataGridViewComboBoxCell;
 
-                            Element rozp = document.GetElement(new ElementId(int.Parse(rozpiska.Value.ToString())));
-                            ViewSheet viewSheet = ViewSheet.Create(document, rozp.Id);
+                            // A sheet without a title block leaves its combo cell empty, and its copy
+                            // gets none either.
+                            Element rozp = rozpiska.Value == null || rozpiska.Value.ToString() == "" ? null : document.GetElement(new ElementId(int.Parse(rozpiska.Value.ToString())));
+                            ViewSheet viewSheet = ViewSheet.Create(document, rozp == null ? ElementId.InvalidElementId : rozp.Id);
                             //zarovnám rozpisky k sobě
 
                             ElementClassFilter filtes = new ElementClassFilter(typeof(FamilyInstance));
