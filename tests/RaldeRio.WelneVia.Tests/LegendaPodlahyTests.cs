@@ -56,6 +56,27 @@ namespace RaldeRio.WelneVia.Tests
         }
 
         [Fact]
+        public void CreateLegend_OnMoreViews_DrawsEachViewFromItsOwnTemplate()
+        {
+            var doc = Models.Open(Floors);
+            Forms.Answer("ListOfFloors", f =>
+            {
+                foreach (DataGridViewRow row in ((ListOfFloors)f).dataGridView.Rows) row.Selected = true;
+                Forms.Set(f, "cbMoreViews", "true");
+                Forms.Set(f, "cbRadky", "#0");
+                Forms.Set(f, "cbSloupce", "#0");
+                Forms.Set(f, "click", "btnGenerate");
+            });
+            Assert.Equal(Result.Succeeded, Models.Run("LegendaPodlahy.CreateLegend", doc));
+
+            var legends = doc.AllElements.OfType<Autodesk.Revit.DB.View>().Where(v => v.ViewType == ViewType.Legend).ToList();
+            Assert.Equal(new[] { "Legend 1", "Legend 12" }, legends.Select(v => v.Name));
+            string mm(double feet) => Utils.getUnit(feet);
+            Assert.Equal(new[] { "Concrete", "Screed", "Slab 200", mm(0.164), mm(0.656) }.OrderBy(t => t), Models.Notes(doc, 101));
+            Assert.Equal(new[] { "Screed", "Terrace", mm(0.1) }.OrderBy(t => t), Models.Notes(doc, legends[1].Id.IntegerValue));
+        }
+
+        [Fact]
         public void CreateLegend_InALegendWithoutATemplateGroup_SaysSoAndDrawsNothing()
         {
             var doc = Models.Open(Floors.Replace("OST_IOSDetailGroups", "OST_Levels"));

@@ -203,12 +203,19 @@ namespace LegendaPodlahy
 				// grid gives ceil(25/12) = 3 views.
 				double viewCount = Math.Ceiling(frmFloors.dataGridView.SelectedRows.Count / (rows1 * cols));
 				if (viewCount > 1) {
+					// The extra views are copied from an untouched copy of the original, made before
+					// the first pass deletes the original's template group and draws its samples.
+					// That copy is deleted when all views are done.
+					Transaction dupOriginal = new Transaction(document, "generate legend");
+					dupOriginal.Start();
+					currentView = document.GetElement(view.Duplicate(ViewDuplicateOption.WithDetailing)) as View;
+					dupOriginal.Commit();
 					for (int i = 0; i < viewCount; i++) {
 						if (i != 0) {
 
-							// Each extra view is a copy of the original with detailing, so it gets
-							// its own template group. Its name is the original name plus i+1, e.g.
-							// "Legend2".
+							// Each extra view is a copy of the untouched copy with detailing, so it
+							// gets its own template group. Its name is the original name plus i+1,
+							// e.g. "Legend2".
 							Transaction dupWithDetailing = new Transaction(document, "generate legend");
 							dupWithDetailing.Start();
 
@@ -224,6 +231,10 @@ namespace LegendaPodlahy
 							generateLegend(view, frmFloors);
 						}
 					}
+					Transaction deleteOriginal = new Transaction(document, "generate legend");
+					deleteOriginal.Start();
+					document.Delete(currentView.Id);
+					deleteOriginal.Commit();
 
 				}
 				else {
@@ -244,7 +255,8 @@ namespace LegendaPodlahy
 		{
 			uiDoc.ActiveView = v;
 
-			Transaction resourcesTransaction = new Transaction(document, "generate legend");
+			// An exception leaves the method through the using, which rolls the transaction back.
+			using Transaction resourcesTransaction = new Transaction(document, "generate legend");
 			resourcesTransaction.Start();
 
 
@@ -515,11 +527,12 @@ namespace LegendaPodlahy
 						//get the name
 						Parameter dsc = floorType.get_Parameter(BuiltInParameter.ALL_MODEL_TYPE_NAME);
 						if (dsc != null) {
-							Element eLeme = document.GetElement(dsc.AsElementId());
+							// The type name is held as text.
+							String eLeme = dsc.AsString();
 
 							if (eLeme != null) {
 
-								TextNote tnLayerDescription = document.Create.NewTextNote(v, nextPoint, v.RightDirection, v.UpDirection, 10, TextAlignFlags.TEF_ALIGN_LEFT, eLeme.Name);
+								TextNote tnLayerDescription = document.Create.NewTextNote(v, nextPoint, v.RightDirection, v.UpDirection, 10, TextAlignFlags.TEF_ALIGN_LEFT, eLeme);
 								tnLayerDescription.TextNoteType = textNoteTypeToApply;
 								tnLayerDescription.Width = 15 / scale;
 							}
