@@ -349,7 +349,7 @@ namespace PopisSkladby
                                     CompoundStructureLayer i = cel;
                                     string conv3 = Utils.getUnit(i.Width);
                                     // Create notetext layer width
-                                    tn = doc.Create.NewTextNote(currView, biga[count2].Add(currView.RightDirection.Multiply(18.0 * stepForPrior)), currView.ViewDirection, currView.UpDirection, textThick, TextAlignFlags.TEF_ALIGN_RIGHT, conv3);
+                                    tn = doc.Create.NewTextNote(currView, biga[count2].Add(currView.RightDirection.Multiply(18.0 * stepForPrior)), currView.RightDirection, currView.UpDirection, textThick, TextAlignFlags.TEF_ALIGN_RIGHT, conv3);
 
                                     tn.Width = 6 * stepForPrior;
                                     tn.TextNoteType = curTNT;

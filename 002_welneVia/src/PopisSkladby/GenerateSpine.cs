@@ -193,7 +193,7 @@ namespace PopisSkladby
                         string unit = Utils.getUnit(compoundStructureLayer2.Width);
                         // Width column sits 18 rows to the right of the name, right-aligned in a
                         // 7-row-wide box, ending at 25 rows from the row start.
-                        TextNote textNote = document.Create.NewTextNote(view, list5[num2].Add(view.RightDirection.Multiply(18.0 * num)), view.ViewDirection, view.UpDirection, lineWidth, TextAlignFlags.TEF_ALIGN_RIGHT, unit);
+                        TextNote textNote = document.Create.NewTextNote(view, list5[num2].Add(view.RightDirection.Multiply(18.0 * num)), view.RightDirection, view.UpDirection, lineWidth, TextAlignFlags.TEF_ALIGN_RIGHT, unit);
                         textNote.Width = 7.0 * num;
                         textNote.TextNoteType = textNoteType;
                         list4.Add(textNote.Id);
