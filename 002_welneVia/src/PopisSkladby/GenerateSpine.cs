@@ -253,7 +253,7 @@ namespace PopisSkladby
                 // session.
                 Autodesk.Revit.DB.ExtensibleStorage.SchemaBuilder schemaBuilder = new Autodesk.Revit.DB.ExtensibleStorage.SchemaBuilder(Guid.NewGuid());
                 schemaBuilder.SetReadAccessLevel(Autodesk.Revit.DB.ExtensibleStorage.AccessLevel.Vendor);
-                schemaBuilder.SetWriteAccessLevel(Autodesk.Revit.DB.ExtensibleStorage.AccessLevel.Application);
+                schemaBuilder.SetWriteAccessLevel(Autodesk.Revit.DB.ExtensibleStorage.AccessLevel.Vendor);
                 schemaBuilder.SetVendorId("BRIVEREN");
                 Autodesk.Revit.DB.ExtensibleStorage.FieldBuilder fieldBuilder = schemaBuilder.AddSimpleField("StartLocation", typeof(XYZ));
                 fieldBuilder.SetUnitType(UnitType.UT_Custom);
