@@ -43,6 +43,19 @@ namespace RaldeRio.WelneVia.Tests
         }
 
         [Fact]
+        public void Commands_TwoWallsOfOneTypeInOneView_GetALabelEach()
+        {
+            var doc = Models.Open(Walls + "<element id='201' class='Wall' category='OST_Walls' name='Brick 300' type='130'><line from='0 30 0' to='20 30 0' /></element>");
+            Answers.Pick(new ElementId(200), new XYZ(10, 0, 0));
+            Assert.Equal(Result.Succeeded, Models.Run("PopisSkladby.Commands", doc));
+            Answers.Pick(new ElementId(201), new XYZ(10, 30, 0));
+            Assert.Equal(Result.Succeeded, Models.Run("PopisSkladby.Commands", doc));
+
+            Assert.Equal(new[] { "CS Popis Skladby - Brick 300 - Level 1", "CS Popis Skladby - Brick 300 - Level 1 (2)" },
+                doc.AllElements.OfType<Group>().Select(g => g.GroupType.Name).OrderBy(n => n));
+        }
+
+        [Fact]
         public void Commands_InA3DView_SaysSoAndLabelsNothing()
         {
             var doc = Models.Open(Walls, activeView: "102");

@@ -373,9 +373,6 @@ namespace PopisSkladby
                             FilteredElementCollector col = new FilteredElementCollector(data.GetDocument());
                             col.WherePasses(classFilter);
                             newGroup = col.Last() as Group;
-                            // The group type name combines the host element and view names, giving
-                            // each label its own type.
-                            newGroup.GroupType.Name = "CS Popis Skladby - " + touchingElement.Name + " - " + viewTouchingElementInView.Name;
                             GenerateSpine.StoreDataInGroup(newGroup, currentSpineStartPoint, touchingElement.Id, lastGeneratedLine, GenerateSpine.touchingElements);
                             // The old group is dissolved and its members and type are deleted only
                             // after the new group holds the data, so the label is never left
@@ -383,6 +380,15 @@ namespace PopisSkladby
                             ICollection<ElementId> oldGroupMember = spineGroup.UngroupMembers();
                             doc.Delete(oldGroupMember);
                             doc.Delete(typeId);
+                            // The group type name combines the host element and view names. It is set
+                            // once the old type is gone, as type names must be unique; a further label
+                            // of that name gets a number, as in GenerateSpine.
+                            string groupTypeName = "CS Popis Skladby - " + touchingElement.Name + " - " + viewTouchingElementInView.Name;
+                            for (int n = 2; new FilteredElementCollector(doc).OfClass(typeof(GroupType)).Any(p => p.Name == groupTypeName); n++)
+                            {
+                                groupTypeName = "CS Popis Skladby - " + touchingElement.Name + " - " + viewTouchingElementInView.Name + " (" + n + ")";
+                            }
+                            newGroup.GroupType.Name = groupTypeName;
                             doc.Regenerate();
 
                         }

@@ -219,9 +219,15 @@ namespace PopisSkladby
                 }
                 if (group != null)
                 {
-                    // The group type name includes the element and view names so each label's type
-                    // has its own name.
-                    group.GroupType.Name = "CS Popis Skladby - " + pElem.Name + " - " + view.Name;
+                    // The group type name includes the element and view names. Type names must be
+                    // unique, so a further label of that element type in that view gets a number,
+                    // e.g. "CS Popis Skladby - Brick 300 - Level 1 (2)".
+                    string name = "CS Popis Skladby - " + pElem.Name + " - " + view.Name;
+                    for (int n = 2; new FilteredElementCollector(document).OfClass(typeof(GroupType)).Any(p => p.Name == name); n++)
+                    {
+                        name = "CS Popis Skladby - " + pElem.Name + " - " + view.Name + " (" + n + ")";
+                    }
+                    group.GroupType.Name = name;
                     StoreDataInGroup(group, origin, pElem.Id, elementId, touchingElements);
                 }
                 // When an existing label is being replaced, its members and its group type are
