@@ -367,6 +367,9 @@ namespace PopisSkladby
                             }
                             catch (Exception)
                             {
+                                // A failed group stops the rebuild, so no other group takes the
+                                // label data and the old label stays.
+                                throw;
                             }
 
                             ElementClassFilter classFilter = new ElementClassFilter(typeof(Group));

@@ -203,12 +203,13 @@ namespace PopisSkladby
                 Group group = null;
                 try
                 {
-                    // If group creation fails, the newest group in the document is used in its
-                    // place.
+                    // If group creation fails, the error goes on to the command, so no other group
+                    // is taken for the label.
                     group = document.Create.NewGroup(list4);
                 }
                 catch
                 {
+                    throw;
                 }
                 if (group == null)
                 {
