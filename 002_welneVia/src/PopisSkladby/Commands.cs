@@ -59,8 +59,8 @@ namespace PopisSkladby
 			}
 
 			// The transaction is opened before picking so GenerateSpine can change the document;
-			// it is committed on every path.
-			Transaction tran = new Transaction(document, "spine");
+			// it is committed on every path, and an exception rolls it back.
+			using Transaction tran = new Transaction(document, "spine");
 			tran.Start();
 
 			Reference pickedObj = null;
