@@ -53,7 +53,7 @@ Partial Public Class DWG_Export_FORM
 	End Sub
 
 	''' <summary>
-	''' Empty until the selection dialog has been used.
+	''' Empty until the selection dialog has been closed with OK.
 	''' </summary>
 	Public ReadOnly Property P_my_CheckedViewSET() As ViewSet
 		Get
@@ -81,12 +81,12 @@ Partial Public Class DWG_Export_FORM
 			.SetFormValue(my_commandData)
 			.ShowDialog()
 		End With
+		' Both sets are replaced only when the selection dialog closes with OK; a cancel keeps the
+		' earlier choice.
 		If DWG_ExportSelection_FORM_instance.DialogResult = System.Windows.Forms.DialogResult.OK Then
+			my_CheckedViewSET = DWG_ExportSelection_FORM_instance.P_my_CheckedViewSET
+			my_CheckedSheetSET = DWG_ExportSelection_FORM_instance.P_my_CheckedSheetSET
 		End If
-
-		' Both sets are replaced each time the selection dialog closes, whatever its result.
-		my_CheckedViewSET = DWG_ExportSelection_FORM_instance.P_my_CheckedViewSET
-		my_CheckedSheetSET = DWG_ExportSelection_FORM_instance.P_my_CheckedSheetSET
 	End Sub
 
 	Sub Button_FolderClick(ByVal sender As Object, ByVal e As EventArgs)
