@@ -87,6 +87,7 @@ Partial Public Class DWG_Export_FORM
 			my_CheckedViewSET = DWG_ExportSelection_FORM_instance.P_my_CheckedViewSET
 			my_CheckedSheetSET = DWG_ExportSelection_FORM_instance.P_my_CheckedSheetSET
 		End If
+		DWG_ExportSelection_FORM_instance.Dispose()
 	End Sub
 
 	Sub Button_FolderClick(ByVal sender As Object, ByVal e As EventArgs)

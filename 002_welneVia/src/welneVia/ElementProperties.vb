@@ -68,6 +68,7 @@ Namespace welneVia
                 With FORM
                     .SetFormValue(str_1, str_2, str_3, str_4, str_5)
                     .ShowDialog()
+                    .Dispose()
                 End With
             Next elem
 

@@ -225,9 +225,11 @@ CreateNewForm_BIM360_MEP_QTO_ROOMs:
                     myFUNCTION_MsgBox("2008_NoDWGsWereSelected", vbExclamation)
                     ' With nothing selected, a new form is built from the same entries and shown
                     ' again until the user deletes or cancels.
+                    myManageImportedCAD_FORM.Dispose()
                     GoTo CreateNewForm_BIM360_MEP_QTO_ROOMs
                 End If
             End If
+            myManageImportedCAD_FORM.Dispose()
         Else
             myFUNCTION_MsgBox("2007_NoDWGsWereFound", vbInformation)
             GoTo NoKeyExit
