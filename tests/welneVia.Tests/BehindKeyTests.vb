@@ -234,8 +234,18 @@ Public Class BehindKeyTests
     Public Sub DWG_file_name_is_built_from_the_settings_without_invalid_characters()
         Dim doc As Document = TestModel.Load()
         Dim settings As Array = welneVia.xmlRead_Parameter(False, 8)
-        Assert.Equal("A101 - Plan", welneVia.myFUNCTION_xmlParameterNameValue(1, settings, doc.Element(New ElementId(102)), Today))
+        Assert.Equal("A101-Plan", welneVia.myFUNCTION_xmlParameterNameValue(1, settings, doc.Element(New ElementId(102)), Today))
         Assert.Equal({"1", "C:\welneVia_DWGexport", "DWG_2007", "4", "1", "1"}, Enumerable.Range(1, 6).Select(Function(i) CStr(welneVia.xmlRead_Parameter(False, 6)(i, 1))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub DWG_file_name_drops_the_quotes_of_a_parameter_value()
+        Dim doc As Document = TestModel.Load()
+        Dim sheet As Element = doc.Element(New ElementId(102))
+        sheet.LookupParameter("Sheet Name").Set("Plan ""B""")
+        Dim settings As Array = welneVia.xmlRead_Parameter(False, 8)
+        Assert.Equal("A101-PlanB", welneVia.myFUNCTION_xmlParameterNameValue(1, settings, sheet, Today))
+        Assert.Equal("A101 - Plan B", Call_(New welneVia.DWG_Export, GetType(welneVia.DWG_Export), "myFUNCTION_xmlParameterNameValue", 1, settings, sheet, Today))
     End Sub
 
 End Class

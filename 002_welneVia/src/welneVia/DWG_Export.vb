@@ -463,7 +463,7 @@ Continue_Replacement_First:
 
         Select Case Type
             Case 1
-                strToCheck = "\/:*?<>|"
+                strToCheck = "\/:*?""<>|"
             Case 2
                 strToCheck = "\:{}[];<>?'~"
         End Select

@@ -144,14 +144,14 @@ Public Module DWG_a_Modules
             Case Else
         End Select
 
-        ' Any Type other than 1 or 2 leaves ThisChar empty, so no characters are removed.
+        ' Any Type other than 1 or 2 leaves ThisChar empty, so only spaces and quotes are removed.
         For temp_i = 1 To Len(ThisChar)
             ToCheck_org = Replace(ToCheck_org, Mid(ThisChar, temp_i, 1), "")
         Next
 
-        ToCheck_ = Replace(ToCheck, " ", "")
+        ToCheck_org = Replace(ToCheck_org, " ", "")
 
-        ToCheck_ = Replace(ToCheck, Chr(34), "")
+        ToCheck_org = Replace(ToCheck_org, Chr(34), "")
         ToCheck_ = ToCheck_org
 
         myFUNCTION_RemoveInvChar = ToCheck_
