@@ -272,8 +272,8 @@ Err_Handler:
             my_Type = my_Element.ObjectType
             If Not my_Type Is Nothing Then
                 Dim symbolParam As Parameter = my_Type.Parameter(CType(-1002003, BuiltInParameter))
-                Dim myStorageType As StorageType = symbolParam.StorageType
-                If myStorageType = StorageType.Integer Then
+                Dim myStorageType As StorageType = If(symbolParam Is Nothing, StorageType.None, symbolParam.StorageType)
+                If myStorageType = StorageType.String Then
                     Dim stringValue As String = symbolParam.AsString
                     strName = stringValue
                     Dim strFind As String = "xxx"
