@@ -85,6 +85,21 @@ Public Class BehindKeyTests
     End Sub
 
     <Fact>
+    Public Sub Shared_parameters_with_no_file_set_keep_the_definitions_of_the_default_file()
+        Dim doc As Document = TestModel.Load()
+        Dim defaultFile As String = "..\welneVia_SharedParameters.txt"
+        File.WriteAllText(defaultFile, String.Join(vbTab, "GROUP", "1", "My_Group") & vbCrLf & String.Join(vbTab, "PARAM", Guid.NewGuid().ToString(), "My_Param", "TEXT", "", "1", "1") & vbCrLf)
+        Try
+            doc.Application.SharedParametersFilename = ""
+            Dim cmd As New welneVia.CreateSharedParameter
+            Call_(cmd, cmd.GetType(), "myFUNCTION_CreateSharedParameterFile", TestModel.CommandData(doc), New Boolean(16) {})
+            Assert.Contains("My_Param", File.ReadAllText(defaultFile))
+        Finally
+            File.Delete(defaultFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Renumbering_closes_the_gaps_and_skips_marks_that_are_no_numbers()
         Dim doc As Document = TestModel.Load()
         Dim doors As New ElementSet

@@ -466,9 +466,10 @@ SkipParameter:
 
         'This part will create the default shared parameters file
         Dim myStream As System.IO.StreamWriter
-        ' The path is relative to the process working directory, and StreamWriter overwrites a
-        ' file already there. This also runs when a configured file exists but cannot be opened.
-        myStream = New System.IO.StreamWriter("..\welneVia_SharedParameters.txt")
+        ' The path is relative to the process working directory; StreamWriter appends, so a file
+        ' already there keeps its definitions. This also runs when a configured file exists but
+        ' cannot be opened.
+        myStream = New System.IO.StreamWriter("..\welneVia_SharedParameters.txt", True)
         myStream.Close()
         ' This changes the shared parameters file setting for the whole application, not just this
         ' document.
