@@ -115,7 +115,7 @@ Public Class CreateSharedParameter
         End If
 
         'Create Files and Parameters
-        myFUNCTION_CreateSharedParameterFile(commandData, CheckResult)
+        If myFUNCTION_CreateSharedParameterFile(commandData, CheckResult) <> 0 Then Return Autodesk.Revit.UI.Result.Failed
         myFUNCTION_MsgBox("2022_SharedParametersCreated", MsgBoxStyle.Information)
 
         Return Autodesk.Revit.UI.Result.Succeeded
@@ -415,17 +415,18 @@ FExit:
 
                 'Bind parameters
                 On Error GoTo 0
-                ' Resume Next stays in force for the rest of this function. A failing statement in
-                ' any later definition or binding is passed over instead of reaching the handler
-                ' in Execute, and only this one error number is reported and cleared.
+                ' Resume Next holds for the Insert alone: an error there is reported and the
+                ' function returns -1. The handler is switched off again after it, so a failing
+                ' statement in a later definition or binding reaches the handler in Execute.
                 On Error Resume Next
                 Document.ParameterBindings.Insert(myDefinition, myBinding)
-                If Err.Number = -2147467261 Then
+                If Err.Number <> 0 Then
                     MsgBox("Unable to create shared parameters. Please try again." & vbCrLf & vbCrLf & _
                     "Sequence : " & VariableId & vbCrLf & _
                     "Parameter: " & my_ParameterName)
-                    Err.Clear()
+                    Return -1
                 End If
+                On Error GoTo 0
 
 SkipParameter:
             Next VariableId
