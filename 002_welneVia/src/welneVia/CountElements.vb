@@ -132,7 +132,7 @@ ErrorHandler:
 		Select Case Err.Number
 			Case 91
 				ErrorAnswer = MsgBox("Unable to count element. Please report this error." & vbCrLf & vbCrLf & "Element ID: " _
-				& thisElement.Id.IntegerValue & vbCrLf & "Error:      " & Err.Number & " - " & Err.Description _
+				& If(thisElement Is Nothing, "", CStr(thisElement.Id.IntegerValue)) & vbCrLf & "Error:      " & Err.Number & " - " & Err.Description _
 				& vbCrLf & vbCrLf & "Continue?", MsgBoxStyle.OkCancel)
 				If ErrorAnswer = MsgBoxResult.Ok Then
 					Resume Next

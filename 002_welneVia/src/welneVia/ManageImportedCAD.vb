@@ -182,6 +182,8 @@ Public Class ManageImportedCAD
             End Select
 
         End While
+        ' Past the scan no element is handled, so an error reports no Id.
+        rvtElem = Nothing
 
         If i_Entry > 0 Then
 
@@ -248,7 +250,7 @@ ErrorExit:
             Case Else
                 MsgBox("Unable to handle following element and it will be skipped. Please report it, helping to optimize the process." & vbCrLf & vbCrLf _
                        & "Error: " & Err.Number & " - " & Err.Description & vbCrLf _
-                       & "Id: " & rvtElem.Id.IntegerValue _
+                       & "Id: " & If(rvtElem Is Nothing, "", CStr(rvtElem.Id.IntegerValue)) _
                        , vbExclamation)
                 Resume Next
         End Select

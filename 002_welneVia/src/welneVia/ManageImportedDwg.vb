@@ -227,7 +227,7 @@ Err_Handler:
         If Err.Number <> 19771977 Then
             MsgBox("Unable to manage imported DWGs. Please report this error." & vbNewLine & vbNewLine & _
                "Error: " & Err.Number & " - " & Err.Description & _
-               vbNewLine & "Id: " & el_i.Id.Value)
+               vbNewLine & "Id: " & If(el_i Is Nothing, "", CStr(el_i.Id.Value)))
         End If
         Return Autodesk.Revit.IExternalCommand.Result.Failed
     End Function ' Execute
