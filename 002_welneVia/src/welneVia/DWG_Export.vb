@@ -302,7 +302,7 @@ Public Class DWG_Export
 
 
                 'delete pcp-file if not needed
-                If mySettings_KeepBips_2 = "1" Then
+                If mySettings_KeepBips_2 = "0" Then
                     Dim newPcpFile As String = myDirectory & "\" & t_name & ".pcp"
                     My.Computer.FileSystem.DeleteFile(newPcpFile)
                 End If
