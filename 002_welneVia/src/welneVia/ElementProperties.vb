@@ -35,7 +35,7 @@ Namespace welneVia
             Dim idxTo As Integer = selectedElemSet.Size
 
             If idxTo < 1 Then
-                myFUNCTION_MsgBox("2001_NoElementsWereSelected", vbAbortRetryIgnore Or vbYesNo)
+                myFUNCTION_MsgBox("2001_NoElementsWereSelected", vbExclamation)
                 Return Result.Failed
             End If
 
