@@ -268,8 +268,8 @@ Public Module Renumber__Elements
 
         Dim myBool As Boolean, Counter, DummyInt As Integer
         myBool = True
-        Dim myNewNumbers(0) As Integer
-        Dim myDummyNumbers(0) As Integer
+        Dim myNewNumbers(-1) As Integer
+        Dim myDummyNumbers(-1) As Integer
         Dim my_Element As Autodesk.Revit.DB.Element
         Dim myString As String
         Dim ParameterObject As Autodesk.Revit.DB.Parameter
@@ -329,8 +329,7 @@ Public Module Renumber__Elements
             Next
         Next
 
-        ' Whenever at least one element had a numeric value, this equals how many elements were
-        ' given new numbers.
+        ' This equals how many elements were given new numbers, 0 when none had a numeric value.
         Return myNewNumbers.GetUpperBound(0) + 1
 
     End Function
