@@ -71,8 +71,9 @@ Public Class CommandTests
     End Sub
 
     <Fact>
-    Public Sub Tool_WebLink_opens_the_web_page_or_goes_on()
-        Assert.Equal(Result.Succeeded, Host.RunCommand(New welneVia.Tool_WebLink, TestModel.Load()))
+    Public Sub Tool_WebLink_says_it_cannot_open_the_web_page()
+        Assert.Equal(Result.Failed, Host.RunCommand(New welneVia.Tool_WebLink, TestModel.Load()))
+        Assert.Contains(Answers.Logged, Function(l) l.Contains("Unable to open Web page"))
     End Sub
 
     ''' <summary>WPF does not run here: OnStartup stops where it decodes the button images, before any panel. What it

@@ -16,7 +16,7 @@ Public Class Tool_WebLink
         'get url
         Dim theUrl As String = myFUNCTION_GetResource("2005_www.welneVia.com")
 
-        myFUNCTION_OpenDocument(theUrl)
+        If Not myFUNCTION_OpenDocument(theUrl) Then Err.Raise(53, , theUrl)
         ' Returning here keeps the success path from falling through into the error handler below.
         Return Autodesk.Revit.UI.Result.Succeeded
 
