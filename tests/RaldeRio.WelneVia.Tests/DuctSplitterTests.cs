@@ -62,6 +62,17 @@ namespace RaldeRio.WelneVia.Tests
         }
 
         [Fact]
+        public void PopisKonce_LoneDuct_GetsTheFirstNumber()
+        {
+            var doc = Model(@"<element id='1' class='ViewPlan' category='OST_Views' name='Plan' viewType='FloorPlan'/>
+<element id='21' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='0 0 0' to='10 0 0'/></element>");
+            Answers.Pick(21);
+            Forms.AnswerLine("PopisForm | txtIndex=1 | tbxPrefix=D- | numPadding=2 | click=btnSelect");
+            Run("DuctSplitter.PopisKonce", doc);
+            Assert.Equal("D-01", doc.GetElement(new ElementId(21)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString());
+        }
+
+        [Fact]
         public void PopisKonce_NothingPicked_Fails()
         {
             var doc = Model(SupplySystem);

@@ -238,6 +238,9 @@ namespace DuctSplitter
                     }
 
                 }
+                // A curve with no neighbour of the same system is the whole run; either end keys it.
+                else if (i == 0)
+                    pointAirsSplitter.Add(start, el.Id);
                 else
                 {
                     Element prev = document.GetElement(trubky[i - 1]);
