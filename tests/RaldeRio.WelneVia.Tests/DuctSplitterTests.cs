@@ -72,6 +72,22 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Equal("D-01", doc.GetElement(new ElementId(21)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString());
         }
 
+        /// <summary>Ducts of 9 ft on three arms of a tee whose connectors are all 1 ft from its point.</summary>
+        [Fact]
+        public void PopisKonce_TeeWithEqualArms_NumbersEveryArm()
+        {
+            var doc = Model(@"<element id='1' class='ViewPlan' category='OST_Views' name='Plan' viewType='FloorPlan'/>
+<element id='21' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='0 0 0' to='9 0 0'/><conn i='1' to='50:0'/></element>
+<element id='50' class='FamilyInstance' category='OST_DuctFitting'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><point at='10 0 0'/></element>
+<element id='22' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='11 0 0' to='20 0 0'/><conn i='0' to='50:1'/></element>
+<element id='23' class='Duct' category='OST_DuctCurves' type='10'><p bip='RBS_DUCT_SYSTEM_TYPE_PARAM' storage='ElementId' value='12'/><p bip='ALL_MODEL_MARK' value=''/><line from='10 1 0' to='10 10 0'/><conn i='0' to='50:2'/></element>");
+            doc.GetElement(new ElementId(50)).SetBoundingBox(new BoundingBoxXYZ { Min = new XYZ(9, -1, 0), Max = new XYZ(11, 1, 1) });
+            Answers.Pick(21);
+            Forms.AnswerLine("PopisForm | txtIndex=1 | tbxPrefix=D- | numPadding=2 | click=btnSelect");
+            Run("DuctSplitter.PopisKonce", doc);
+            Assert.Equal(new[] { "D-01", "D-02", "D-01", "D-01" }, new[] { 21, 50, 22, 23 }.Select(i => doc.GetElement(new ElementId(i)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString()));
+        }
+
         [Fact]
         public void PopisKonce_NothingPicked_Fails()
         {

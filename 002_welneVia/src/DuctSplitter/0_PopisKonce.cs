@@ -500,10 +500,11 @@ namespace DuctSplitter
                         catch (ArgumentException)
                         {
                             // Two connectors at the same distance would collide as dictionary
-                            // keys, so the second one is nudged by a tiny amount and still keeps
-                            // its place in the sort. If the nudged key collides too, the outer
-                            // catch drops that connector.
-                            distance += 0.00000000000001;
+                            // keys, so a later one is nudged by a tiny amount (relative to the
+                            // distance, so that it always moves the key) until its key is free,
+                            // and still keeps its place in the sort.
+                            while (connector.ContainsKey(distance))
+                                distance += 0.00000000000001 * Math.Max(1, distance);
                             connector.Add(distance, conEl);
                         }
                     }
