@@ -30,6 +30,19 @@ namespace RaldeRio.WelneVia.Tests
         }
 
         [Fact]
+        public void Splitter_TakeoffWithAnOpenBranch_StillSplits()
+        {
+            var doc = Model(Duct7m + "<element id='22' class='Duct' category='OST_DuctCurves'><line from='5 1 0' to='5 4 0'/></element>");
+            doc.Create.NewTakeoffFitting(((Duct)doc.GetElement(new ElementId(22))).ConnectorManager.Lookup(0), (Duct)doc.GetElement(new ElementId(21)));
+            doc.Delete(new ElementId(22));
+            Answers.Select(21);
+            Forms.AnswerLine("SettingsForm | txtRectDelka=3000 | click=btnSplit");
+            Forms.AnswerLine("SpojkaForm | txtSpojka=100 | click=btnSet");
+            Run("DuctSplitter.Splitter", doc);
+            Assert.Equal(new[] { 800.0, 3000, 3000 }, doc.AllElements.OfType<Duct>().Select(d => System.Math.Round(((LocationCurve)d.Location).Curve.Length * 304.8, 3)).OrderBy(l => l));
+        }
+
+        [Fact]
         public void Splitter_NothingSelected_LeavesTheDuct()
         {
             var doc = Model(Duct7m);

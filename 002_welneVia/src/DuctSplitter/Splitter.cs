@@ -304,11 +304,14 @@ namespace DuctSplitter
                         {
                             j.el = f;
                             FamilyInstance fi = f as FamilyInstance;
+                            // A branch connector joined to nothing gives no far side; such a
+                            // fitting is deleted below with no takeoff rebuilt for it.
                             foreach (Connector conn1 in fi.MEPModel.ConnectorManager.Connectors)
                             {
-                                if (conn1.AllRefs.OfType<Connector>().ToList()[0].Owner.Id.IntegerValue != d.Id.IntegerValue)
+                                Connector far = conn1.AllRefs.OfType<Connector>().FirstOrDefault();
+                                if (far != null && far.Owner.Id.IntegerValue != d.Id.IntegerValue)
                                 {
-                                    j.c = conn1.AllRefs.OfType<Connector>().ToList()[0];
+                                    j.c = far;
                                 }
                             }
                         }
@@ -487,6 +490,7 @@ namespace DuctSplitter
                 }
                 foreach(Joins j in origFitings)
                 {
+                    if (j.c == null) continue;
                     double abc= lc.Curve.Distance(j.c.Origin);
                     if (abc <= beka)
                     {
