@@ -262,7 +262,8 @@ namespace DuctSplitter
             // 0.5 ft couplings gives trunc(10/4.5) = 2. When it is 0 the curve is left unsplit.
             double cntElementu = Math.Truncate(delkaKanalVcm / (delka + spojka));
             if (cntElementu == 0) return;
-            Transaction t = new Transaction(document);
+            // An exception leaves through the using, which rolls the split back.
+            using Transaction t = new Transaction(document);
             t.Start("tr");
             // The cast assumes a straight line; a curved location gives null here.
             XYZ direction = (curve.Curve as Autodesk.Revit.DB.Line).Direction;
@@ -365,8 +366,9 @@ namespace DuctSplitter
                 p0 = p1.Add(direction.Multiply(spojka));
                 p1 = p0.Add(direction.Multiply(delka));
             }
-            //last element
-            if (cntElementu * delka + cntElementu * spojka <= delkaKanalVcm)
+            //last element, from what is left after the full pieces and their couplings; when
+            // nothing is left there is no last piece (a piece of length 0 cannot be made)
+            if (cntElementu * delka + cntElementu * spojka < delkaKanalVcm)
             {
                 MEPCurve d1 = Duplicate(d) as MEPCurve;
                 lastDelkaKanal.Add(d1);

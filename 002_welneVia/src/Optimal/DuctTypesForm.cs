@@ -153,8 +153,8 @@ namespace Optimal
         private void btnCreate_Click(object sender, EventArgs e)
         {
             // Every create and delete below runs inside this single transaction. The whole run
-            // commits together as one undo step named "Izolace".
-            Transaction t = new Transaction(document, "Izolace");
+            // commits together as one undo step named "Izolace"; an exception rolls it back.
+            using Transaction t = new Transaction(document, "Izolace");
             t.Start();
 
             int resultPipeInsulation = 0;
