@@ -82,11 +82,13 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Empty(doc.AllElements.OfType<FamilyInstance>());
         }
 
-        [Fact]
-        public void Annotate_SpacingNotANumber_PlacesNothing()
+        [Theory]
+        [InlineData("abc")]
+        [InlineData("0")]
+        public void Annotate_SpacingNotANumberOrZero_PlacesNothing(string spacing)
         {
             var doc = Model(SupplySystem);
-            Answer("AnnotationForm", f => { Forms.Set(f, "txtVzdalenost", "abc"); Forms.Set(f, "click", "btnCreate"); });
+            Answer("AnnotationForm", f => { Forms.Set(f, "txtVzdalenost", spacing); Forms.Set(f, "click", "btnCreate"); });
             Run("Optimal.CommandAnnotate", doc);
             Assert.Empty(doc.AllElements.OfType<FamilyInstance>());
         }

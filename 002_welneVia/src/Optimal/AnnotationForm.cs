@@ -92,7 +92,8 @@ namespace Optimal
 
         private void btnCreate_Click(object sender, EventArgs e)
         {
-            // d only checks that the text parses. The values are parsed again inside
+            // d only checks that the text parses, and for the spacing that it is above zero (the
+            // marks are counted by dividing by it). The values are parsed again inside
             // createAnnotation, so both checks must stay in step with those later parses. The
             // diameter is checked only when drainage arcs are requested.
             double d = 0;
@@ -110,7 +111,7 @@ namespace Optimal
             }
             
 
-            if (!double.TryParse(txtVzdalenost.Text, out d))
+            if (!double.TryParse(txtVzdalenost.Text, out d) || d <= 0)
             {
                 lblErrorVzdalenost.Visible = true;
                 return;
