@@ -64,10 +64,17 @@ namespace RaldeRio.WelneVia.Tests
         [Fact]
         public void CreateIzolace_ThicknessNotANumber_CreatesNothing() => Assert.Equal(0, Insulated("abc"));
 
-        [Fact]
-        public void Annotate_PlacesSymbolsAlongTheSystemAndRemovesThem()
+        /// <summary>The supply system 5 ft in front of a section view that looks along +Y, with its sketch plane or none yet.</summary>
+        static string InSection(bool sketchPlane) => SupplySystem.Replace("class='ViewPlan'", "class='ViewSection'").Replace("'FloorPlan'", "'Section'").Replace(" 0 0'", " 5 0'")
+            .Replace("<element id='2' class='SketchPlane' view='1'/>", sketchPlane ? "<element id='2' class='SketchPlane' view='1' origin='0 5 0' normal='0 -1 0'/>" : "");
+
+        [Theory]
+        [InlineData("plan")]
+        [InlineData("section")]
+        public void Annotate_PlacesSymbolsAlongTheSystemAndRemovesThem(string view)
         {
-            var doc = Model(SupplySystem);
+            var doc = Model(view == "plan" ? SupplySystem : InSection(view == "section"));
+            doc.ActiveView.ViewDirection = view == "plan" ? XYZ.BasisZ : new XYZ(0, -1, 0);
             int placed = -1;
             Answer("AnnotationForm", f =>
             {

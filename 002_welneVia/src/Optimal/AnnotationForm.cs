@@ -220,9 +220,8 @@ namespace Optimal
                 }
             }
 
-            // Section views and all other views follow the same steps. Section views compare raw
-            // connector origins and use sl across the run. Other views compare projected origins
-            // and use unit across the run.
+            // Section views and all other views follow the same steps. Both compare projected
+            // connector origins. Section views use sl across the run, other views use unit.
             if (view.ViewType == ViewType.Section)
             {
                 // A section view may have no sketch plane. One is created on the view's plane so
@@ -277,16 +276,17 @@ namespace Optimal
                 Connector startCon = null;
                 Connector endCon = null;
 
-                // Connector origins are compared against the projected end points. A connector
-                // only matches when the projection leaves its position within IsAlmostEqualTo
-                // tolerance.
+                // Connector origins are projected the same way as p1 and p2 before comparing, so
+                // they match even when the run lies off the plane through the origin.
                 foreach (Connector con in ductPipe.ConnectorManager.Connectors)
                 {
-                    if (con.Origin.IsAlmostEqualTo(p1))
+                    XYZ pcon = ProjectPointOntoPlane(con.Origin, view.SketchPlane.GetPlane().Normal);
+
+                    if (pcon.IsAlmostEqualTo(p1))
                     {
                         startCon = con;
                     }
-                    if (con.Origin.IsAlmostEqualTo(p2))
+                    if (pcon.IsAlmostEqualTo(p2))
                     {
                         endCon = con;
                     }
