@@ -71,6 +71,7 @@ namespace RaldeRio.WelneVia.Tests
         [Theory]
         [InlineData("plan")]
         [InlineData("section")]
+        [InlineData("section without sketch plane")]
         public void Annotate_PlacesSymbolsAlongTheSystemAndRemovesThem(string view)
         {
             var doc = Model(view == "plan" ? SupplySystem : InSection(view == "section"));

@@ -201,8 +201,11 @@ namespace Optimal
             MEPCurve ductPipe = document.GetElement(elID) as MEPCurve;
             Autodesk.Revit.DB.Curve curve = (ductPipe.Location as LocationCurve).Curve;
 
-            XYZ p1 = ProjectPointOntoPlane(curve.GetEndPoint(0), view.SketchPlane.GetPlane().Normal);
-            XYZ p2 = ProjectPointOntoPlane(curve.GetEndPoint(1), view.SketchPlane.GetPlane().Normal);
+            // A section view may have no sketch plane yet; the one made for it below has the view
+            // direction as its normal, so that normal is used until then.
+            XYZ normal = view.SketchPlane != null ? view.SketchPlane.GetPlane().Normal : view.ViewDirection;
+            XYZ p1 = ProjectPointOntoPlane(curve.GetEndPoint(0), normal);
+            XYZ p2 = ProjectPointOntoPlane(curve.GetEndPoint(1), normal);
 
 
             Options options = new Options();
