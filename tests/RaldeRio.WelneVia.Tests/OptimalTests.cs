@@ -101,6 +101,27 @@ namespace RaldeRio.WelneVia.Tests
             Assert.Empty(doc.AllElements.OfType<FamilyInstance>());
         }
 
+        /// <summary>A duct of 10 ft, 10 ft above the plan, drawn as a spline through points 2 ft apart; the flow runs along +X.</summary>
+        [Theory]
+        [InlineData(false)]
+        [InlineData(true)]
+        public void Annotate_SplineAboveThePlan_MarksEvery1000mmFacingTheFlow(bool drainage)
+        {
+            var doc = Model(@"<element id='1' class='ViewPlan' category='OST_Views' name='Plan' viewType='FloorPlan'/>
+<element id='2' class='SketchPlane' view='1'/>
+<element id='11' class='MechanicalSystem' name='SA 1' members='21'/>
+<element id='21' class='Duct' category='OST_DuctCurves'><line from='0 0 10' to='10 0 10'/></element>
+<element id='40' class='FamilySymbol' category='OST_GenericAnnotation' name='Mark'/>");
+            doc.GetElement(new ElementId(21)).Location = new LocationCurve(HermiteSpline.Create(Enumerable.Range(0, 6).Select(i => new XYZ(2 * i, 0, 10)).ToList(), false));
+            Answer("AnnotationForm", f => { Forms.Set(f, "cbKanalizace", drainage.ToString()); Forms.Set(f, "txtPrumer", "100"); Forms.Set(f, "txtVzdalenost", "1000"); Forms.Set(f, "click", "btnCreate"); });
+            Run("Optimal.CommandAnnotate", doc);
+            var at = drainage ? doc.AllElements.OfType<DetailCurve>().Select(d => (Arc)((LocationCurve)d.Location).Curve).Select(a => (a.GetEndPoint(0) + a.GetEndPoint(1)) / 2).ToList()
+                : doc.AllElements.OfType<FamilyInstance>().Select(i => ((LocationPoint)i.Location).Point).ToList();
+            Assert.Equal(new[] { 0, 3.281, 6.562, 9.843 }, at.Select(p => Math.Round(p.X, 3)).OrderBy(x => x));
+            // the arcs open back along the flow, as on a straight run
+            Assert.All(doc.AllElements.OfType<DetailCurve>().Select(d => (Arc)((LocationCurve)d.Location).Curve), a => Assert.True(a.Evaluate(0.5, true).X > a.GetEndPoint(0).X));
+        }
+
         Line[] Arrows(string angle)
         {
             var doc = Model(SupplySystem);

@@ -445,11 +445,11 @@ namespace Optimal
 
                                 // The leftover distance up to the tessellated end point is added
                                 // to carry for the next segment. If no mark was placed, the whole
-                                // segment length is carried. carry is measured to the unprojected
-                                // point, while marks are measured on projected points.
+                                // segment length is carried. Like the marks, carry is measured on
+                                // the projected points.
                                 if ( curpos != null )
                                 {
-                                    carry = carry + curpos.DistanceTo(pointf);
+                                    carry = carry + curpos.DistanceTo(p3);
                                 } else
                                 {
                                     carry = carry + l2.Length;
@@ -466,7 +466,7 @@ namespace Optimal
                             // pos records whether the tessellation starts at the flow start ps. It
                             // picks which way the drainage arcs bulge, so that they face the flow
                             // when the spline runs backwards.
-                            if (pointf.IsAlmostEqualTo(ps))
+                            if (p3.IsAlmostEqualTo(ps))
                             {
                                 pos = true;
                             }
@@ -685,7 +685,7 @@ namespace Optimal
 
                                     if (curpos != null)
                                     {
-                                        carry = carry + curpos.DistanceTo(pointf);
+                                        carry = carry + curpos.DistanceTo(p3);
                                     } else
                                     {
                                         carry = carry + l2.Length;
@@ -701,7 +701,7 @@ namespace Optimal
                             }
                             else
                             {
-                                if (pointf.IsAlmostEqualTo(ps))
+                                if (p3.IsAlmostEqualTo(ps))
                                 {
                                     pos = true;
                                 }
