@@ -70,6 +70,8 @@ namespace Optimal
         {
             // The fragment opens the help page at the section for this dialog.
             Process.Start(WelneVia.Application.HelpURL + @"#DescribeDuct");
+            // The page is the help, so the form does not also enter its question-mark mode.
+            e.Cancel = true;
         }
 
         private void cmbSystem_SelectedIndexChanged(object sender, EventArgs e)

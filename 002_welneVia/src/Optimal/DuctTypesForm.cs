@@ -62,6 +62,8 @@ namespace Optimal
         private void DuctTypesForm_HelpButtonClicked(object sender, System.ComponentModel.CancelEventArgs e)
         {
             System.Diagnostics.Process.Start(WelneVia.Application.HelpURL + "#InsulationDuct");
+            // The page is the help, so the form does not also enter its question-mark mode.
+            e.Cancel = true;
         }
 
         /// <summary>

@@ -78,6 +78,8 @@ namespace Optimal
         private void SmerProudeniForm_HelpButtonClicked(object sender, System.ComponentModel.CancelEventArgs e)
         {
             System.Diagnostics.Process.Start(WelneVia.Application.HelpURL + "#DirectionDuct");
+            // The page is the help, so the form does not also enter its question-mark mode.
+            e.Cancel = true;
         }
 
         private void btnCreate_Click(object sender, EventArgs e)
