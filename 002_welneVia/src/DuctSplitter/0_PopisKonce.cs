@@ -268,7 +268,8 @@ namespace DuctSplitter
                 }
             }
             List<Types> types = new List<Types>();
-            Transaction t = new Transaction(document, "Popis");
+            // An exception leaves through the using, which rolls the marks back.
+            using Transaction t = new Transaction(document, "Popis");
             t.Start();
             foreach (var kvp in pointAirsSplitter)
             {

@@ -142,8 +142,9 @@ namespace Optimal
 
             // Every model change below, including deleting old marks, creating a sketch plane and
             // placing marks, happens inside this one transaction. createAnnotation catches its own
-            // errors, so the commit is reached even when single marks fail.
-            Transaction trans = new Transaction(document, "Izolace");
+            // errors, so the commit is reached even when single marks fail; any other exception
+            // leaves through the using, which rolls the transaction back.
+            using Transaction trans = new Transaction(document, "Izolace");
             trans.Start();
 
             // Old marks of this system in the view are removed first, so pressing the button again
