@@ -227,21 +227,9 @@ Public Class BehindKeyTests
         Assert.Equal(102, form.P_my_CheckedSheetSET.Cast(Of Element).Single().Id.IntegerValue)
         Assert.Equal(0, form.P_my_CheckedViewSET.Size)
         Assert.True(form.RadioButton_5.Checked)
-    End Sub
 
-    <Fact>
-    Public Sub DWG_export_selection_dialog_cancelled_keeps_the_earlier_choice()
-        Dim doc As Document = TestModel.Load()
-        Forms.Start()
-        Forms.Answer("DWG_ExportSelection_FORM", Sub(f)
-                                                     CType(Forms.Find(f, "CheckedListBox_Sheets"), CheckedListBox).SetItemChecked(0, True)
-                                                     Forms.Set(f, "click", "Button_OK")
-                                                 End Sub)
-        Dim form As New welneVia.DWG_Export_FORM
-        form.SetFormValue(TestModel.CommandData(doc), "5", Path.GetTempPath(), New Drawing.Printing.PrinterSettings.StringCollection({}))
+        ' Opened again and cancelled, the dialog leaves that choice as it was.
         form.Button_SelectClick(Nothing, EventArgs.Empty)
-        form.Button_SelectClick(Nothing, EventArgs.Empty)
-
         Assert.Equal(102, form.P_my_CheckedSheetSET.Cast(Of Element).Single().Id.IntegerValue)
     End Sub
 
