@@ -385,13 +385,8 @@ namespace PopisSkladby
                             doc.Delete(typeId);
                             // The group type name combines the host element and view names. It is set
                             // once the old type is gone, as type names must be unique; a further label
-                            // of that name gets a number, as in GenerateSpine.
-                            string groupTypeName = "CS Popis Skladby - " + touchingElement.Name + " - " + viewTouchingElementInView.Name;
-                            for (int n = 2; new FilteredElementCollector(doc).OfClass(typeof(GroupType)).Any(p => p.Name == groupTypeName); n++)
-                            {
-                                groupTypeName = "CS Popis Skladby - " + touchingElement.Name + " - " + viewTouchingElementInView.Name + " (" + n + ")";
-                            }
-                            newGroup.GroupType.Name = groupTypeName;
+                            // of that name gets a number.
+                            newGroup.GroupType.Name = GenerateSpine.FreeGroupTypeName(doc, "CS Popis Skladby - " + touchingElement.Name + " - " + viewTouchingElementInView.Name);
                             doc.Regenerate();
 
                         }

@@ -223,12 +223,7 @@ namespace PopisSkladby
                     // The group type name includes the element and view names. Type names must be
                     // unique, so a further label of that element type in that view gets a number,
                     // e.g. "CS Popis Skladby - Brick 300 - Level 1 (2)".
-                    string name = "CS Popis Skladby - " + pElem.Name + " - " + view.Name;
-                    for (int n = 2; new FilteredElementCollector(document).OfClass(typeof(GroupType)).Any(p => p.Name == name); n++)
-                    {
-                        name = "CS Popis Skladby - " + pElem.Name + " - " + view.Name + " (" + n + ")";
-                    }
-                    group.GroupType.Name = name;
+                    group.GroupType.Name = FreeGroupTypeName(document, "CS Popis Skladby - " + pElem.Name + " - " + view.Name);
                     StoreDataInGroup(group, origin, pElem.Id, elementId, touchingElements);
                 }
                 // When an existing label is being replaced, its members and its group type are
@@ -241,6 +236,19 @@ namespace PopisSkladby
                     document.Delete(typeId);
                 }
             }
+        }
+
+        /// <summary>
+        /// The name, or, when a group type already holds it, the name with the first free number.
+        /// </summary>
+        public static string FreeGroupTypeName(Document document, string name)
+        {
+            string free = name;
+            for (int n = 2; new FilteredElementCollector(document).OfClass(typeof(GroupType)).Any(p => p.Name == free); n++)
+            {
+                free = name + " (" + n + ")";
+            }
+            return free;
         }
 
         /// <summary>
