@@ -29,8 +29,7 @@ namespace RaldeRio.LocalizationManagement
                 if (dg_Languages.SelectedRows.Count == 1)
                 {
                     LocalizationManager dg_manager = dg_Languages.SelectedRows[0].Cells[2].Value as LocalizationManager;
-                    LocalizationManager manager = DefinedLanguages[dg_manager.CultureCode];
-                    return manager;
+                    return DefinedLanguages[dg_manager.CultureCode];
                 }
 
                 return null;
@@ -114,7 +113,7 @@ namespace RaldeRio.LocalizationManagement
 
         public Dictionary<string, string> LoadLanguageTranslations(LocalizationManager manager)
         {
-            Dictionary<string, string> newmanager = new Dictionary<string, string>();
+            Dictionary<string, string> newdict = new Dictionary<string, string>();
 
             dg_Translations.Rows.Clear();
 
@@ -156,7 +155,7 @@ namespace RaldeRio.LocalizationManagement
 
             GetMissingTranslations();
 
-            return newmanager;
+            return newdict;
         }
 
         public Dictionary<string, string> LoadOtherTranslations(string key, string omitLocalizationCode)

@@ -274,23 +274,23 @@ namespace RaldeRio.LocalizationManagement {
         /// File must be already localized, so there's an exception if something goes wrong.
         /// </summary>
         private XmlDocument LoadXmlFile(string localizationFileName) {
-            XmlDocument xlocda = null;
+            XmlDocument doc = null;
             try {
                 // The dictionary is cleared before parsing, so a reload replaces entries instead
                 // of merging. If the load then fails, the dictionary may hold only part of the
                 // file.
                 this.StringResources.Clear(); // cistime jiz drive nacteny obsah ...
 
-                xlocda = new XmlDocument();
-                xlocda.Load(localizationFileName);
+                doc = new XmlDocument();
+                doc.Load(localizationFileName);
 
-                var headerNode = xlocda.SelectSingleNode ("Resources/Header");
+                var headerNode = doc.SelectSingleNode ("Resources/Header");
 
                 this.LocalizationName = headerNode.Attributes[0].Value;
                 this.Culture = new CultureInfo(headerNode.Attributes[2].Value);
                 this.CountryName = this.Culture.DisplayName;
 
-                foreach (XmlNode item in xlocda.SelectNodes ("Resources/Strings/StringEntry")) {
+                foreach (XmlNode item in doc.SelectNodes ("Resources/Strings/StringEntry")) {
                     // The key is the first attribute of each StringEntry. Save writes Key as the
                     // only attribute. A duplicate key makes Add throw, and the exception is
                     // handled by the catch below.
@@ -309,9 +309,9 @@ namespace RaldeRio.LocalizationManagement {
                 if (this.LearningMode == LocalizationLearningMode.ProductionRelease) {
                     throw e;
                 }
-                xlocda = null;
+                doc = null;
             }
-            return xlocda;
+            return doc;
         }
 
         /// <summary>
@@ -397,7 +397,7 @@ namespace RaldeRio.LocalizationManagement {
         public string GetString(string key, bool supressLearningMode = false, params string[] pars) {
             string text = null;
             if (this.StringResources.ContainsKey(key))
-                text = string.Format(this.StringResources[key],(object[]) pars);
+                text = string.Format(this.StringResources[key], pars);
             else if(!supressLearningMode)
                 switch (this.LearningMode)
                 {
@@ -405,7 +405,7 @@ namespace RaldeRio.LocalizationManagement {
                         // The dictionary is read again only after the editor confirms that the key
                         // was stored. If the editor is cancelled, text stays null.
                         if (this.LaunchLearningEditor(key))
-                            text = string.Format(this.StringResources[key], (object[])pars);
+                            text = string.Format(this.StringResources[key], pars);
                         break;
 
                     case LocalizationLearningMode.DefaultValue:
@@ -413,7 +413,7 @@ namespace RaldeRio.LocalizationManagement {
                         // saved to disk at once. For key "Title" the stored text is "#Title", and
                         // later calls return it from the dictionary.
                         if (this.SetString(key, "#" + key, true))
-                            text = string.Format(this.StringResources[key], (object[])pars);
+                            text = string.Format(this.StringResources[key], pars);
                         break;
 
                     case LocalizationLearningMode.ProductionRelease:
@@ -521,10 +521,10 @@ namespace RaldeRio.LocalizationManagement {
                         // Each file gets its own manager. Its learning mode is applied only if
                         // this library's caller check in that constructor finds a debuggable
                         // assembly.
-                        var locdA = new LocalizationManager(item.FullName, this.LearningMode);
+                        var language = new LocalizationManager(item.FullName, this.LearningMode);
                         // A second file with the same culture code makes Add throw, and that file
                         // is skipped by the catch.
-                        rs.Add (locdA.CultureCode, locdA);
+                        rs.Add (language.CultureCode, language);
                     }
                     catch {
                         // neda se preskocime
@@ -547,7 +547,6 @@ namespace RaldeRio.LocalizationManagement {
         /// Saves the changes of the LocalizationManager instance to it's localization file.
         /// </summary>
         public bool Save() {
-            bool rs = true;
             // no document or no Strings element (nothing loaded): nothing is written
             XmlNode stringsnode = Xml?.SelectSingleNode("Resources/Strings");
             if (stringsnode != null) {
@@ -566,7 +565,7 @@ namespace RaldeRio.LocalizationManagement {
             }
             // ulozeni zpet do XML souboru
             this.Xml.Save(this.LocalizationFileName);
-            return rs;
+            return true;
         }
 
         /// <summary>
