@@ -53,14 +53,12 @@ Public Class CountElements : Implements IExternalCommand
 			Selection_Label = Selected_Elements & vbCrLf _
 			& "(" & Selected_Elements_comment.Replace("{0}", iAll.ToString) & ")"
 			
-			Dim selementIterator As ElementSetIterator = Selection.ForwardIterator()
 			For Each thisElement In Selection
 
 				' Exclude runs from 1 to iAll and is passed as the element's position in the run.
 				Exclude += 1
 				
-				Dim functionReturnValue As String
-				functionReturnValue = myFUNCTION_DoCheck(Document, thisElement, Exclude, iAll, AreaSummaries, DictElements)
+				myFUNCTION_DoCheck(Document, thisElement, Exclude, iAll, AreaSummaries, DictElements)
 
 			Next
 			
@@ -97,32 +95,31 @@ Public Class CountElements : Implements IExternalCommand
 				
 				thisElement = CountIterator.Current
 				
-				Dim functionReturnValue As String
-				functionReturnValue = myFUNCTION_DoCheck(Document, thisElement, Exclude, iAll, AreaSummaries, DictElements)
+				myFUNCTION_DoCheck(Document, thisElement, Exclude, iAll, AreaSummaries, DictElements)
 				
 			End While
 				
 		End if
 
 		' ***** GET UNIT SYSTEM *****
-		Dim Unit_Label As String = "--"
-		Dim sectionsDN As String = "--"
-		Dim Factor As Double
-		Dim FACTOR_LengthTo_IM As Double
-		' sectionsDN, not Unit_Label, is what the form shows as the unit text.
-		Dim conversionFactor As Integer = myFUNCTION_DisplayUnit_IM(Document, Factor, FACTOR_LengthTo_IM, Unit_Label, sectionsDN)
+		Dim NameLength As String = "--"
+		Dim NameArea As String = "--"
+		Dim FactorLength As Double
+		Dim FactorArea As Double
+		' NameArea, not NameLength, is what the form shows as the unit text.
+		Dim DisplayUnitSystem As Integer = myFUNCTION_DisplayUnit_IM(Document, FactorLength, FactorArea, NameLength, NameArea)
 		
 		Dim as_index As Integer
 		For as_index = 1 to 4
 			' Each total is scaled, then formatted with two decimals in the current culture, e.g.
 			' 1234.567 becomes "1,234.57".
-			Output_SumAreas(as_index) = (AreaSummaries(as_index) * FACTOR_LengthTo_IM).ToString("N2")
+			Output_SumAreas(as_index) = (AreaSummaries(as_index) * FactorArea).ToString("N2")
 		Next
 			
 		' ***** OPEN INFO *****
 		Dim appform As CountElements_FORM = New CountElements_FORM()
 		With appform
-			.SetFormValue(Selection_Label, Output_SumAreas, sectionsDN, DictElements)
+			.SetFormValue(Selection_Label, Output_SumAreas, NameArea, DictElements)
 			.ShowDialog()
 		End With
 
