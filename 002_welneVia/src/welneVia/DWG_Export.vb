@@ -175,16 +175,16 @@ Public Class DWG_Export
             myFilteredElements.WherePasses(myFilter)
             Dim myIterator As IEnumerator = myFilteredElements.GetElementIterator
             Dim viewset_ToBePrinted As New ViewSet
-            Dim viewset_viewTemplates As New ViewSet
+            Dim viewset_Sheets As New ViewSet
             myIterator.Reset()
             Do While myIterator.MoveNext
                 Dim el As Autodesk.Revit.DB.Element = myIterator.Current
                 If TypeOf el Is Autodesk.Revit.DB.View Then
                     Dim myView As Autodesk.Revit.DB.View = el
-                    ' Sheets go into viewset_viewTemplates whether or not they can be printed;
+                    ' Sheets go into viewset_Sheets whether or not they can be printed;
                     ' other views are kept only if CanBePrinted is true.
                     If myView.ViewType = Autodesk.Revit.DB.ViewType.DrawingSheet Then
-                        viewset_viewTemplates.Insert(myView)
+                        viewset_Sheets.Insert(myView)
                     Else
                         If myView.CanBePrinted = True Then
                             viewset_ToBePrinted.Insert(myView)
@@ -229,7 +229,7 @@ Public Class DWG_Export
             End If
             'add sheets if choice
             If mySettings_PageSource_2 = "2" Or mySettings_PageSource_2 = "4" Then
-                For Each mView As Autodesk.Revit.DB.View In viewset_viewTemplates
+                For Each mView As Autodesk.Revit.DB.View In viewset_Sheets
                     myVS.Insert(mView)
                 Next
             End If
@@ -244,7 +244,7 @@ Public Class DWG_Export
                         myVS.Insert(mView)
                     Next
                 Else
-                    For Each mView As Autodesk.Revit.DB.View In viewset_viewTemplates
+                    For Each mView As Autodesk.Revit.DB.View In viewset_Sheets
                         myVS.Insert(mView)
                     Next
                 End If
