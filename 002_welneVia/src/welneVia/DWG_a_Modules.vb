@@ -75,16 +75,16 @@ Public Module DWG_a_Modules
         Dim _MM As String = "00"
         Dim _DD As String = "00"
         Dim myFormattedDate As String = "00000000"
-        Dim myFormattedDateNoDot_ As String = "0000_00_00"
-        Dim myFormattedDateNoDot As String = "0000.00.00"
+        Dim myFormattedDateUnderscore As String = "0000_00_00"
+        Dim myFormattedDateDot As String = "0000.00.00"
 
         ' MM and dd are zero-padded to two digits, so each date part keeps a fixed width.
         _YYYY = Format(my_DateSelected, "yyyy")
         _MM = Format(my_DateSelected, "MM")
         _DD = Format(my_DateSelected, "dd")
         myFormattedDate = _YYYY & _MM & _DD
-        myFormattedDateNoDot_ = _YYYY & "_" & _MM & "_" & _DD
-        myFormattedDateNoDot = _YYYY & "." & _MM & "." & _DD
+        myFormattedDateUnderscore = _YYYY & "_" & _MM & "_" & _DD
+        myFormattedDateDot = _YYYY & "." & _MM & "." & _DD
 
         ' Upper-case tokens use Today(), while lower-case tokens use my_DateSelected.
         Select Case my_xml_ParameterName
@@ -105,9 +105,9 @@ Public Module DWG_a_Modules
             Case "%date_selected%"
                 my_ParameterValue = myFormattedDate
             Case "%date_selected_%"
-                my_ParameterValue = myFormattedDateNoDot_
+                my_ParameterValue = myFormattedDateUnderscore
             Case "%date_selected.%"
-                my_ParameterValue = myFormattedDateNoDot
+                my_ParameterValue = myFormattedDateDot
 
             Case "%yyyy%"
                 my_ParameterValue = _YYYY
@@ -129,32 +129,28 @@ Public Module DWG_a_Modules
         ' Its recommended to use digits & latin letters only (A–Z a–z 0–9)
 
         Dim temp_i As Integer
-        Dim Str As Boolean = False
-        Dim Char1 As String
         Dim ToCheck_org As String = ToCheck
-        Dim ToCheck_ As String = ToCheck
-        Dim ThisChar As String = ""
+        Dim InvalidChars As String = ""
 
         'remove not allowed characters
         Select Case Type
             Case 1
-                ThisChar = "\/:*?<>|"
+                InvalidChars = "\/:*?<>|"
             Case 2
-                ThisChar = "\:{}[];<>?'~"
+                InvalidChars = "\:{}[];<>?'~"
             Case Else
         End Select
 
-        ' Any Type other than 1 or 2 leaves ThisChar empty, so only spaces and quotes are removed.
-        For temp_i = 1 To Len(ThisChar)
-            ToCheck_org = Replace(ToCheck_org, Mid(ThisChar, temp_i, 1), "")
+        ' Any Type other than 1 or 2 leaves InvalidChars empty, so only spaces and quotes are removed.
+        For temp_i = 1 To Len(InvalidChars)
+            ToCheck_org = Replace(ToCheck_org, Mid(InvalidChars, temp_i, 1), "")
         Next
 
         ToCheck_org = Replace(ToCheck_org, " ", "")
 
         ToCheck_org = Replace(ToCheck_org, Chr(34), "")
-        ToCheck_ = ToCheck_org
 
-        myFUNCTION_RemoveInvChar = ToCheck_
+        myFUNCTION_RemoveInvChar = ToCheck_org
 
     End Function
 
