@@ -45,8 +45,8 @@ Namespace welneVia
 
                 idxFrom += 1
                 If idxFrom > 1 Then
-                    Dim _statistic_3 As MsgBoxResult = myFUNCTION_MsgBox("2002_DoYouWantToContinue", vbYesNo)
-                    If _statistic_3 = vbNo Then Exit For
+                    Dim continueAnswer As MsgBoxResult = myFUNCTION_MsgBox("2002_DoYouWantToContinue", vbYesNo)
+                    If continueAnswer = vbNo Then Exit For
                 End If
 
                 Dim str_1 As String = "Selected element: " & idxFrom & "/" & idxTo & vbCr & vbCr
