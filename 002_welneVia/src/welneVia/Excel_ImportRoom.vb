@@ -113,8 +113,8 @@ Namespace welneVia
 						' This culture setting is restored before Quit.
 						Dim myCultureInfo As System.Globalization.CultureInfo = myFUNCTION_XlsCultureInfo_Set()
 						myExcelApplication.Visible = False : Dim myWorkbook As Object = myExcelApplication.Workbooks.Open(myFileLocation)
-						Dim myWorksheets As Object = myExcelApplication.Sheets(1)
-						If Not myWorksheets Is Nothing Then
+						Dim myWorksheet As Object = myExcelApplication.Sheets(1)
+						If Not myWorksheet Is Nothing Then
 
 							'_______________________________________________________________
 
@@ -133,8 +133,8 @@ Namespace welneVia
 
 							'_______________________________________________________________
 
-							For Each myWorksheets In myWorkbook.Worksheets
-								If myWorksheets.Name = myExcelRoom Then
+							For Each myWorksheet In myWorkbook.Worksheets
+								If myWorksheet.Name = myExcelRoom Then
 									myRoom = True
 									Exit For
 								End If
@@ -147,7 +147,7 @@ Namespace welneVia
 								' instead, unless it is named "Doors" or after the other element
 								' type.
 								If myWorkbook.Sheets(1).Name <> "Doors" And myWorkbook.Sheets(1).Name <> myExcelArea Then
-									myWorksheets = myWorkbook.Sheets(1)
+									myWorksheet = myWorkbook.Sheets(1)
 								Else
 									message = "Room Worksheet doesn't exist in the Excel file."
 									myExcelApplication.DisplayAlerts = False
@@ -158,12 +158,12 @@ Namespace welneVia
 							End If
 
 							' Find End of Row
-							Dim myExcelWorksheetName As String = myWorksheets.Name
+							Dim myExcelWorksheetName As String = myWorksheet.Name
 							Dim i As Integer = 1
 							' Counts header cells in row 1 until the first empty one, up to 256
 							' columns. Later header cells after a gap are ignored.
 							Do
-								If myWorksheets.Cells(1, i).Value Is Nothing Then
+								If myWorksheet.Cells(1, i).Value Is Nothing Then
 									Exit Do
 								Else
 									i += 1
@@ -177,7 +177,7 @@ Namespace welneVia
 							Do
 								Dim myRowBoolean As Boolean = False
 								For j = 1 To i - 1
-									If myWorksheets.Cells(k, j).Value Is Nothing Then
+									If myWorksheet.Cells(k, j).Value Is Nothing Then
 									Else
 										myRowBoolean = True
 										Exit For
@@ -193,7 +193,7 @@ Namespace welneVia
 							i -= 1
 
 							Dim myRangeComplete As Object
-							myRangeComplete = myWorksheets.Range(myWorksheets.Cells(1, 1), myWorksheets.Cells(k, i))
+							myRangeComplete = myWorksheet.Range(myWorksheet.Cells(1, 1), myWorksheet.Cells(k, i))
 							Dim myRange As Object(,) = CType(myRangeComplete.Value2, Object(,))
 
 							Dim myBoolean As Boolean = False
@@ -220,19 +220,19 @@ Namespace welneVia
 							Dim myDisplayUnitsToSquareMetricsFactor As Double
 							Dim myDisplayUnitsToMetricsSymbol As String = "--"
 							Dim myDisplayUnitsToSquareMetricsSymbol As String = "--"
-							Dim myDisplayUnitSystemFormatOptions As Integer = myFUNCTION_DisplayUnit_IM(mDocument, myDisplayUnitsToMetricsFactor, myDisplayUnitsToSquareMetricsFactor, myDisplayUnitsToMetricsSymbol, myDisplayUnitsToSquareMetricsSymbol)
+							Dim myDisplayUnitSystem As Integer = myFUNCTION_DisplayUnit_IM(mDocument, myDisplayUnitsToMetricsFactor, myDisplayUnitsToSquareMetricsFactor, myDisplayUnitsToMetricsSymbol, myDisplayUnitsToSquareMetricsSymbol)
 
 							'__________________________________________________________________________________________________________________________________
 
 							' Find ID
-							Dim myIDInteger As Integer = -1
+							Dim myIDColumn As Integer = -1
 							' The ID column is found only by the exact header "ID". If it is
-							' missing, myIDInteger stays -1, so no row matches: rooms are all
+							' missing, myIDColumn stays -1, so no row matches: rooms are all
 							' created new and areas are all skipped.
 							For j = myRange.GetLowerBound(1) To myRange.GetUpperBound(1)
 								Dim myString As String = CStr(myRange(myRange.GetLowerBound(0), j))
 								If myString = "ID" Then
-									myIDInteger = j
+									myIDColumn = j
 									Exit For
 								End If
 							Next
@@ -266,8 +266,8 @@ Namespace welneVia
 
 							' Create And Change Elements
 							Dim myTransaction As New Transaction(mDocument, "welneVia - Import rooms") : myTransaction.Start()
-							Dim Boolean001 As Boolean = True
-							Dim Boolean002 As Boolean = True
+							Dim showReadOnlyNotice As Boolean = True
+							Dim showNewAreaNotice As Boolean = True
 							' The first row of the range is the header row, so data starts one row
 							' below it.
 							For i = myRange.GetLowerBound(0) + 1 To myRange.GetUpperBound(0)
@@ -287,12 +287,12 @@ Namespace welneVia
 
 								myBoolean = False
 								Dim myID As Integer = -1
-								If myIDInteger > 0 Then
+								If myIDColumn > 0 Then
 									' Value2 returns numbers as Double, so Double is accepted too.
 									' CInt rounds fractional IDs, and a value beyond the Integer
 									' range raises an error that goes to ErrorExit.
-									If TypeOf myRange(i, myIDInteger) Is Integer Or TypeOf myRange(i, myIDInteger) Is Double Then
-										myID = CInt(myRange(i, myIDInteger))
+									If TypeOf myRange(i, myIDColumn) Is Integer Or TypeOf myRange(i, myIDColumn) Is Double Then
+										myID = CInt(myRange(i, myIDColumn))
 										' This is a linear search through every collected element
 										' for each row.
 										For Each myElement In myCollector
@@ -313,13 +313,13 @@ Namespace welneVia
 										Case 1 ' Areas
 											' The notice is shown once, and every later unmatched
 											' area row is skipped silently.
-											If Boolean002 = True Then
+											If showNewAreaNotice = True Then
 												MsgBox("New Area can not be created via API without geometry information." _
 												 & vbNewLine & vbNewLine _
 												 & "All new areas will be skipped without further warning!" _
 												 , MsgBoxStyle.Information,)
 											End If
-											Boolean002 = False
+											showNewAreaNotice = False
 											Continue For
 									End Select
 								End If
@@ -332,7 +332,7 @@ Namespace welneVia
 
 										' A header must equal a parameter name exactly. Columns
 										' with no matching parameter are ignored.
-										Dim myLoopfixString As String = CStr(myRange(myRange.GetLowerBound(0), j))
+										Dim myColumnHeader As String = CStr(myRange(myRange.GetLowerBound(0), j))
 
 										'___________________________________________________________________________________________________
 
@@ -340,26 +340,26 @@ Namespace welneVia
 										For Each myParameter In myElement.Parameters
 											Dim myParameterName As String = myParameter.Definition.Name
 											myStorageType = myParameter.StorageType
-											If myParameterName = myLoopfixString Then
+											If myParameterName = myColumnHeader Then
 
 												' ReadOnly Check
 												If myParameter.IsReadOnly = True Then
 													' The notice is shown once, and every later
 													' read-only parameter is skipped silently.
-													If Boolean001 = True Then
+													If showReadOnlyNotice = True Then
 														MsgBox("You try to overwrite a read only parameter: <" & myParameterName & ">" _
 														 & vbNewLine & vbNewLine _
 														 & "All read only parameters will be skipped without further warning!" _
 														 , MsgBoxStyle.Information,)
 													End If
-													Boolean001 = False
+													showReadOnlyNotice = False
 												Else
 
 													'______________________________________________________________________________________________
 
 													Dim myParameterString As String = ""
-													Dim MyParameterInteger As Integer = CInt("-1111111")
-													Dim myParameterDouble As Double = CDbl("-2222222")
+													Dim MyParameterInteger As Integer = -1111111
+													Dim myParameterDouble As Double = -2222222
 													Dim myParameterlengthString As String = "xxx"
 
 													' Has Value
