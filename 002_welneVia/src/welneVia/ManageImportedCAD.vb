@@ -187,7 +187,7 @@ Public Class ManageImportedCAD
 
         If i_Entry > 0 Then
 
-CreateNewForm_BIM360_MEP_QTO_ROOMs:
+CreateNewForm:
 
 
             myManageImportedCAD_FORM = New ManageImportedCAD_FORM
@@ -228,7 +228,7 @@ CreateNewForm_BIM360_MEP_QTO_ROOMs:
                     ' With nothing selected, a new form is built from the same entries and shown
                     ' again until the user deletes or cancels.
                     myManageImportedCAD_FORM.Dispose()
-                    GoTo CreateNewForm_BIM360_MEP_QTO_ROOMs
+                    GoTo CreateNewForm
                 End If
             End If
             myManageImportedCAD_FORM.Dispose()
