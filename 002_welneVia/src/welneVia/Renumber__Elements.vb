@@ -266,15 +266,15 @@ Public Module Renumber__Elements
 
     Private Function myFUNCTION_ReNumber(ByVal RevitDocument As Autodesk.Revit.DB.Document, ByVal my_ES_Elements As Autodesk.Revit.DB.ElementSet, ByVal DoWiRo As Integer) As Integer
 
-        Dim myBool As Boolean, Counter, DummyInt As Integer
+        Dim myBool As Boolean, Counter, NextNumber As Integer
         myBool = True
-        Dim myNewNumbers(-1) As Integer
-        Dim myDummyNumbers(-1) As Integer
+        Dim myElementIds(-1) As Integer
+        Dim myNumbers(-1) As Integer
         Dim my_Element As Autodesk.Revit.DB.Element
         Dim myString As String
         Dim ParameterObject As Autodesk.Revit.DB.Parameter
         Counter = 0
-        DummyInt = 0
+        NextNumber = 0
 
         For Each my_Element In my_ES_Elements
             ' Doors and windows read this parameter. For rooms it is replaced on the next line.
@@ -287,37 +287,37 @@ Public Module Renumber__Elements
             If IsNothing(ParameterObject) = False And IsNumeric(ParameterObject.AsString) = True Then
                 'we do not need those elements without an existing parameter number to renumber!
                 Counter = Counter + 1
-                ReDim Preserve myNewNumbers(Counter - 1)
-                ReDim Preserve myDummyNumbers(Counter - 1)
-                ' Index i of myNewNumbers holds an element id, and index i of myDummyNumbers holds
+                ReDim Preserve myElementIds(Counter - 1)
+                ReDim Preserve myNumbers(Counter - 1)
+                ' Index i of myElementIds holds an element id, and index i of myNumbers holds
                 ' that element's number. Both arrays must be grown and sorted together.
-                myNewNumbers(Counter - 1) = my_Element.Id.IntegerValue
+                myElementIds(Counter - 1) = my_Element.Id.IntegerValue
                 ' CInt rounds numeric text with decimals, so "12.7" is read as 13. Text beyond the
                 ' Integer range raises an error that ends in the command's error handler.
-                myDummyNumbers(Counter - 1) = CInt(ParameterObject.AsString)
+                myNumbers(Counter - 1) = CInt(ParameterObject.AsString)
             End If
         Next
 
         ' Sorts the numbers and carries each element id along in the parallel array. Marks 12, 3,
         ' 7 become 3, 7, 12, so the old order is kept.
-        Array.Sort(myDummyNumbers, myNewNumbers)
+        Array.Sort(myNumbers, myElementIds)
 
         ' Overwrites the sorted numbers with a gapless run from the lowest one. For example, 3, 7,
         ' 12 become 3, 4, 5. Equal old numbers get consecutive new ones in no guaranteed order.
-        For Counter = 0 To myNewNumbers.GetUpperBound(0)
+        For Counter = 0 To myElementIds.GetUpperBound(0)
             If Counter = 0 Then
-                DummyInt = myDummyNumbers(Counter)
+                NextNumber = myNumbers(Counter)
             End If
-            myDummyNumbers(Counter) = DummyInt
-            DummyInt = DummyInt + 1
+            myNumbers(Counter) = NextNumber
+            NextNumber = NextNumber + 1
         Next
 
         'initialize all of the remaining elements
         For Each my_Element In my_ES_Elements
-            For Counter = 0 To myNewNumbers.GetUpperBound(0)
+            For Counter = 0 To myElementIds.GetUpperBound(0)
                 ' Matches by element id. Exit For stops after the first match.
-                If myNewNumbers(Counter) = my_Element.Id.IntegerValue Then
-                    myString = CStr(myDummyNumbers(Counter))
+                If myElementIds(Counter) = my_Element.Id.IntegerValue Then
+                    myString = CStr(myNumbers(Counter))
                     If DoWiRo = 1 Or DoWiRo = 2 Then
                         my_Element.Parameter(CType(-1001203, Autodesk.Revit.DB.BuiltInParameter)).Set(myString)
                     End If
@@ -330,7 +330,7 @@ Public Module Renumber__Elements
         Next
 
         ' This equals how many elements were given new numbers, 0 when none had a numeric value.
-        Return myNewNumbers.GetUpperBound(0) + 1
+        Return myElementIds.GetUpperBound(0) + 1
 
     End Function
 
