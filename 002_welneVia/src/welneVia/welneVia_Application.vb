@@ -244,7 +244,7 @@ Namespace welneVia
 				Dim currentButtonName7 As String
 				Dim currentButtonDescriptor7 As String
 				Dim currentButtonToolTip7 As String
-				Dim currentButtonFullPath7 As String
+				Dim currentButtonIcon7 As String
 
 				'---
 				currentButtonName7 = myFUNCTION_GetResource("1033_1_RenumberElements")
@@ -253,10 +253,10 @@ Namespace welneVia
 
 				' This string is an image resource name, not a command class. A pulldown has no
 				' command of its own; only its child buttons run commands.
-				currentButtonFullPath7 = "welneVia.Renumber_Elements.png"
+				currentButtonIcon7 = "welneVia.Renumber_Elements.png"
 				Dim PullDown01Data As New Autodesk.Revit.UI.PulldownButtonData(currentButtonDescriptor7, currentButtonName7)
 				PullDown01Data.ToolTip = currentButtonToolTip7
-				PullDown01Data.Image = GetImageStream(currentButtonFullPath7)
+				PullDown01Data.Image = GetImageStream(currentButtonIcon7)
 
 				'Add the stacked items to the panel in order
 				Dim listStacked02 As List(Of RibbonItem) = RibbonPanel01.AddStackedItems(currentButtonData5, currentButtonData6, PullDown01Data)
@@ -518,7 +518,7 @@ Namespace welneVia
 			If imgStream Is Nothing Then Return Nothing
 
 			' Create a new PngBitmapDecoder object to decode the image from the stream.
-			Dim imgDecoder As Object = New System.Windows.Media.Imaging.PngBitmapDecoder(imgStream, System.Windows.Media.Imaging.BitmapCreateOptions.PreservePixelFormat, System.Windows.Media.Imaging.BitmapCacheOption.Default)
+			Dim imgDecoder As System.Windows.Media.Imaging.PngBitmapDecoder = New System.Windows.Media.Imaging.PngBitmapDecoder(imgStream, System.Windows.Media.Imaging.BitmapCreateOptions.PreservePixelFormat, System.Windows.Media.Imaging.BitmapCacheOption.Default)
 
 			' Assign the new bitmap decoder object to the source of the ribbon button.
 			GetImageStream = imgDecoder.Frames(0)
@@ -562,9 +562,9 @@ Namespace welneVia
 		''' </summary>
 		''' <remarks></remarks>
 		Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
-			' Any error in the next three lines jumps to Err_Renamed, so the Result.Succeeded on
-			' 522 is reached only when Process.Start returns normally.
-			On Error GoTo Err_Renamed
+			' Any error in the next three lines jumps to ErrorHandler, so the Result.Succeeded
+			' below is reached only when Process.Start returns normally.
+			On Error GoTo ErrorHandler
 			Dim FilenameDll As String = Me.GetType.Assembly.Location
 			' The help file must sit in the same folder as the DLL. For example,
 			' ...\Addins\welneVia.dll becomes ...\Addins\welneVia_Help.chm.
@@ -573,7 +573,7 @@ Namespace welneVia
 			' file type.
 			Process.Start(FilenameHelp)
 			Return Result.Succeeded
-Err_Renamed:
+ErrorHandler:
 			' Error 5 is reported as a missing help file; any other error shows its number and
 			' description.
 			Select Case Err.Number
