@@ -248,14 +248,14 @@ ErrorHandler:
 			Dim myRoom As Element = my_Element
 			' A side without a room writes Id 0 and keeps the "-----" texts.
 			Dim myRoomId As ElementId = New ElementId(0)
-			Dim myRoomSymA As String = my_roomA_Sym
-			Dim myRoomSymA_temp As String = my_roomB_Sym
+			Dim myRoomNumberA As String = my_roomA_Sym
+			Dim myRoomNameA As String = my_roomB_Sym
 
 			Dim roomB As Boolean = False
 			Dim myRoom2 As Element = my_Element
 			Dim myRoomId2 As ElementId = New ElementId(0)
-			Dim myRoomSymB As String = my_roomA_Sym
-			Dim myRoomSymB_temp As String = my_roomB_Sym
+			Dim myRoomNumberB As String = my_roomA_Sym
+			Dim myRoomNameB As String = my_roomB_Sym
 
 			Dim room As Boolean = False
 
@@ -264,10 +264,10 @@ ErrorHandler:
 			If Not IsNothing(my_Element.PhaseDemolished) Then
 				roomA = False
 				roomB = False
-				myRoomSymA = "<Door demolished>"
-				myRoomSymB = "<Door demolished>"
-				myRoomSymA_temp = "<Door demolished>"
-				myRoomSymB_temp = "<Door demolished>"
+				myRoomNumberA = "<Door demolished>"
+				myRoomNumberB = "<Door demolished>"
+				myRoomNameA = "<Door demolished>"
+				myRoomNameB = "<Door demolished>"
 			Else
 				If Not IsNothing(myFamilyInstance.FromRoom) Then roomA = True
 				If Not IsNothing(myFamilyInstance.ToRoom) Then roomB = True
@@ -284,20 +284,20 @@ ErrorHandler:
 
 					myRoom = myFamilyInstance.FromRoom
 					myRoomId = myFamilyInstance.FromRoom.Id
-					myRoomSymA = myFamilyInstance.FromRoom.Number
-					myRoomSymA_temp = myFamilyInstance.FromRoom.Name
+					myRoomNumberA = myFamilyInstance.FromRoom.Number
+					myRoomNameA = myFamilyInstance.FromRoom.Name
 
 					myRoom2 = myFamilyInstance.ToRoom
 					myRoomId2 = myFamilyInstance.ToRoom.Id
-					myRoomSymB = myFamilyInstance.ToRoom.Number
-					myRoomSymB_temp = myFamilyInstance.ToRoom.Name
+					myRoomNumberB = myFamilyInstance.ToRoom.Number
+					myRoomNameB = myFamilyInstance.ToRoom.Name
 				Else
 					roomA = False
 					roomB = False
-					myRoomSymA = "<Door corrupted>"
-					myRoomSymB = "<Door corrupted>"
-					myRoomSymA_temp = "<Door corrupted>"
-					myRoomSymB_temp = "<Door corrupted>"
+					myRoomNumberA = "<Door corrupted>"
+					myRoomNumberB = "<Door corrupted>"
+					myRoomNameA = "<Door corrupted>"
+					myRoomNameB = "<Door corrupted>"
 					' The parameters are still written with "<Door corrupted>". Only the result
 					' marks the door as defective.
 					myResult = 97
@@ -322,16 +322,16 @@ ErrorHandler:
 				If Not IsNothing(myFamilyInstance.FromRoom) Then
 					myRoom = myFamilyInstance.FromRoom
 					myRoomId = myFamilyInstance.FromRoom.Id
-					myRoomSymA = myFamilyInstance.FromRoom.Number
-					myRoomSymA_temp = myFamilyInstance.FromRoom.Name
+					myRoomNumberA = myFamilyInstance.FromRoom.Number
+					myRoomNameA = myFamilyInstance.FromRoom.Name
 					roomA = True
 				End If
 
 				If Not IsNothing(myFamilyInstance.ToRoom) Then
 					myRoom2 = myFamilyInstance.ToRoom
 					myRoomId2 = myFamilyInstance.ToRoom.Id
-					myRoomSymB = myFamilyInstance.ToRoom.Number
-					myRoomSymB_temp = myFamilyInstance.ToRoom.Name
+					myRoomNumberB = myFamilyInstance.ToRoom.Number
+					myRoomNameB = myFamilyInstance.ToRoom.Name
 					roomB = True
 				End If
 			End If
@@ -343,24 +343,24 @@ ErrorHandler:
 			Dim roomName_StringCompareCheck As String = ""
 
 			If roomA = True Then
-				roomNumber = myRoomSymA.ToString
+				roomNumber = myRoomNumberA.ToString
 				' Strips a trailing room number from the name. For name "Office 101" and number
 				' "101", Left gives "Office " and Right gives "101". They match, so the name
 				' becomes "Office " with its trailing space kept.
-				roomName = Left(myRoomSymA_temp, Len(myRoomSymA_temp) - Len(roomNumber))				'Trim Room Name
-				roomName_StringCompareCheck = Right(myRoomSymA_temp, Len(roomNumber))					'Check, if deleted info was the room Number
+				roomName = Left(myRoomNameA, Len(myRoomNameA) - Len(roomNumber))				'Trim Room Name
+				roomName_StringCompareCheck = Right(myRoomNameA, Len(roomNumber))					'Check, if deleted info was the room Number
 
 				If roomNumber = roomName_StringCompareCheck Then
-					myRoomSymA_temp = roomName
+					myRoomNameA = roomName
 				End If
 			End If
 			If roomB = True Then
-				roomNumber = myRoomSymB.ToString
-				roomName = Left(myRoomSymB_temp, Len(myRoomSymB_temp) - Len(roomNumber))				'Trim Room Name
-				roomName_StringCompareCheck = Right(myRoomSymB_temp, Len(roomNumber))					'Check, if deleted info was the room Number
+				roomNumber = myRoomNumberB.ToString
+				roomName = Left(myRoomNameB, Len(myRoomNameB) - Len(roomNumber))				'Trim Room Name
+				roomName_StringCompareCheck = Right(myRoomNameB, Len(roomNumber))					'Check, if deleted info was the room Number
 
 				If roomNumber = roomName_StringCompareCheck Then
-					myRoomSymB_temp = roomName
+					myRoomNameB = roomName
 				End If
 			End If
 			'*********************************
@@ -397,7 +397,7 @@ ErrorHandler:
 
 				If myParameter.Definition.Name.Equals("RT_RoomA_Number") Then
 					found_RoomA_Number = True
-					myParameter.Set(myRoomSymA)
+					myParameter.Set(myRoomNumberA)
 					' An integer RT_RoomA_Number marks old shared parameters. The value is already
 					' set, but 98 is returned at once and the caller stops the whole run.
 					If myParameter.StorageType = StorageType.Integer Then
@@ -408,7 +408,7 @@ ErrorHandler:
 
 				If myParameter.Definition.Name.Equals("RT_RoomA_Name") Then
 					found_RoomA_Name = True
-					myParameter.Set(myRoomSymA_temp)
+					myParameter.Set(myRoomNameA)
 				End If
 
 				If myParameter.Definition.Name.Equals("RT_RoomB_Id") Then
@@ -418,12 +418,12 @@ ErrorHandler:
 
 				If myParameter.Definition.Name.Equals("RT_RoomB_Number") Then
 					found_RoomB_Number = True
-					myParameter.Set(myRoomSymB)
+					myParameter.Set(myRoomNumberB)
 				End If
 
 				If myParameter.Definition.Name.Equals("RT_RoomB_Name") Then
 					found_RoomB_Name = True
-					myParameter.Set(myRoomSymB_temp)
+					myParameter.Set(myRoomNameB)
 				End If
 
 				'*****
