@@ -153,7 +153,7 @@ ErrorHandler:
         'History   : 2011.02.23 created
         '---------------------------------
 
-        myFUNCTION_Read_ParameterName = "RT_Reversed"
+        myFUNCTION_Read_ParameterName = my_Parameter101Name
 
         ' Any group or index outside the table returns "RT_Reversed".
         Select Case Group
@@ -161,18 +161,18 @@ ErrorHandler:
             ' categories.
             Case 1, 2
                 Select Case i
-                    Case 1 : myFUNCTION_Read_ParameterName = "RT_Reversed"
-                    Case 2 : myFUNCTION_Read_ParameterName = "RT_RoomA_Id"
-                    Case 3 : myFUNCTION_Read_ParameterName = "RT_RoomA_Number"
-                    Case 4 : myFUNCTION_Read_ParameterName = "RT_RoomA_Name"
-                    Case 5 : myFUNCTION_Read_ParameterName = "RT_RoomB_Id"
-                    Case 6 : myFUNCTION_Read_ParameterName = "RT_RoomB_Number"
-                    Case 7 : myFUNCTION_Read_ParameterName = "RT_RoomB_Name"
+                    Case 1 : myFUNCTION_Read_ParameterName = my_Parameter101Name
+                    Case 2 : myFUNCTION_Read_ParameterName = my_Parameter102Name
+                    Case 3 : myFUNCTION_Read_ParameterName = my_Parameter103Name
+                    Case 4 : myFUNCTION_Read_ParameterName = my_Parameter104Name
+                    Case 5 : myFUNCTION_Read_ParameterName = my_Parameter105Name
+                    Case 6 : myFUNCTION_Read_ParameterName = my_Parameter106Name
+                    Case 7 : myFUNCTION_Read_ParameterName = my_Parameter107Name
                 End Select
             Case 3
                 Select Case i
-                    Case 1 : myFUNCTION_Read_ParameterName = "RT_CurrentRevision"
-                    Case 2 : myFUNCTION_Read_ParameterName = "RT_CurrentRevisionDescription"
+                    Case 1 : myFUNCTION_Read_ParameterName = my_Parameter301Name
+                    Case 2 : myFUNCTION_Read_ParameterName = my_Parameter302Name
                 End Select
         End Select
 
@@ -194,18 +194,18 @@ ErrorHandler:
         Select Case Group
             Case 1, 2
                 Select Case i
-                    Case 1 : myFUNCTION_Read_ParameterType = 1	'"RT_Reversed"
-                    Case 2 : myFUNCTION_Read_ParameterType = 1	'"RT_RoomA_Id"
-                    Case 3 : myFUNCTION_Read_ParameterType = 2	'"RT_RoomA_Number"
-                    Case 4 : myFUNCTION_Read_ParameterType = 2	'"RT_RoomA_Name"
-                    Case 5 : myFUNCTION_Read_ParameterType = 1	'"RT_RoomB_Id"
-                    Case 6 : myFUNCTION_Read_ParameterType = 2	'"RT_RoomB_Number"
-                    Case 7 : myFUNCTION_Read_ParameterType = 2	'"RT_RoomB_Name"
+                    Case 1 : myFUNCTION_Read_ParameterType = my_Parameter101Type	'"RT_Reversed"
+                    Case 2 : myFUNCTION_Read_ParameterType = my_Parameter102Type	'"RT_RoomA_Id"
+                    Case 3 : myFUNCTION_Read_ParameterType = my_Parameter103Type	'"RT_RoomA_Number"
+                    Case 4 : myFUNCTION_Read_ParameterType = my_Parameter104Type	'"RT_RoomA_Name"
+                    Case 5 : myFUNCTION_Read_ParameterType = my_Parameter105Type	'"RT_RoomB_Id"
+                    Case 6 : myFUNCTION_Read_ParameterType = my_Parameter106Type	'"RT_RoomB_Number"
+                    Case 7 : myFUNCTION_Read_ParameterType = my_Parameter107Type	'"RT_RoomB_Name"
                 End Select
             Case 3
                 Select Case i
-                    Case 1 : myFUNCTION_Read_ParameterType = 2	'"RT_CurrentRevision"
-                    Case 2 : myFUNCTION_Read_ParameterType = 2	'"RT_CurrentRevisionDescription"
+                    Case 1 : myFUNCTION_Read_ParameterType = my_Parameter301Type	'"RT_CurrentRevision"
+                    Case 2 : myFUNCTION_Read_ParameterType = my_Parameter302Type	'"RT_CurrentRevisionDescription"
                 End Select
         End Select
 
@@ -329,17 +329,17 @@ FExit:
         Dim my_Group As Integer
 
         For my_Group = 1 To 3
-            DefGroup_Name = "RT_Group_Door"
-            DefGroup_VariableId_Max = 7
+            DefGroup_Name = my_Group1Name
+            DefGroup_VariableId_Max = my_Parameter1ALL
             Select Case my_Group
                 Case 2
                     ' Windows use the door group and the same names, so Definitions.Item finds the
                     ' definition made in the door pass.
-                    DefGroup_Name = "RT_Group_Door"
-                    DefGroup_VariableId_Max = 7
+                    DefGroup_Name = my_Group1Name
+                    DefGroup_VariableId_Max = my_Parameter1ALL
                 Case 3
-                    DefGroup_Name = "RT_Group_Sheet"
-                    DefGroup_VariableId_Max = 2
+                    DefGroup_Name = my_Group3Name
+                    DefGroup_VariableId_Max = my_Parameter3ALL
             End Select
 
             Dim myGroup As DefinitionGroup

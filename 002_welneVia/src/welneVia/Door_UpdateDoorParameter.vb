@@ -378,7 +378,7 @@ ErrorHandler:
 			Dim found_RoomB_Name As Boolean = False
 
 			For Each myParameter As Parameter In my_Element.Parameters
-				If myParameter.Definition.Name.Equals("RT_Reversed") Then
+				If myParameter.Definition.Name.Equals(my_Parameter101Name) Then
 					Dim setReversed As Boolean = False
 					Dim setNotReversed As Boolean = False
 					found_Reversed = True
@@ -390,12 +390,12 @@ ErrorHandler:
 					End If
 				End If
 
-				If myParameter.Definition.Name.Equals("RT_RoomA_Id") Then
+				If myParameter.Definition.Name.Equals(my_Parameter102Name) Then
 					found_RoomA_Id = True
 					myParameter.Set(myRoomId.IntegerValue)
 				End If
 
-				If myParameter.Definition.Name.Equals("RT_RoomA_Number") Then
+				If myParameter.Definition.Name.Equals(my_Parameter103Name) Then
 					found_RoomA_Number = True
 					myParameter.Set(myRoomNumberA)
 					' An integer RT_RoomA_Number marks old shared parameters. The value is already
@@ -406,22 +406,22 @@ ErrorHandler:
 					End If
 				End If
 
-				If myParameter.Definition.Name.Equals("RT_RoomA_Name") Then
+				If myParameter.Definition.Name.Equals(my_Parameter104Name) Then
 					found_RoomA_Name = True
 					myParameter.Set(myRoomNameA)
 				End If
 
-				If myParameter.Definition.Name.Equals("RT_RoomB_Id") Then
+				If myParameter.Definition.Name.Equals(my_Parameter105Name) Then
 					found_RoomB_Id = True
 					myParameter.Set(myRoomId2.IntegerValue)
 				End If
 
-				If myParameter.Definition.Name.Equals("RT_RoomB_Number") Then
+				If myParameter.Definition.Name.Equals(my_Parameter106Name) Then
 					found_RoomB_Number = True
 					myParameter.Set(myRoomNumberB)
 				End If
 
-				If myParameter.Definition.Name.Equals("RT_RoomB_Name") Then
+				If myParameter.Definition.Name.Equals(my_Parameter107Name) Then
 					found_RoomB_Name = True
 					myParameter.Set(myRoomNameB)
 				End If

@@ -687,13 +687,13 @@ Partial Public Class Excel_Export_FORM
                 myExcelCell.Borders(4).LineStyle = 9  'xlNone=-4142 / xlContinuous=1 / xlDot=-4115 / xlDouble=-4119
                 myExcelCell.Borders(4).Weight = 4  'xlThin = 2 / xlMedium = -4138 / xlThick = 4
                 ' FORMAT Cell - GREY
-                If my_Col = "RT_Reversed" Or
-                    my_Col = "RT_RoomA_Id" Or
-                    my_Col = "RT_RoomA_Number" Or
-                    my_Col = "RT_RoomA_Name" Or
-                    my_Col = "RT_RoomB_Id" Or
-                    my_Col = "RT_RoomB_Number" Or
-                    my_Col = "RT_RoomB_Name" Then
+                If my_Col = my_Parameter101Name Or
+                    my_Col = my_Parameter102Name Or
+                    my_Col = my_Parameter103Name Or
+                    my_Col = my_Parameter104Name Or
+                    my_Col = my_Parameter105Name Or
+                    my_Col = my_Parameter106Name Or
+                    my_Col = my_Parameter107Name Then
                     ' These RT_ headers are shaded like the fixed header columns.
                     myExcelCell.Interior.Color = RGB(190, 190, 190)
                 End If
