@@ -86,8 +86,8 @@ Public Class Excel_Export
 
         ' The form is not shown here. Only myFUNCTION_CreateExcel is called, with the document and
         ' the three collected sets.
-        Dim xlUnit As New Excel_Export_FORM
-        With xlUnit
+        Dim xlForm As New Excel_Export_FORM
+        With xlForm
             .myFUNCTION_CreateExcel(rvtDoc, elemSet_2, elemSet_Doors, elemSet_Rooms, elemSet_Areas)
         End With
 
