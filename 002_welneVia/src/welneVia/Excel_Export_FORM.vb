@@ -114,7 +114,7 @@ Partial Public Class Excel_Export_FORM
         End If
 
         ' Progress Bar
-        ProgressBar_Export.Value = CInt(bar_value)
+        ProgressBar_Export.Value = bar_value
 
         ' Progress Bar - TEXT
         Label_Percent.Text = CStr(bar_value) & "%"
