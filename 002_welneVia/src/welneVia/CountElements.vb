@@ -36,7 +36,7 @@ Public Class CountElements : Implements IExternalCommand
 		Dim AreaSummaries(4) As Double
 		Dim Output_SumAreas(4) As String
 		Dim DictElements As new Dictionary (Of String, Integer)
-		Dim Exclude As Integer = 0
+		Dim iCurrent As Integer = 0
 		Dim iAll As Integer = 0
 		Dim Selected_Elements As String = ""
 		Dim Selected_Elements_comment As String = ""
@@ -55,10 +55,10 @@ Public Class CountElements : Implements IExternalCommand
 			
 			For Each thisElement In Selection
 
-				' Exclude runs from 1 to iAll and is passed as the element's position in the run.
-				Exclude += 1
+				' iCurrent runs from 1 to iAll and is passed as the element's position in the run.
+				iCurrent += 1
 				
-				myFUNCTION_DoCheck(Document, thisElement, Exclude, iAll, AreaSummaries, DictElements)
+				myFUNCTION_DoCheck(Document, thisElement, iCurrent, iAll, AreaSummaries, DictElements)
 
 			Next
 			
@@ -91,11 +91,11 @@ Public Class CountElements : Implements IExternalCommand
 			CountIterator.Reset()
 			While CountIterator.MoveNext()
 
-				Exclude += 1
+				iCurrent += 1
 				
 				thisElement = CountIterator.Current
 				
-				myFUNCTION_DoCheck(Document, thisElement, Exclude, iAll, AreaSummaries, DictElements)
+				myFUNCTION_DoCheck(Document, thisElement, iCurrent, iAll, AreaSummaries, DictElements)
 				
 			End While
 				
