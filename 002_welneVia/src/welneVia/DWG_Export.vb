@@ -75,42 +75,42 @@ Public Class DWG_Export
 
 
             'get settings from xml-pcp-file
-            Dim myP1 As String = "1"
-            Dim myP2 As String = "3"
-            Dim myP3 As String = "1"
-            Dim myP4 As String = "5"
-            Dim myP5 As String = "1"
-            Dim myP6 As String = "0"
-            Dim myP7 As String = "ISO13567"
+            Dim mySettings_PropOverrides As String = "1"
+            Dim mySettings_LineScaling As String = "3"
+            Dim mySettings_SharedCoords As String = "1"
+            Dim mySettings_TargetUnit As String = "5"
+            Dim mySettings_ExportOfSolids As String = "1"
+            Dim mySettings_ExportingAreas As String = "0"
+            Dim mySettings_LayerMapping As String = "ISO13567"
             If xml_Parameters_Bool_Pcp = True Then
-                myP1 = xml_Array_Pcp(1, 1)
-                myP2 = xml_Array_Pcp(2, 1)
-                myP3 = xml_Array_Pcp(3, 1)
-                myP4 = xml_Array_Pcp(4, 1)
-                myP5 = xml_Array_Pcp(5, 1)
-                myP6 = xml_Array_Pcp(6, 1)
-                myP7 = xml_Array_Pcp(7, 1)
+                mySettings_PropOverrides = xml_Array_Pcp(1, 1)
+                mySettings_LineScaling = xml_Array_Pcp(2, 1)
+                mySettings_SharedCoords = xml_Array_Pcp(3, 1)
+                mySettings_TargetUnit = xml_Array_Pcp(4, 1)
+                mySettings_ExportOfSolids = xml_Array_Pcp(5, 1)
+                mySettings_ExportingAreas = xml_Array_Pcp(6, 1)
+                mySettings_LayerMapping = xml_Array_Pcp(7, 1)
             End If
 
             'configure props for options
             DWGOption.PropOverrides = PropOverrideMode.ByEntity
-            If myP1 = "2" Then DWGOption.PropOverrides = PropOverrideMode.ByLayer
-            If myP1 = "3" Then DWGOption.PropOverrides = PropOverrideMode.NewLayer
+            If mySettings_PropOverrides = "2" Then DWGOption.PropOverrides = PropOverrideMode.ByLayer
+            If mySettings_PropOverrides = "3" Then DWGOption.PropOverrides = PropOverrideMode.NewLayer
             DWGOption.LineScaling = LineScaling.PaperSpace
-            If myP2 = "1" Then DWGOption.LineScaling = LineScaling.ModelSpace
-            If myP2 = "2" Then DWGOption.LineScaling = LineScaling.ViewScale
+            If mySettings_LineScaling = "1" Then DWGOption.LineScaling = LineScaling.ModelSpace
+            If mySettings_LineScaling = "2" Then DWGOption.LineScaling = LineScaling.ViewScale
             DWGOption.SharedCoords = False
-            If myP3 = "2" Then DWGOption.SharedCoords = True
+            If mySettings_SharedCoords = "2" Then DWGOption.SharedCoords = True
             DWGOption.TargetUnit = ExportUnit.Meter
-            If myP4 = "1" Then DWGOption.TargetUnit = ExportUnit.Centimeter
-            If myP4 = "2" Then DWGOption.TargetUnit = ExportUnit.Millimeter
-            If myP4 = "3" Then DWGOption.TargetUnit = ExportUnit.Foot
-            If myP4 = "4" Then DWGOption.TargetUnit = ExportUnit.Inch
+            If mySettings_TargetUnit = "1" Then DWGOption.TargetUnit = ExportUnit.Centimeter
+            If mySettings_TargetUnit = "2" Then DWGOption.TargetUnit = ExportUnit.Millimeter
+            If mySettings_TargetUnit = "3" Then DWGOption.TargetUnit = ExportUnit.Foot
+            If mySettings_TargetUnit = "4" Then DWGOption.TargetUnit = ExportUnit.Inch
             DWGOption.ExportOfSolids = SolidGeometry.Polymesh
-            If myP5 = "2" Then DWGOption.ExportOfSolids = SolidGeometry.ACIS
+            If mySettings_ExportOfSolids = "2" Then DWGOption.ExportOfSolids = SolidGeometry.ACIS
             DWGOption.ExportingAreas = False
-            If myP6 = "1" Then DWGOption.ExportingAreas = True
-            DWGOption.LayerMapping = myP7
+            If mySettings_ExportingAreas = "1" Then DWGOption.ExportingAreas = True
+            DWGOption.LayerMapping = mySettings_LayerMapping
 
 
             'Standards settings
