@@ -73,18 +73,18 @@ namespace DuctSplitter
             }
             
             
-            PopisForm popFrom = new PopisForm();
+            PopisForm popisForm = new PopisForm();
             try
             {
                 
                 // Numbering starts at 1 unless the user changes it.
-                popFrom.txtIndex.Text = "1";
-                popFrom.onSelect += f_onSelect;
-                popFrom.ShowDialog(_hWndRevit);
+                popisForm.txtIndex.Text = "1";
+                popisForm.onSelect += f_onSelect;
+                popisForm.ShowDialog(_hWndRevit);
             }
             finally
             {
-                popFrom.Dispose();
+                popisForm.Dispose();
             }
                 return Result.Succeeded;
         }
@@ -136,7 +136,7 @@ namespace DuctSplitter
                     Parameter mark = curve.get_Parameter("Mark");
                     if (mark != null)
                     {
-                        bool m = mark.Set(type.markID.ToString());
+                        mark.Set(type.markID.ToString());
                     }
                 }
             }
@@ -161,7 +161,7 @@ namespace DuctSplitter
             // deeper calls follow every neighbour.
             if (selectedDirection != null)
             {
-                List<MEPCurve> tmp = connected.OfType<MEPCurve>().Where(p => p.Id != selectedDirection).ToList();
+                List<MEPCurve> tmp = connected.Where(p => p.Id != selectedDirection).ToList();
                 foreach (MEPCurve t in tmp)
                 {
                     connected.Remove(t);

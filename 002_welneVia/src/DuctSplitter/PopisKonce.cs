@@ -152,9 +152,8 @@ namespace DuctSplitter
                         foreach (Connector con in mc.ConnectorManager.Connectors)
                         {
                             var conRefs = con.AllRefs.OfType<Connector>().ToList();
-                            foreach (var conRef in conRefs)
+                            foreach (Connector currentCon in conRefs)
                             {
-                                Connector currentCon = conRef;
                                 if (currentCon.Owner.Id != ownerID && currentCon.Owner.Id != mc.Id)
                                 {
                                     if (currentCon.Owner.Category.Id.IntegerValue == (int)BuiltInCategory.OST_DuctTerminal)
@@ -172,9 +171,8 @@ namespace DuctSplitter
                         foreach (Connector con in mc.MEPModel.ConnectorManager.Connectors)
                         {
                             var conRefs = con.AllRefs.OfType<Connector>().ToList();
-                            foreach (var conRef in conRefs)
+                            foreach (Connector currentCon in conRefs)
                             {
-                                Connector currentCon = conRef;
                                 if (currentCon.Owner.Id != ownerID && currentCon.Owner.Id != mc.Id)
                                 {
                                     if (currentCon.Owner.Category.Id.IntegerValue == (int)BuiltInCategory.OST_DuctTerminal)
@@ -377,7 +375,7 @@ namespace DuctSplitter
             {
                 startPoint = getStartPoint(mc, document.GetElement(selectedDirection), null);
                 inElements = getConnectedElem(mc, ConnectorType.End, startPoint);
-                List<ElementId> ToDelete = inElements.OfType<ElementId>().Where(p => (p != selectedDirection)).ToList();
+                List<ElementId> ToDelete = inElements.Where(p => (p != selectedDirection)).ToList();
                 foreach (ElementId item in ToDelete)
                 {
                     inElements.Remove(item);

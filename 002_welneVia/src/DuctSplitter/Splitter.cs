@@ -46,9 +46,8 @@ namespace DuctSplitter
             uiDoc = uiApp.ActiveUIDocument;
             document = uiDoc.Document;
             view = document.ActiveView;
-            double maxSpojka = 0;
-            List<Autodesk.Revit.DB.MEPCurve> duct0 = uiDoc.Selection.Elements.OfType<Autodesk.Revit.DB.MEPCurve>().ToList();
-            foreach (Element e in duct0)
+            List<Autodesk.Revit.DB.MEPCurve> selectedCurves = uiDoc.Selection.Elements.OfType<Autodesk.Revit.DB.MEPCurve>().ToList();
+            foreach (Element e in selectedCurves)
             {
                 uiDoc.Selection.Elements.Add(e);
             }
@@ -72,7 +71,7 @@ namespace DuctSplitter
                     sf.split += new EventHandler(f_split);
                 }
 
-                DialogResult dr = sf.ShowDialog(_hWndRevit);
+                sf.ShowDialog(_hWndRevit);
 
             }
 
@@ -180,8 +179,8 @@ namespace DuctSplitter
             delkaRect = Utils.getFeet(double.Parse((sender as SettingsForm).txtRectDelka.Text));
             delkaRound = Utils.getFeet(double.Parse((sender as SettingsForm).txtRoundDelka.Text));
             delkaPipe = Utils.getFeet(double.Parse((sender as SettingsForm).txtPipeDelka.Text));
-            List<Autodesk.Revit.DB.MEPCurve> duct0 = uiDoc.Selection.Elements.OfType<Autodesk.Revit.DB.MEPCurve>().ToList();
-            if (duct0.Count <= 0)
+            List<Autodesk.Revit.DB.MEPCurve> selectedCurves = uiDoc.Selection.Elements.OfType<Autodesk.Revit.DB.MEPCurve>().ToList();
+            if (selectedCurves.Count <= 0)
                 return;
             splitMepCurves();
         }
@@ -198,8 +197,7 @@ namespace DuctSplitter
                 {
                     continue;
                 }
-                Element MEPCurve = el;
-                MEPCurve c = MEPCurve as MEPCurve;
+                MEPCurve c = el as MEPCurve;
                 double maxDelka = 1500;
                 // Pipes take the pipe length. For ducts, reading Diameter throws on non-round
                 // shapes, and the catch picks the rectangular length instead.
@@ -235,7 +233,7 @@ namespace DuctSplitter
                     sf.d = c;
                     sf.lblDuctName.Text = c.Name.Trim();
                     sf.onSet += new EventHandler(f_onSet);
-                    var dr=sf.ShowDialog(_hWndRevit);
+                    sf.ShowDialog(_hWndRevit);
 
                 }
                 else
@@ -257,10 +255,10 @@ namespace DuctSplitter
         private void splitMepCurve(MEPCurve d, double spojka, double delka)
         {
             LocationCurve curve = d.Location as LocationCurve;
-            double delkaKanalVcm = curve.Curve.Length ;
+            double delkaKanalu = curve.Curve.Length ;
             // Number of full piece+coupling steps that fit. Example: 10 ft with 4 ft pieces and
             // 0.5 ft couplings gives trunc(10/4.5) = 2. When it is 0 the curve is left unsplit.
-            double cntElementu = Math.Truncate(delkaKanalVcm / (delka + spojka));
+            double cntElementu = Math.Truncate(delkaKanalu / (delka + spojka));
             if (cntElementu == 0) return;
             // An exception leaves through the using, which rolls the split back.
             using Transaction t = new Transaction(document);
@@ -278,8 +276,8 @@ namespace DuctSplitter
                 {
                     // Gathers the connectors of other elements joined to this element's ends, so
                     // they can be reconnected to the new outer pieces.
-                    List<Connector> refs0 = conn.AllRefs.OfType<Connector>().ToList();
-                    foreach (Connector c in refs0.Where(p => p.Owner.Id.IntegerValue!=d.Id.IntegerValue))
+                    List<Connector> refs = conn.AllRefs.OfType<Connector>().ToList();
+                    foreach (Connector c in refs.Where(p => p.Owner.Id.IntegerValue!=d.Id.IntegerValue))
                     {
                         if (conn.Origin.IsAlmostEqualTo(p0))
                         {
@@ -297,8 +295,8 @@ namespace DuctSplitter
                 {
                     Joins j = new Joins();
                     j.point = conn.Origin;
-                    List<Connector> refs0 = conn.AllRefs.OfType<Connector>().ToList();
-                    foreach (Connector c in refs0)
+                    List<Connector> refs = conn.AllRefs.OfType<Connector>().ToList();
+                    foreach (Connector c in refs)
                     {
                         Element f = c.Owner;
                         if (f is FamilyInstance)
@@ -368,7 +366,7 @@ namespace DuctSplitter
             }
             //last element, from what is left after the full pieces and their couplings; when
             // nothing is left there is no last piece (a piece of length 0 cannot be made)
-            if (cntElementu * delka + cntElementu * spojka < delkaKanalVcm)
+            if (cntElementu * delka + cntElementu * spojka < delkaKanalu)
             {
                 MEPCurve d1 = Duplicate(d) as MEPCurve;
                 lastDelkaKanal.Add(d1);
@@ -381,7 +379,7 @@ namespace DuctSplitter
                     }
                     else
                     {
-                        double restLen = delkaKanalVcm - (cntElementu * delka + cntElementu * spojka);
+                        double restLen = delkaKanalu - (cntElementu * delka + cntElementu * spojka);
                         conn.Origin = p0.Add(direction.Multiply(restLen));
                         co1 = new XYZ(conn.Origin.X, conn.Origin.Y, conn.Origin.Z);
                         c1 = conn;
@@ -436,11 +434,11 @@ namespace DuctSplitter
                                 continue;
                             foreach (Connector connToTest in mc2.ConnectorManager.Connectors)
                             {
-                                double abc=connToTest.Origin.DistanceTo(conn.Origin);
+                                double distance=connToTest.Origin.DistanceTo(conn.Origin);
                                 // Two free ends count as neighbours when no more than one coupling
                                 // length apart, with a small tolerance. Each such pair gets a
                                 // union fitting with a running NCHM_n mark.
-                                if (abc <= spojka + 0.00005)
+                                if (distance <= spojka + 0.00005)
                                 {
                                     connToMatch = connToTest;
                                     break;
@@ -453,8 +451,6 @@ namespace DuctSplitter
                         }
                         if (connToMatch != null)
                         {
-                            XYZ o1 = new XYZ(conn.Origin.X, conn.Origin.Y, conn.Origin.Z);
-                            XYZ o2 = new XYZ(connToMatch.Origin.X, connToMatch.Origin.Y, connToMatch.Origin.Z);
                             FamilyInstance f1 = document.Create.NewUnionFitting(conn, connToMatch);
                             Parameter nchml = f1.get_Parameter(BuiltInParameter.ALL_MODEL_MARK);
                             if (nchml != null)
@@ -493,10 +489,9 @@ namespace DuctSplitter
                 foreach(Joins j in origFitings)
                 {
                     if (j.c == null) continue;
-                    double abc= lc.Curve.Distance(j.c.Origin);
-                    if (abc <= beka)
+                    double distance= lc.Curve.Distance(j.c.Origin);
+                    if (distance <= beka)
                     {
-                        MEPCurve mepc = document.GetElement(j.c.Owner.Id) as MEPCurve;
                         document.Create.NewTakeoffFitting(j.c, mc);
                         lj.Add(j);
                     }
