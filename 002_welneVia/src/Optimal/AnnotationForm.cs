@@ -52,11 +52,11 @@ namespace Optimal
 
             // Only systems with elements in this view are listed, sorted by name for the combo
             // box.
-            ElementClassFilter familyInstanceFilter = new ElementClassFilter(typeof(MEPSystem));
+            ElementClassFilter systemFilter = new ElementClassFilter(typeof(MEPSystem));
             FilteredElementCollector collector = new FilteredElementCollector(document, view.Id);
 
 
-            List<MEPSystem> systems = collector.WherePasses(familyInstanceFilter).OfType<MEPSystem>().ToList();
+            List<MEPSystem> systems = collector.WherePasses(systemFilter).OfType<MEPSystem>().ToList();
 
             cmbSystem.DataSource = systems.OrderBy(p => p.Name).ToList();
             cmbSystem.DisplayMember = "Name";
@@ -78,10 +78,10 @@ namespace Optimal
         {
             // The symbol list holds every family symbol in the document, whatever system is
             // chosen. It is rebuilt each time the system selection changes.
-            ElementClassFilter familyInstanceFilter = new ElementClassFilter(typeof(FamilySymbol));
-            FilteredElementCollector collectordetumbasymbol = new FilteredElementCollector(document);
+            ElementClassFilter symbolFilter = new ElementClassFilter(typeof(FamilySymbol));
+            FilteredElementCollector symbolCollector = new FilteredElementCollector(document);
 
-            List<Element> symbols = collectordetumbasymbol.WherePasses(familyInstanceFilter).ToList();
+            List<Element> symbols = symbolCollector.WherePasses(symbolFilter).ToList();
 
             cmbSymbols.DataSource = symbols.OrderBy(p => p.Name).ToList(); 
             cmbSymbols.DisplayMember = "Name";
@@ -339,14 +339,13 @@ namespace Optimal
                     double carry = 0;
                     foreach (XYZ point in hs.Tessellate())
                     {
-                        XYZ pointf = point;
-                        XYZ p3 = ProjectPointOntoPlane(pointf, view.SketchPlane.GetPlane().Normal);
+                        XYZ p3 = ProjectPointOntoPlane(point, view.SketchPlane.GetPlane().Normal);
 
                         if (prev != null)
                         {
                             try 
                             {
-                                Line l2 = Line.CreateBound(prev, p3) as Line;
+                                Line l2 = Line.CreateBound(prev, p3);
                                 d = l2.Direction;
 
                                 n = view.SketchPlane.GetPlane().Normal;
@@ -587,8 +586,7 @@ namespace Optimal
                         double carry = 0;
                         foreach (XYZ point in hs.Tessellate())
                         {
-                            XYZ pointf = point;
-                            XYZ p3 = ProjectPointOntoPlane(pointf, view.SketchPlane.GetPlane().Normal);
+                            XYZ p3 = ProjectPointOntoPlane(point, view.SketchPlane.GetPlane().Normal);
 
                             if (prev != null)
                             {
@@ -596,7 +594,7 @@ namespace Optimal
                                 {
 
                                     
-                                    Line l2 = Line.CreateBound(prev, p3) as Line;
+                                    Line l2 = Line.CreateBound(prev, p3);
 
                                     d = l2.Direction;
 

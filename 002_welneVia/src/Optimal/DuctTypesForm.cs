@@ -99,8 +99,8 @@ namespace Optimal
             {
                 // The column indexes follow the designer order: 0 ID, 1 Type, 2 Name, 3 Diameter,
                 // 4 Izolace, 5 Tloustka.
-                Object obj = row.Cells[4].Value;
-                if (obj == null)
+                Object insulationType = row.Cells[4].Value;
+                if (insulationType == null)
                 {
                     Valid = false;
                     // ErrorText holds one message per row, so if both checks fail the thickness
@@ -108,10 +108,10 @@ namespace Optimal
                     row.ErrorText = "Vyberte prosím typ izolace";
                 }
 
-                double toInt = 0.0d;
+                double thickness = 0.0d;
                 // Thickness text must parse as a double in the current culture. A value of 0 is
                 // accepted here but is skipped when insulation is created.
-                if (!Double.TryParse(row.Cells[5].Value.ToString(), out toInt))
+                if (!Double.TryParse(row.Cells[5].Value.ToString(), out thickness))
                 {
                     Valid = false;
                     row.ErrorText = "Zadejte prosím tlouštku izolace";
@@ -129,7 +129,7 @@ namespace Optimal
                 // re-applying replaces the old insulation instead of adding a second layer.
                 List<ElementId> existingIsolationIds = InsulationLiningBase.GetInsulationIds(document, toTagId).ToList();
                 document.Delete(existingIsolationIds);
-                DuctInsulation insulation = DuctInsulation.Create(document, toTagId, selectedInsulationId, tloustka);
+                DuctInsulation.Create(document, toTagId, selectedInsulationId, tloustka);
             }
             catch
             {
@@ -144,7 +144,7 @@ namespace Optimal
                 // thickness replace whatever was there.
                 List<ElementId> existingIsolationIds = InsulationLiningBase.GetInsulationIds(document, toTagId).ToList();
                 document.Delete(existingIsolationIds);
-                PipeInsulation insulation = PipeInsulation.Create(document, toTagId, selectedInsulationId, tloustka);
+                PipeInsulation.Create(document, toTagId, selectedInsulationId, tloustka);
             }
             catch
             {
@@ -382,9 +382,8 @@ namespace Optimal
 
                     }
                 }
-                foreach (TypesFind item in typesFinded)
+                foreach (TypesFind currentItem in typesFinded)
                 {
-                    TypesFind currentItem = item;
                     // The row's ID is the type's element id. btnCreate and btnLoad parse it back
                     // with Int32.Parse, so it must stay an integer string.
                     Element elem = document.GetElement(new ElementId(currentItem.typeID));
@@ -533,9 +532,8 @@ namespace Optimal
                         }
                     }
                 }
-                foreach (TypesFind item in finded)
+                foreach (TypesFind currentItem in finded)
                 {
-                    TypesFind currentItem = item;
                     Element elem = document.GetElement(new ElementId(currentItem.typeID));
                     DataRow row = dt.NewRow();
                     row["ID"] = elem.Id.IntegerValue.ToString();
@@ -592,7 +590,7 @@ namespace Optimal
             // Only insulation types matching the system kind are offered. ValueMember "Id" makes
             // each cell's Value an ElementId, which the create, save and load code read back with
             // "as ElementId".
-            comboFilter.DataSource = selectableElements as List<Element>;
+            comboFilter.DataSource = selectableElements;
             comboFilter.DisplayMember = "Name";
             comboFilter.ValueMember = "Id";
         }
@@ -629,15 +627,15 @@ namespace Optimal
 
         private void btnSave_Click(object sender, EventArgs e)
         {
-            SaveFileDialog saveFileDialog1 = new SaveFileDialog();
-            saveFileDialog1.Filter = "TXT file (*.txt)|*.txt";
+            SaveFileDialog saveFileDialog = new SaveFileDialog();
+            saveFileDialog.Filter = "TXT file (*.txt)|*.txt";
 
-            if (saveFileDialog1.ShowDialog() == DialogResult.OK)
+            if (saveFileDialog.ShowDialog() == DialogResult.OK)
             {
                 // Each line is "typeId;diameter;insulationId;thickness" in UTF-8, for example
                 // "12345;100;67890;40". A missing insulation type or an empty thickness is written
                 // as -1.
-                using (StreamWriter writetext = new StreamWriter(saveFileDialog1.FileName,false, System.Text.Encoding.UTF8))
+                using (StreamWriter writetext = new StreamWriter(saveFileDialog.FileName,false, System.Text.Encoding.UTF8))
                 {
                     foreach (DataGridViewRow row in dataGridView1.Rows)
                     {
