@@ -34,8 +34,8 @@ namespace PlochaMistnosti
         {
             // This transaction only makes a missing flag parameter readable. It is rolled back on
             // both paths, so the parameter binding is not kept.
-            Transaction transaction1 = new Transaction(document, "check style");
-            transaction1.Start();
+            Transaction transaction = new Transaction(document, "check style");
+            transaction.Start();
 
             /// Zjisteni zda uz byla spocitana
 
@@ -46,7 +46,7 @@ namespace PlochaMistnosti
             {
                 if (paramVlajkaVyhodnoceno.AsString() == LocalizationManager.GetString("Ano", WelneVia.Application.currentCulture))
                 {
-                    TaskDialog dialog0 = new TaskDialog(LocalizationManager.GetString("Plocha mistnosti", WelneVia.Application.currentCulture))
+                    TaskDialog dialog = new TaskDialog(LocalizationManager.GetString("Plocha mistnosti", WelneVia.Application.currentCulture))
                     {
                         TitleAutoPrefix = false,
                         MainIcon = TaskDialogIcon.TaskDialogIconWarning,
@@ -55,16 +55,16 @@ namespace PlochaMistnosti
                         CommonButtons = TaskDialogCommonButtons.Yes | TaskDialogCommonButtons.No,
                         DefaultButton = TaskDialogResult.Yes,
                     };
-                    TaskDialogResult result0 = dialog0.Show();
-                    if (result0 == TaskDialogResult.No)
+                    TaskDialogResult result = dialog.Show();
+                    if (result == TaskDialogResult.No)
                     {
-                        transaction1.RollBack();
+                        transaction.RollBack();
                         return Result.Cancelled;
                     }
 
                 }
             }
-            transaction1.RollBack();
+            transaction.RollBack();
 
 
 
@@ -78,8 +78,8 @@ namespace PlochaMistnosti
             {
             }
 
-            transaction1 = new Transaction(document, "check style");
-            transaction1.Start();
+            transaction = new Transaction(document, "check style");
+            transaction.Start();
 
             // A throwaway detail curve gives access to the valid line style ids. The style whose
             // name contains "hranice mistnosti" is picked, and the curve is rolled back.
@@ -99,7 +99,7 @@ namespace PlochaMistnosti
                 }
             }
 
-            transaction1.RollBack();
+            transaction.RollBack();
 
 
             // Any area plan view type must exist, otherwise no area plan can be used or created.
@@ -127,17 +127,17 @@ namespace PlochaMistnosti
             List<int> vyhledano = new List<int>();
 
             // Each wall is scanned inside its own transaction, which is always rolled back.
-            foreach (int walla in wallsRoom)
+            foreach (int wallId in wallsRoom)
             {
-                transaction1 = new Transaction(uidoc.Document, "Plocha");
-                transaction1.Start();
+                transaction = new Transaction(uidoc.Document, "Plocha");
+                transaction.Start();
 
-                Wall wall = document.GetElement(new ElementId(walla)) as Wall;
+                Wall wall = document.GetElement(new ElementId(wallId)) as Wall;
                 double tloustka = wall.WallType.Width;
                 // Arc walls are skipped. Only straight walls are scanned for openings.
                 if ((wall.Location as LocationCurve).Curve is Arc)
                 {
-                    transaction1.RollBack();
+                    transaction.RollBack();
                     continue;
                 }
                 var line = (wall.Location as LocationCurve).Curve as Line;
@@ -159,14 +159,14 @@ namespace PlochaMistnosti
                 for (int i = 1; i < 100; i++)
                 {
                     var tp1 = startLine.Add(line.Direction.Multiply(i * step));
-                    Line tt = Line.CreateBound(tp1, tp1.Add(normala.Multiply(tloustka / 2 + 0.027412280701754384)));
+                    Line probe = Line.CreateBound(tp1, tp1.Add(normala.Multiply(tloustka / 2 + 0.027412280701754384)));
 
                     XYZ koncovy;
 
                     // Probes run from 1% to 99% of the wall length, so the wall's end points are
                     // never tested. If no probe just past the half thickness reaches the room, the
                     // room is taken to lie on the other side and the normal is flipped.
-                    if (JonUtils.IntersectRoom(room, tt, out koncovy, zordinate, document))
+                    if (JonUtils.IntersectRoom(room, probe, out koncovy, zordinate, document))
                     {
                         vstup = true;
                         break;
@@ -224,16 +224,15 @@ namespace PlochaMistnosti
                 {
                     // An invalid outline throws here. The wall is then skipped and its
                     // transaction rolled back.
-                    transaction1.RollBack();
+                    transaction.RollBack();
                     continue;
                 }
 
                 foreach (Element element in allElementsInBB)
                 {
-                    Element ele = element;
-                    if (ele is Wall)
+                    if (element is Wall)
                     {
-                        Wall stena = ele as Wall;
+                        Wall stena = element as Wall;
                         var param = stena.get_Parameter(BuiltInParameter.WALL_BASE_OFFSET);
                         if (param != null)
                         {
@@ -317,14 +316,13 @@ namespace PlochaMistnosti
                     // The ray origin sits 10 mm behind the room face, inside the wall, and 1 mm
                     // along it. It is placed at the element's mid-height and runs along the wall,
                     // so hits come out in order along the wall.
-                    XYZ bbb = new XYZ(startLine.X, startLine.Y, zordinate).Add(normala.Negate().Multiply(10 / 304.8)).Add(line.Direction.Multiply(1 / 304.8));
+                    XYZ rayOrigin = new XYZ(startLine.X, startLine.Y, zordinate).Add(normala.Negate().Multiply(10 / 304.8)).Add(line.Direction.Multiply(1 / 304.8));
 
-                    var referenceWithContextsA = wallIntersector.Find(bbb, line.Direction).ToList();
+                    var referenceWithContextsA = wallIntersector.Find(rayOrigin, line.Direction).ToList();
                     List<ReferenceWithContext> referenceWithContexts = referenceWithContextsA.OrderBy(p => p.Proximity).ToList();
 
-                    foreach (var pt in referenceWithContexts)
+                    foreach (ReferenceWithContext context in referenceWithContexts)
                     {
-                        ReferenceWithContext context = pt;
                         if (context.GetReference().ElementReferenceType == ElementReferenceType.REFERENCE_TYPE_NONE)
                         {
                             continue;
@@ -339,8 +337,8 @@ namespace PlochaMistnosti
                         // reaches the room and the hit also falls inside the element's plan
                         // extent. The break then keeps just the nearest qualifying hit per
                         // element.
-                        Line tt = Line.CreateBound(ptt, ptt.Add(normala.Multiply(tloustka)));
-                        if (JonUtils.IntersectRoom(room, tt, out koncovy, zordinate, document))
+                        Line probe = Line.CreateBound(ptt, ptt.Add(normala.Multiply(tloustka)));
+                        if (JonUtils.IntersectRoom(room, probe, out koncovy, zordinate, document))
                         {
                             if (ptt.X > minx && ptt.X < maxx && ptt.Y > miny && ptt.Y < maxy)
                             {
@@ -374,12 +372,11 @@ namespace PlochaMistnosti
                     XYZ p01 = osp.starPoint.Add(line.Direction.Multiply(10 / 304.8));
                     zordinate = osp.starPoint.Z;
 
-                    var referenceWithContextsA21 = wallIntersector.Find(p01, line.Direction).ToList();
-                    List<ReferenceWithContext> referenceWithContexts21 = referenceWithContextsA21.OrderBy(p => p.Proximity).ToList();
+                    var referenceWithContextsA = wallIntersector.Find(p01, line.Direction).ToList();
+                    List<ReferenceWithContext> referenceWithContexts = referenceWithContextsA.OrderBy(p => p.Proximity).ToList();
 
-                    foreach (var pt in referenceWithContexts21)
+                    foreach (ReferenceWithContext context in referenceWithContexts)
                     {
-                        ReferenceWithContext context = pt;
                         if (context.GetReference().ElementReferenceType == ElementReferenceType.REFERENCE_TYPE_NONE)
                         {
                             continue;
@@ -393,12 +390,11 @@ namespace PlochaMistnosti
                         }
                     }
 
-                    referenceWithContextsA21 = wallIntersector.Find(p01, line.Direction.Negate()).ToList();
-                    referenceWithContexts21 = referenceWithContextsA21.OrderBy(p => p.Proximity).ToList();
+                    referenceWithContextsA = wallIntersector.Find(p01, line.Direction.Negate()).ToList();
+                    referenceWithContexts = referenceWithContextsA.OrderBy(p => p.Proximity).ToList();
 
-                    foreach (var pt in referenceWithContexts21)
+                    foreach (ReferenceWithContext context in referenceWithContexts)
                     {
-                        ReferenceWithContext context = pt;
                         if (context.GetReference().ElementReferenceType == ElementReferenceType.REFERENCE_TYPE_NONE)
                         {
                             continue;
@@ -432,12 +428,11 @@ namespace PlochaMistnosti
                     double hloubka = 0;
                     XYZ zadniBod = null;
 
-                    referenceWithContextsA21 = wallIntersector.Find(p01, normala.Negate()).ToList();
-                    referenceWithContexts21 = referenceWithContextsA21.OrderBy(p => p.Proximity).ToList();
+                    referenceWithContextsA = wallIntersector.Find(p01, normala.Negate()).ToList();
+                    referenceWithContexts = referenceWithContextsA.OrderBy(p => p.Proximity).ToList();
 
-                    foreach (var pt in referenceWithContexts21)
+                    foreach (ReferenceWithContext context in referenceWithContexts)
                     {
-                        ReferenceWithContext context = pt;
                         if (context.GetReference().ElementReferenceType == ElementReferenceType.REFERENCE_TYPE_NONE)
                         {
                             continue;
@@ -507,14 +502,14 @@ namespace PlochaMistnosti
 
                 // Everything made while scanning this wall, including the 3D view, is discarded by
                 // this rollback. Only the in-memory results stay.
-                transaction1.RollBack();
+                transaction.RollBack();
             }
 
             /// Vykreslit este infotext
 
 
-            transaction1 = new Transaction(document, "create line");
-            transaction1.Start();
+            transaction = new Transaction(document, "create line");
+            transaction.Start();
 
 
             // Vytvoření ElementClassFilter pro filtrování typů u kterých prvek pracuje
@@ -527,24 +522,24 @@ namespace PlochaMistnosti
             // Otherwise the first text type is duplicated and set to 5 mm.
             List<TextNoteType> textFonts = textCollector.WherePasses(textFilter)
                       .OfType<TextNoteType>()
-                      .ToList().OfType<TextNoteType>().ToList().Where(p => p.Name == "CS_Arial_5mm").ToList();
+                      .Where(p => p.Name == "CS_Arial_5mm").ToList();
 
-            TextNoteType textst1 = null;
+            TextNoteType textType5mm = null;
             if (textFonts.Count == 1)
             {
-                textst1 = textFonts[0];
+                textType5mm = textFonts[0];
             }
             else
             {
-                TextNoteType txt4 = textCollector.WherePasses(textFilter).OfType<TextNoteType>().First() as TextNoteType;
+                TextNoteType firstTextType = textCollector.WherePasses(textFilter).OfType<TextNoteType>().First();
 
-                if (txt4 != null)
+                if (firstTextType != null)
                 {
-                    textst1 = txt4.Duplicate("CS_Arial_5mm") as TextNoteType;
-                    textst1.get_Parameter(BuiltInParameter.TEXT_SIZE).Set(5 / 304.8);
-                    textst1.get_Parameter(BuiltInParameter.TEXT_BACKGROUND).Set(0);
-                    textst1.get_Parameter(BuiltInParameter.TEXT_BOX_VISIBILITY).Set(0);
-                    textst1.get_Parameter(BuiltInParameter.LEADER_OFFSET_SHEET).Set(0);
+                    textType5mm = firstTextType.Duplicate("CS_Arial_5mm") as TextNoteType;
+                    textType5mm.get_Parameter(BuiltInParameter.TEXT_SIZE).Set(5 / 304.8);
+                    textType5mm.get_Parameter(BuiltInParameter.TEXT_BACKGROUND).Set(0);
+                    textType5mm.get_Parameter(BuiltInParameter.TEXT_BOX_VISIBILITY).Set(0);
+                    textType5mm.get_Parameter(BuiltInParameter.LEADER_OFFSET_SHEET).Set(0);
                 }
 
             }
@@ -552,24 +547,24 @@ namespace PlochaMistnosti
 
             List<TextNoteType> textFonts1 = textCollector.WherePasses(textFilter)
                       .OfType<TextNoteType>()
-                      .ToList().OfType<TextNoteType>().ToList().Where(p => p.Name == "CS_Arial_10mm").ToList();
+                      .Where(p => p.Name == "CS_Arial_10mm").ToList();
 
-            TextNoteType textst15 = null;
+            TextNoteType textType10mm = null;
             if (textFonts1.Count == 1)
             {
-                textst15 = textFonts1[0];
+                textType10mm = textFonts1[0];
             }
             else
             {
-                TextNoteType txt4 = textCollector.WherePasses(textFilter).OfType<TextNoteType>().First() as TextNoteType;
+                TextNoteType firstTextType = textCollector.WherePasses(textFilter).OfType<TextNoteType>().First();
 
-                if (txt4 != null)
+                if (firstTextType != null)
                 {
-                    textst15 = txt4.Duplicate("CS_Arial_10mm") as TextNoteType;
-                    textst15.get_Parameter(BuiltInParameter.TEXT_SIZE).Set(10 / 304.8);
-                    textst15.get_Parameter(BuiltInParameter.TEXT_BACKGROUND).Set(0);
-                    textst15.get_Parameter(BuiltInParameter.TEXT_BOX_VISIBILITY).Set(0);
-                    textst15.get_Parameter(BuiltInParameter.LEADER_OFFSET_SHEET).Set(0);
+                    textType10mm = firstTextType.Duplicate("CS_Arial_10mm") as TextNoteType;
+                    textType10mm.get_Parameter(BuiltInParameter.TEXT_SIZE).Set(10 / 304.8);
+                    textType10mm.get_Parameter(BuiltInParameter.TEXT_BACKGROUND).Set(0);
+                    textType10mm.get_Parameter(BuiltInParameter.TEXT_BOX_VISIBILITY).Set(0);
+                    textType10mm.get_Parameter(BuiltInParameter.LEADER_OFFSET_SHEET).Set(0);
                 }
 
             }
@@ -582,7 +577,7 @@ namespace PlochaMistnosti
                 // The label sits at the centre of the opening's four corners.
                 XYZ stredotvoru = (otvor.p1 + otvor.p2 + otvor.p3 + otvor.p4) / 4;
                 TextNote textNote = document.Create.NewTextNote(view, stredotvoru, view.RightDirection, view.UpDirection, 10.5, TextAlignFlags.TEF_ALIGN_CENTER, poradi.ToString());
-                textNote.TextNoteType = textst1;
+                textNote.TextNoteType = textType5mm;
                 textNote.Width = 1;
                 textNotes.Add(textNote);
                 poradi++;
@@ -610,7 +605,7 @@ namespace PlochaMistnosti
 
             // The numbered text notes exist only while the selection dialog is open. They are
             // rolled back whatever the user chose.
-            transaction1.RollBack();
+            transaction.RollBack();
 
 
             // pokracovat is set false by the dialog's close event, which ends the command without
@@ -620,10 +615,10 @@ namespace PlochaMistnosti
                 return Result.Succeeded;
             }
 
-            transaction1 = new Transaction(document, "create line");
-            transaction1.Start();
+            transaction = new Transaction(document, "create line");
+            transaction.Start();
 
-            double totalArea1 = 0;
+            double openingsArea = 0;
 
             CurveArray curveArray = new CurveArray();
 
@@ -648,9 +643,8 @@ namespace PlochaMistnosti
                                 XYZ xx = boundary.Curve.GetEndPoint(0);
                                 XYZ yy = boundary.Curve.GetEndPoint(1);
                                 List<NalezenyOtvor> vybraneOtvoryBoundaryLine = new List<NalezenyOtvor>();
-                                foreach (NalezenyOtvor o in vybranyotvor)
+                                foreach (NalezenyOtvor otv in vybranyotvor)
                                 {
-                                    NalezenyOtvor otv = o;
 
                                     XYZ centerXY = (otv.p1 + otv.p4) / 2;
                                     XYZ centerXYZ = new XYZ(centerXY.X, centerXY.Y, xx.Z);
@@ -661,7 +655,7 @@ namespace PlochaMistnosti
                                     {
                                         double distanceStart = xx.DistanceTo(otv.p4);
                                         otv.distanceStart = distanceStart;
-                                        totalArea1 = totalArea1 + otv.plocha;
+                                        openingsArea = openingsArea + otv.plocha;
                                         vybraneOtvoryBoundaryLine.Add(otv);
                                     }
                                 }
@@ -679,9 +673,8 @@ namespace PlochaMistnosti
                                     // Openings are walked in order of distance from the segment
                                     // start. This lets the boundary be stitched as segment start,
                                     // notch around each opening, then on to the segment end.
-                                    foreach (NalezenyOtvor o in vybraneOtvoryBoundaryLine.OrderBy(p => p.distanceStart))
+                                    foreach (NalezenyOtvor otv in vybraneOtvoryBoundaryLine.OrderBy(p => p.distanceStart))
                                     {
-                                        NalezenyOtvor otv = o;
                                         Element e = document.GetElement(otv.otvorElementID);
                                         RWData.StoreDataInModelCurve(room.Id, e);
 
@@ -714,10 +707,10 @@ namespace PlochaMistnosti
                                             // plane.
                                             start1 = new XYZ(start.X, start.Y, xx.Z);
                                             zbyva = xx.DistanceTo(start1);
-                                            // 1 * 1 / 304.8 is 1 mm in feet. Pieces shorter than
+                                            // 1 / 304.8 is 1 mm in feet. Pieces shorter than
                                             // that are skipped, because Line.CreateBound rejects
                                             // curves that are too short.
-                                            if (zbyva > 1 * 1 / 304.8)
+                                            if (zbyva > 1 / 304.8)
                                             {
                                                 Line a1 = Line.CreateBound(xx, start1);
                                                 curveArray.Append(a1);
@@ -728,7 +721,7 @@ namespace PlochaMistnosti
                                         {
                                             start1 = new XYZ(start.X, start.Y, xx.Z);
                                             zbyva = poc.DistanceTo(start1);
-                                            if (zbyva > 1 * 1 / 304.8)
+                                            if (zbyva > 1 / 304.8)
                                             {
                                                 Line a1 = Line.CreateBound(poc, start1);
                                                 curveArray.Append(a1);
@@ -738,7 +731,7 @@ namespace PlochaMistnosti
                                         start1 = new XYZ(start.X, start.Y, xx.Z);
                                         p4 = new XYZ(p1.X, p1.Y, xx.Z);
                                         zbyva = p4.DistanceTo(start1);
-                                        if (zbyva > 1 * 1 / 304.8)
+                                        if (zbyva > 1 / 304.8)
                                         {
                                             Line a1 = Line.CreateBound(start1, p4);
                                             curveArray.Append(a1);
@@ -747,7 +740,7 @@ namespace PlochaMistnosti
                                         start1 = new XYZ(p1.X, p1.Y, xx.Z);
                                         p4 = new XYZ(p2.X, p2.Y, xx.Z);
                                         zbyva = p4.DistanceTo(start1);
-                                        if (zbyva > 1 * 1 / 304.8)
+                                        if (zbyva > 1 / 304.8)
                                         {
                                             Line a1 = Line.CreateBound(start1, p4);
                                             curveArray.Append(a1);
@@ -756,7 +749,7 @@ namespace PlochaMistnosti
                                         start1 = new XYZ(p2.X, p2.Y, xx.Z);
                                         p4 = new XYZ(p3.X, p3.Y, xx.Z);
                                         zbyva = p4.DistanceTo(start1);
-                                        if (zbyva > 1 * 1 / 304.8)
+                                        if (zbyva > 1 / 304.8)
                                         {
                                             Line a1 = Line.CreateBound(start1, p4);
                                             curveArray.Append(a1);
@@ -769,7 +762,7 @@ namespace PlochaMistnosti
                                     // This closes the segment from the exit of the last notch to
                                     // the segment end.
                                     double zbyva1 = poc.DistanceTo(yy);
-                                    if (zbyva1 > 1 * 1 / 304.8)
+                                    if (zbyva1 > 1 / 304.8)
                                     {
                                         Line a1 = Line.CreateBound(poc, yy);
                                         curveArray.Append(a1);
@@ -778,7 +771,7 @@ namespace PlochaMistnosti
                                 else
                                 {
                                     double zbyva1 = xx.DistanceTo(yy);
-                                    if (zbyva1 > 1 * 1 / 304.8)
+                                    if (zbyva1 > 1 / 304.8)
                                     {
                                         Line a1 = Line.CreateBound(xx, yy);
                                         curveArray.Append(a1);
@@ -811,7 +804,7 @@ namespace PlochaMistnosti
             // a vytvoření viewPlan podle jména ouname
 
 
-            ViewPlan ouu = null;
+            ViewPlan areaPlan = null;
             // The area plan is matched to the current view by name. A new one is created on the
             // room's level if none is found.
             if (allViewPlans.Count == 0)
@@ -825,16 +818,16 @@ namespace PlochaMistnosti
                     System.Windows.Forms.MessageBox.Show("Family for area is not loaded. Load it first please.");
                 }
 
-                ouu = ViewPlan.Create(document, newType1.Id, level.Id);
+                areaPlan = ViewPlan.Create(document, newType1.Id, level.Id);
             }
             else
             {
-                ouu = allViewPlans[0];
+                areaPlan = allViewPlans[0];
             }
 
 
             var curveFilter = new ElementClassFilter(typeof(CurveElement));
-            var curveCollector = new FilteredElementCollector(document, ouu.Id);
+            var curveCollector = new FilteredElementCollector(document, areaPlan.Id);
 
             List<ModelCurve> curveElementList = curveCollector.WherePasses(curveFilter)
                       .ToElements()
@@ -876,13 +869,13 @@ namespace PlochaMistnosti
 
             foreach (Curve cur in curveArray)
             {
-                ModelCurve dd = document.Create.NewAreaBoundaryLine(ouu.SketchPlane, cur, ouu);
-                RWData.StoreDataInModelCurve(room.Id, dd);
+                ModelCurve boundaryLine = document.Create.NewAreaBoundaryLine(areaPlan.SketchPlane, cur, areaPlan);
+                RWData.StoreDataInModelCurve(room.Id, boundaryLine);
             }
 
             // The area is placed at the room's location point. That point has to fall inside the
             // new boundary loop.
-            Area area = document.Create.NewArea(ouu, ptt1);
+            Area area = document.Create.NewArea(areaPlan, ptt1);
             area.get_Parameter(BuiltInParameter.ROOM_NUMBER).Set(room.get_Parameter(BuiltInParameter.ROOM_NUMBER).AsString());
             area.get_Parameter(BuiltInParameter.ROOM_NAME).Set(room.get_Parameter(BuiltInParameter.ROOM_NAME).AsString());
 
@@ -902,7 +895,7 @@ namespace PlochaMistnosti
             Parameter paramCelkovaPlocha = getRoomParameter(room, stringCelkovaPlocha, ParameterType.Area, document);
             // 10.763910416709722 converts m² to ft², the internal unit of room.Area. The stored
             // total is the room area plus the selected opening areas.
-            double roomArea = totalArea1 * 10.763910416709722 + room.Area;
+            double roomArea = openingsArea * 10.763910416709722 + room.Area;
             double finalRoomArea = Math.Round(roomArea, 3);
 
             stringVlajkaVyhodnoceno = LocalizationManager.GetString("Plocha Plocha spocitana", WelneVia.Application.currentCulture);
@@ -916,7 +909,7 @@ namespace PlochaMistnosti
             // calculated, which makes the next run ask before recalculating.
             paramVlajkaVyhodnoceno.Set(LocalizationManager.GetString("Ano", WelneVia.Application.currentCulture));
 
-            transaction1.Commit();
+            transaction.Commit();
 
             var classFilter = new ElementClassFilter(typeof(SpatialElement));
             var classFilter1 = new ElementClassFilter(typeof(CurveElement));
@@ -941,21 +934,21 @@ namespace PlochaMistnosti
         /// </summary>
         public void createNewStyle()
         {
-            Category TENS_Slaboproudy = document.Settings.Categories[BuiltInCategory.OST_Lines];
-            int i = TENS_Slaboproudy.SubCategories.OfType<Category>().Where(p => p.Name == "Hranice mistnosti").Count();
+            Category linesCategory = document.Settings.Categories[BuiltInCategory.OST_Lines];
+            int i = linesCategory.SubCategories.OfType<Category>().Where(p => p.Name == "Hranice mistnosti").Count();
 
 
             if (i == 0)
             {
 
-                Transaction transaction11 = new Transaction(document, "a");
-                transaction11.Start();
+                Transaction transaction = new Transaction(document, "a");
+                transaction.Start();
 
                 Category cat2;
-                cat2 = document.Settings.Categories.NewSubcategory(TENS_Slaboproudy, "Hranice mistnosti");
+                cat2 = document.Settings.Categories.NewSubcategory(linesCategory, "Hranice mistnosti");
                 cat2.LineColor = new Color(255, 00, 00);
 
-                transaction11.Commit();
+                transaction.Commit();
             }
 
         }
@@ -976,8 +969,8 @@ namespace PlochaMistnosti
                 // This changes the application-wide shared parameter file setting.
                 document.Application.SharedParametersFilename = parameterFile;
 
-                DefinitionFile f1 = document.Application.OpenSharedParameterFile();
-                DefinitionGroups dfgs = f1.Groups;
+                DefinitionFile definitionFile = document.Application.OpenSharedParameterFile();
+                DefinitionGroups dfgs = definitionFile.Groups;
 
                 List<DefinitionGroup> gg = dfgs.OfType<DefinitionGroup>().Where(p => p.Name == "RaldeRio").ToList();
                 DefinitionGroup dfg = null;
@@ -992,7 +985,7 @@ namespace PlochaMistnosti
 
 
 
-                List<Definition> dfs = dfg.Definitions.OfType<Definition>().Where(p21 => p21.Name == paramName).ToList();
+                List<Definition> dfs = dfg.Definitions.OfType<Definition>().Where(p => p.Name == paramName).ToList();
                 Definition df = null;
                 if (dfs.Count == 0)
                 {
