@@ -51,9 +51,7 @@ namespace PlochaMistnosti
             Document doc = data.GetDocument();
 
             List<ElementId> ModifiedElements = data.GetModifiedElementIds().ToList();
-            List<ElementId> DeletedElements = data.GetDeletedElementIds().ToList();
             List<ElementId> DeleteElements = new List<ElementId>();
-            List<ElementId> DeleteCurveElements = new List<ElementId>();
 
             foreach (ElementId id in ModifiedElements)
             {
@@ -105,11 +103,10 @@ namespace PlochaMistnosti
                             List<ModelCurve> curveElements = curveElementCollector.WherePasses(curveElementFilter).ToElements().OfType<ModelCurve>().ToList();
                             foreach (ModelCurve curve in curveElements)
                             {
-                                ModelCurve CurveElement = curve;
-                                ElementId storedRoomId = RWData.ReadModelCurve(CurveElement);
+                                ElementId storedRoomId = RWData.ReadModelCurve(curve);
                                 if (storedRoomId == roomId)
                                 {
-                                    DeleteElements.Add(CurveElement.Id);
+                                    DeleteElements.Add(curve.Id);
                                 }
                             }
 
@@ -130,15 +127,14 @@ namespace PlochaMistnosti
                             // pass.
                             LogicalOrFilter REFilter = new LogicalOrFilter(RECategoryFilterList);
                             List<Element> ReferenceElements = ReferenceElementsCollector.WherePasses(REFilter).ToElements().ToList();
-                            foreach (Element RE in ReferenceElements)
+                            foreach (Element referenceElement in ReferenceElements)
                             {
-                                Element tmpElement = RE;
-                                ElementId storedRoomId = RWData.ReadModelCurve(tmpElement);
+                                ElementId storedRoomId = RWData.ReadModelCurve(referenceElement);
                                 // Matching elements are not deleted. Their room link is
                                 // overwritten with id -1, which callers of ReadModelCurve can take
                                 // as "no room".
                                 if (storedRoomId == roomId)
-                                    RWData.StoreDataInModelCurve(new ElementId(-1), tmpElement);
+                                    RWData.StoreDataInModelCurve(new ElementId(-1), referenceElement);
                             }
                         }
                     }
@@ -173,13 +169,12 @@ namespace PlochaMistnosti
                             List<ModelCurve> curveElements = curveElementCollector.WherePasses(curveElementFilter).ToElements().OfType<ModelCurve>().ToList();
                             foreach (ModelCurve curve in curveElements)
                             {
-                                ModelCurve CurveElement = curve;
-                                ElementId roomId = RWData.ReadModelCurve(CurveElement);
+                                ElementId roomId = RWData.ReadModelCurve(curve);
                                 // Helper curves whose stored room id equals this room are queued
                                 // for deletion together with everything else.
                                 if (roomId == room.Id)
                                 {
-                                    DeleteElements.Add(CurveElement.Id);
+                                    DeleteElements.Add(curve.Id);
                                 }
                             }
 
@@ -197,14 +192,13 @@ namespace PlochaMistnosti
                             RECategoryFilterList.Add(RECategoryFilter5);
                             LogicalOrFilter REFilter = new LogicalOrFilter(RECategoryFilterList);
                             List<Element> ReferenceElements = ReferenceElementsCollector.WherePasses(REFilter).ToElements().ToList();
-                            foreach (Element RE in ReferenceElements)
+                            foreach (Element referenceElement in ReferenceElements)
                             {
-                                Element tmpElement = RE;
-                                ElementId roomId = RWData.ReadModelCurve(tmpElement);
+                                ElementId roomId = RWData.ReadModelCurve(referenceElement);
                                 // Same unlinking as for area elements, but matched against the
                                 // modified room's own id.
                                 if (roomId == element.Id)
-                                    RWData.StoreDataInModelCurve(new ElementId(-1), tmpElement);
+                                    RWData.StoreDataInModelCurve(new ElementId(-1), referenceElement);
                             }
                         }
                     }
