@@ -93,16 +93,16 @@ namespace DuctSplitter
             {
                 TaskDialog.Show(WelneVia.Application.LocalizationManager.GetString("Potrubi precislovani DialogHeadLine", WelneVia.Application.currentCulture), WelneVia.Application.LocalizationManager.GetString("Potrubi precislovani Msg1", WelneVia.Application.currentCulture));
 
-                Reference pick1 = uiDoc.Selection.PickObject(ObjectType.Element, new SelectionFilterIds(connectedOnStart), WelneVia.Application.LocalizationManager.GetString("Potrubi precislovani promt1", WelneVia.Application.currentCulture));
+                Reference directionPick = uiDoc.Selection.PickObject(ObjectType.Element, new SelectionFilterIds(connectedOnStart), WelneVia.Application.LocalizationManager.GetString("Potrubi precislovani promt1", WelneVia.Application.currentCulture));
 
-                Element mc1 = document.GetElement(pick1);
+                Element directionElement = document.GetElement(directionPick);
 
                 // The filter on the pick should already restrict it to these ids. This check still
                 // makes sure that only a listed neighbour becomes the direction.
-                List<ElementId> lst = connectedOnStart.Where(p => p == mc1.Id).ToList();
+                List<ElementId> lst = connectedOnStart.Where(p => p == directionElement.Id).ToList();
                 if (lst.Count>0)
                 {
-                    selectedDirection = mc1.Id;
+                    selectedDirection = directionElement.Id;
                 }
                 else
                 {
