@@ -126,9 +126,8 @@ namespace LegendaPodlahy
 							// Removals are gathered first and applied afterwards, because removing
 							// from describedFloors while enumerating it would throw.
 							foreach (LegendaPodlahy describedFloor in data.describedFloors) {
-								LegendaPodlahy p = describedFloor;
-								if (!floorTypes.Contains(p.floorTypeID)) {
-									removeDescribedFloors.Add(p);
+								if (!floorTypes.Contains(describedFloor.floorTypeID)) {
+									removeDescribedFloors.Add(describedFloor);
 								}
 							}
 
@@ -141,15 +140,14 @@ namespace LegendaPodlahy
 							iRWData.Save(data);
 
 							foreach (LegendaPodlahy describedFloor in data.describedFloors) {
-								LegendaPodlahy p = describedFloor;
 								// The stored ids are type ids, so the name shown in the grid is
 								// the type name and not an instance name.
-								Element floor = document.GetElement(new ElementId(p.floorTypeID));
+								Element floor = document.GetElement(new ElementId(describedFloor.floorTypeID));
 
 								DataRow row = floorsTable.NewRow();
 								row[0] = floor.Name;
-								row[1] = p.isGenerated ? WelneVia.Application.LocalizationManager.GetString("Ano", WelneVia.Application.currentCulture) : WelneVia.Application.LocalizationManager.GetString("Ne", WelneVia.Application.currentCulture);
-								row[2] = p.floorTypeID;
+								row[1] = describedFloor.isGenerated ? WelneVia.Application.LocalizationManager.GetString("Ano", WelneVia.Application.currentCulture) : WelneVia.Application.LocalizationManager.GetString("Ne", WelneVia.Application.currentCulture);
+								row[2] = describedFloor.floorTypeID;
 								floorsTable.Rows.Add(row);
 
 							}
@@ -165,11 +163,11 @@ namespace LegendaPodlahy
 
 							var viewList = (from p in viewCollector.WherePasses(viewFillter).OfType<View>() where p.ViewType == ViewType.Legend select p).ToList();
 
-							foreach (View floor in viewList) {
+							foreach (View legendView in viewList) {
 								DataRow row = viewLegendTable.NewRow();
 
-								row[0] = floor.Name;
-								row[1] = floor.Id.IntegerValue;
+								row[0] = legendView.Name;
+								row[1] = legendView.Id.IntegerValue;
 								viewLegendTable.Rows.Add(row);
 							}
 
@@ -197,11 +195,11 @@ namespace LegendaPodlahy
 
 				View currentView = view;
 
-				double rows1 = Double.Parse(frmFloors.cbRadky.SelectedItem.ToString());
+				double rows = Double.Parse(frmFloors.cbRadky.SelectedItem.ToString());
 				double cols = Double.Parse(frmFloors.cbSloupce.SelectedItem.ToString());
 				// Number of views needed to hold the selection. Example: 25 selected rows in a 3x4
 				// grid gives ceil(25/12) = 3 views.
-				double viewCount = Math.Ceiling(frmFloors.dataGridView.SelectedRows.Count / (rows1 * cols));
+				double viewCount = Math.Ceiling(frmFloors.dataGridView.SelectedRows.Count / (rows * cols));
 				if (viewCount > 1) {
 					// The extra views are copied from an untouched copy of the original, made before
 					// the first pass deletes the original's template group and draws its samples.
@@ -528,11 +526,11 @@ namespace LegendaPodlahy
 						Parameter dsc = floorType.get_Parameter(BuiltInParameter.ALL_MODEL_TYPE_NAME);
 						if (dsc != null) {
 							// The type name is held as text.
-							String eLeme = dsc.AsString();
+							String typeName = dsc.AsString();
 
-							if (eLeme != null) {
+							if (typeName != null) {
 
-								TextNote tnLayerDescription = document.Create.NewTextNote(v, nextPoint, v.RightDirection, v.UpDirection, 10, TextAlignFlags.TEF_ALIGN_LEFT, eLeme);
+								TextNote tnLayerDescription = document.Create.NewTextNote(v, nextPoint, v.RightDirection, v.UpDirection, 10, TextAlignFlags.TEF_ALIGN_LEFT, typeName);
 								tnLayerDescription.TextNoteType = textNoteTypeToApply;
 								tnLayerDescription.Width = 15 / scale;
 							}
@@ -544,7 +542,7 @@ namespace LegendaPodlahy
 			}
 
 			// The template is deleted at the end, so each view builds its grid from its own copy.
-			List<ElementId> deleteStartResourceGroupItem = document.Delete(resourceDetailGroup.Id).ToList();
+			document.Delete(resourceDetailGroup.Id);
 
 
 
