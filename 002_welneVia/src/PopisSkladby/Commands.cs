@@ -22,9 +22,6 @@ namespace PopisSkladby
 			ref string message,
 			ElementSet elements)
 		{
-			string assemblyLocation = typeof(Commands).Assembly.Location;
-
-			string folder = Path.GetDirectoryName(assemblyLocation);
 			// The demo notice is shown only for information; the command carries on after it is
 			// closed.
 			if (Application.isDemo)
@@ -35,7 +32,7 @@ namespace PopisSkladby
 				taskD.MainInstruction = Application.LocalizationManager.GetString("Popis skladby Msg1", Application.currentCulture);
 				taskD.CommonButtons = TaskDialogCommonButtons.Ok;
 				taskD.DefaultButton = TaskDialogResult.Ok;
-				TaskDialogResult tResult = taskD.Show();
+				taskD.Show();
 			}
 
 			UIApplication uiapp = commandData.Application;
@@ -54,7 +51,7 @@ namespace PopisSkladby
 				taskD.CommonButtons = TaskDialogCommonButtons.Ok;
 				taskD.DefaultButton = TaskDialogResult.Ok;
 				
-				TaskDialogResult tResult = taskD.Show();
+				taskD.Show();
 				return Result.Succeeded;
 			}
 
@@ -79,15 +76,7 @@ namespace PopisSkladby
 			}
 			// The result is built inside the GenerateSpine constructor, based on the picked
 			// element and the picked point.
-			GenerateSpine gs = new GenerateSpine(pt, elementInstance, document, view, new List<Group>(), null);
-			
-			ElementClassFilter filter2 = new ElementClassFilter(elementInstance.GetType());
-			IList<ElementFilter> List = new List<ElementFilter>();
-			List.Add(filter2);
-			LogicalOrFilter filter = new LogicalOrFilter(List);
-
-			List<ElementId> elementIds = new List<ElementId>();
-			elementIds.Add(elementInstance.Id);
+			new GenerateSpine(pt, elementInstance, document, view, new List<Group>(), null);
 
 			tran.Commit();
 			return Result.Succeeded;

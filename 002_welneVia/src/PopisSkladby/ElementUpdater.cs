@@ -64,10 +64,9 @@ namespace PopisSkladby
                 if (delEl.Count > 0)
                 {
                     // Zistíme či nebol zmazaný niektorý objekt dotýkajucí sa aktualizovaného spine
-                    foreach (ElementId tmpEl in elementsWithNeededShema)
+                    foreach (ElementId spineGroupId in elementsWithNeededShema)
                     {
-                        ElementId spineGroupTMPEl = tmpEl;
-                        Group spineGroup = data.GetDocument().GetElement(spineGroupTMPEl) as Group;
+                        Group spineGroup = data.GetDocument().GetElement(spineGroupId) as Group;
                         Entity groupEnt = spineGroup.GetEntity(casuaSchemas[0]);
                         int currentHostedElID = groupEnt.Get<int>(casuaSchemas[0].GetField("ElementID"));
                         ElementId currHosElementID = new ElementId(currentHostedElID);
@@ -92,25 +91,23 @@ namespace PopisSkladby
                                 // odstanim ho zo zoznamu dotýkajúcich sa prvkov a prevezmem prim vo vztahu s tým ktorý je ďalší v zozname a updatenem touchingElements
                                 touchingElements.Remove(currentHostedElID);
                                 XYZ currentSpineStartPoint = groupEnt.Get<XYZ>(casuaSchemas[0].GetField("StartLocation"));
-                                ElementId currentLayer = groupEnt.Get<ElementId>(casuaSchemas[0].GetField("touchingCurveID"));
+                                ElementId leaderLineId = groupEnt.Get<ElementId>(casuaSchemas[0].GetField("touchingCurveID"));
                                 // The next element in the list becomes the host. For example, with
                                 // list [101, 205, 330] and host 101 deleted, the list becomes
                                 // [205, 330] and 205 takes over.
-                                ElementId hoístingElementId = new ElementId(touchingElements[0]);
-                                GenerateSpine.StoreDataInGroup(spineGroup, currentSpineStartPoint, hoístingElementId, currentLayer, touchingElements);
+                                ElementId hostingElementId = new ElementId(touchingElements[0]);
+                                GenerateSpine.StoreDataInGroup(spineGroup, currentSpineStartPoint, hostingElementId, leaderLineId, touchingElements);
                                 // Marking the new host as modified makes the loop below rebuild
                                 // this label against it in the same run.
-                                modEl.Add(hoístingElementId);
+                                modEl.Add(hostingElementId);
                             }
                         }
                     }
                 }
 
-                foreach (ElementId ceg in elementsWithNeededShema)
+                foreach (ElementId spineGroupId in elementsWithNeededShema)
                 {
-                    ElementId spineGroupTMPEl = ceg;
-
-                    Group spineGroup = data.GetDocument().GetElement(spineGroupTMPEl) as Group;
+                    Group spineGroup = data.GetDocument().GetElement(spineGroupId) as Group;
                     // Groups deleted in the pass above, or by the user, no longer resolve and are
                     // skipped.
                     if (spineGroup == null)       // element popis skladby had been deleted
@@ -135,7 +132,7 @@ namespace PopisSkladby
                         // Vytvorenie
                         ElementId typeId = spineGroup.GetTypeId();
                         XYZ currentSpineStartPoint = groupEnt.Get<XYZ>(casuaSchemas[0].GetField("StartLocation"));
-                        ElementId currentLayer = groupEnt.Get<ElementId>(casuaSchemas[0].GetField("touchingCurveID"));
+                        ElementId leaderLineId = groupEnt.Get<ElementId>(casuaSchemas[0].GetField("touchingCurveID"));
 
                         View currView = data.GetDocument().GetElement(spineGroup.OwnerViewId) as View;
 
@@ -143,11 +140,10 @@ namespace PopisSkladby
                         // When a leader line was stored, new text starts from its far end so the
                         // label stays where the user placed it. Otherwise it starts from the
                         // stored start point.
-                        if (currentLayer != null)
+                        if (leaderLineId != null)
                         {
-                            DetailLine currDL = data.GetDocument().GetElement(currentLayer) as DetailLine;
-                            XYZ ptt = currDL.GeometryCurve.GetEndPoint(1);
-                            lastCreatedPoint = ptt;
+                            DetailLine currDL = data.GetDocument().GetElement(leaderLineId) as DetailLine;
+                            lastCreatedPoint = currDL.GeometryCurve.GetEndPoint(1);
                         }
 
                         Element currentHostedElement = data.GetDocument().GetElement(currHosElementID);
@@ -185,7 +181,7 @@ namespace PopisSkladby
                             }
                             if (touchingElement is FootPrintRoof)
                             {
-                                touchingElementCSL = ((touchingElement as FootPrintRoof) as Autodesk.Revit.DB.RoofBase).RoofType.GetCompoundStructure().GetLayers().ToList();
+                                touchingElementCSL = (touchingElement as FootPrintRoof).RoofType.GetCompoundStructure().GetLayers().ToList();
                                 GenerateSpine.touchingElements = new List<int>();
                                 GenerateSpine.touchingElements.Add(touchingElement.Id.IntegerValue);
                             }
@@ -206,7 +202,7 @@ namespace PopisSkladby
                             dialog.MainInstruction = Application.LocalizationManager.GetString("Popis skladby Msg3", Application.currentCulture);
                             dialog.CommonButtons = TaskDialogCommonButtons.Ok;
                             dialog.DefaultButton = TaskDialogResult.Ok;
-                            TaskDialogResult tRes = dialog.Show();
+                            dialog.Show();
                         }
                         // All spacing is expressed in this unit, which grows with the view scale
                         // so labels keep the same size on paper. At scale 100 one step is 1.0
@@ -238,9 +234,9 @@ namespace PopisSkladby
                             }
                         }
 
-                        List<ElementId> idea = new List<ElementId>();
+                        List<ElementId> groupMembers = new List<ElementId>();
 
-                        List<XYZ> biga = new List<XYZ>();
+                        List<XYZ> rowPoints = new List<XYZ>();
 
                         double wallThick = 0;
                         int count = 0;
@@ -272,11 +268,9 @@ namespace PopisSkladby
                             }
 
                             TextNote tn = null;
-                            foreach (CompoundStructureLayer cel in touchingElementCSL)
+                            foreach (CompoundStructureLayer layer in touchingElementCSL)
                             {
-                                CompoundStructureLayer i = cel;
-
-                                Material mat = doc.GetElement(i.MaterialId) as Material;
+                                Material mat = doc.GetElement(layer.MaterialId) as Material;
                                 string name = Application.LocalizationManager.GetString("Popis skladby Msg4", Application.currentCulture);
                                 if (mat != null)
                                 {
@@ -294,13 +288,13 @@ namespace PopisSkladby
                                 tn.Width = 15.0 * stepForPrior;
                                 tn.TextNoteType = curTNT;
 
-                                idea.Add(tn.Id);
+                                groupMembers.Add(tn.Id);
 
                                 // First create "omitted" line
                                 Line omittedLine = Line.CreateBound(lastPoint.Subtract(currView.UpDirection.Multiply(0.5 * stepForPrior)), lastPoint.Subtract(currView.RightDirection.Multiply(1.0 * stepForPrior)).Subtract(currView.UpDirection.Multiply(0.5 * stepForPrior)));
                                 DetailCurve omittedDCLine = doc.Create.NewDetailCurve(currView, omittedLine);
 
-                                idea.Add(omittedDCLine.Id);
+                                groupMembers.Add(omittedDCLine.Id);
 
                                 // Create detail line
                                 if (count == 0)
@@ -318,12 +312,12 @@ namespace PopisSkladby
                                     DetailCurve dc = doc.Create.NewDetailCurve(currView, drawLine);
                                     lastGeneratedLine = dc.Id;
 
-                                    idea.Add(dc.Id);
+                                    groupMembers.Add(dc.Id);
                                 }
 
                                 // The row positions are kept so the thickness column below lines
                                 // up with the name rows by index.
-                                biga.Add(lastPoint);
+                                rowPoints.Add(lastPoint);
 
                                 //Subtract appropriate number to row
                                 if (tn.Height > (0.02))
@@ -339,31 +333,30 @@ namespace PopisSkladby
 
                             }
 
-                            int count2 = 0;
+                            int widthRow = 0;
 
                             // Demo mode leaves out the thickness column.
                             if (!Application.isDemo)
                             {
-                                foreach (CompoundStructureLayer cel in touchingElementCSL)
+                                foreach (CompoundStructureLayer layer in touchingElementCSL)
                                 {
-                                    CompoundStructureLayer i = cel;
-                                    string conv3 = Utils.getUnit(i.Width);
+                                    string width = Utils.getUnit(layer.Width);
                                     // Create notetext layer width
-                                    tn = doc.Create.NewTextNote(currView, biga[count2].Add(currView.RightDirection.Multiply(18.0 * stepForPrior)), currView.RightDirection, currView.UpDirection, textThick, TextAlignFlags.TEF_ALIGN_RIGHT, conv3);
+                                    tn = doc.Create.NewTextNote(currView, rowPoints[widthRow].Add(currView.RightDirection.Multiply(18.0 * stepForPrior)), currView.RightDirection, currView.UpDirection, textThick, TextAlignFlags.TEF_ALIGN_RIGHT, width);
 
                                     tn.Width = 6 * stepForPrior;
                                     tn.TextNoteType = curTNT;
 
-                                    idea.Add(tn.Id);
+                                    groupMembers.Add(tn.Id);
 
-                                    count2 = count2 + 1;
+                                    widthRow = widthRow + 1;
                                 }
                             }
 
                             Group newGroup = null;
                             try
                             {
-                                newGroup = doc.Create.NewGroup(idea);
+                                newGroup = doc.Create.NewGroup(groupMembers);
                             }
                             catch (Exception)
                             {

@@ -81,26 +81,26 @@ namespace PopisSkladby
             }
             // One text row measures one hundredth of a foot times the view scale in model units,
             // so the label keeps the same size on paper at any scale. At scale 50 a row is 0.5 ft.
-            double num = 0.01 * view.Scale;
+            double rowHeight = 0.01 * view.Scale;
             ElementClassFilter filter = new ElementClassFilter(typeof(TextNoteType));
             FilteredElementCollector filteredElementCollector = new FilteredElementCollector(document);
-            List<TextNoteType> list = (from p in filteredElementCollector.WherePasses(filter).OfType<TextNoteType>().ToList<TextNoteType>()
+            List<TextNoteType> arialTypes = (from p in filteredElementCollector.WherePasses(filter).OfType<TextNoteType>().ToList<TextNoteType>()
                                        where p.Name == "CS_Arial_2mm"
                                        select p).ToList<TextNoteType>();
             TextNoteType textNoteType = null;
             // An existing "CS_Arial_2mm" type is reused; only when none exists is one copied from
             // the first text type and set up.
-            if (list.Count == 1)
+            if (arialTypes.Count == 1)
             {
-                textNoteType = list[0];
+                textNoteType = arialTypes[0];
             }
             else
             {
-                TextNoteType textNoteType2 = (from p in filteredElementCollector.WherePasses(filter).OfType<TextNoteType>()
+                TextNoteType firstTextNoteType = (from p in filteredElementCollector.WherePasses(filter).OfType<TextNoteType>()
                                               select p).First<TextNoteType>();
-                if (textNoteType2 != null)
+                if (firstTextNoteType != null)
                 {
-                    textNoteType = (textNoteType2.Duplicate("CS_Arial_2mm") as TextNoteType);
+                    textNoteType = (firstTextNoteType.Duplicate("CS_Arial_2mm") as TextNoteType);
                     // Text size is held in feet; this value is 2 mm.
                     textNoteType.get_Parameter(BuiltInParameter.TEXT_SIZE).Set(0.006561679790026247);
                     textNoteType.get_Parameter(BuiltInParameter.TEXT_BACKGROUND).Set(0);
@@ -108,19 +108,19 @@ namespace PopisSkladby
                     textNoteType.get_Parameter(BuiltInParameter.LEADER_OFFSET_SHEET).Set(0);
                     // Any parameter with this built-in id is set to 0 only when exactly one such
                     // parameter is present.
-                    List<Parameter> list3 = (from p in from p in textNoteType.Parameters.OfType<Parameter>()
+                    List<Parameter> matchingParameters = (from p in from p in textNoteType.Parameters.OfType<Parameter>()
                                              where p.Id == new ElementId(-1006304)
                                              select p
                                              select p).ToList<Parameter>();
-                    if (list3.Count == 1)
+                    if (matchingParameters.Count == 1)
                     {
-                        list3[0].Set(0);
+                        matchingParameters[0].Set(0);
                     }
                 }
             }
-            List<ElementId> list4 = new List<ElementId>();
-            List<XYZ> list5 = new List<XYZ>();
-            int num2 = 0;
+            List<ElementId> groupMembers = new List<ElementId>();
+            List<XYZ> rowPoints = new List<XYZ>();
+            int rowIndex = 0;
             RegistryKey currentUser = Registry.CurrentUser;
             // The material-name rewrite rules are read per user from the registry. The defaults
             // remove a trailing " <digits> mm" from the name, but only when Structure_UseRegEx is
@@ -128,76 +128,74 @@ namespace PopisSkladby
             RegistryKey registryKey = currentUser.CreateSubKey("Software\\RaldeRio WelneVia");
             string pattern = registryKey.GetValue("Structure_Pattern", "(.*) \\d+ mm").ToString();
             string replacement = registryKey.GetValue("Structure_ReplaceWith", "$1").ToString();
-            bool flag = bool.Parse(registryKey.GetValue("Structure_UseRegEx", "False").ToString());
+            bool useRegEx = bool.Parse(registryKey.GetValue("Structure_UseRegEx", "False").ToString());
             if (source != null)
             {
-                ElementId elementId = null;
+                ElementId leaderId = null;
                 // The first row goes above the picked point by the layer count plus five rows and
                 // one row to the right, so the stack ends just above the point. With 3 layers the
                 // top row sits 8 rows up.
-                XYZ xYZ = origin.Add(view.UpDirection.Multiply((double)(source.Count + 1 + 4) * num).Add(view.RightDirection.Multiply(1.0 * num)));
-                foreach (CompoundStructureLayer properties in source)
+                XYZ rowPoint = origin.Add(view.UpDirection.Multiply((source.Count + 1 + 4) * rowHeight).Add(view.RightDirection.Multiply(1.0 * rowHeight)));
+                foreach (CompoundStructureLayer layer in source)
                 {
-                    CompoundStructureLayer compoundStructureLayer = properties;
-                    Material material = document.GetElement(compoundStructureLayer.MaterialId) as Material;
+                    Material material = document.GetElement(layer.MaterialId) as Material;
                     // Label used for a layer that has no material.
-                    string text = Application.LocalizationManager.GetString("Popis skladby Msg4", Application.currentCulture);
+                    string materialName = Application.LocalizationManager.GetString("Popis skladby Msg4", Application.currentCulture);
                     if (material != null)
                     {
-                        text = material.Name;
-                        if (flag)
+                        materialName = material.Name;
+                        if (useRegEx)
                         {
                             System.Text.RegularExpressions.Regex regex = new System.Text.RegularExpressions.Regex(pattern);
-                            text = regex.Replace(text, replacement);
+                            materialName = regex.Replace(materialName, replacement);
                         }
                     }
-                    TextNote textNote = document.Create.NewTextNote(view, xYZ, view.RightDirection, view.UpDirection, lineWidth, TextAlignFlags.TEF_ALIGN_LEFT, text);
-                    textNote.Width = 15.0 * num;
+                    TextNote textNote = document.Create.NewTextNote(view, rowPoint, view.RightDirection, view.UpDirection, lineWidth, TextAlignFlags.TEF_ALIGN_LEFT, materialName);
+                    textNote.Width = 15.0 * rowHeight;
                     textNote.TextNoteType = textNoteType;
-                    list4.Add(textNote.Id);
+                    groupMembers.Add(textNote.Id);
                     // Short tick line to the left of each row, half a row below its insertion
                     // point.
-                    Autodesk.Revit.DB.Line bound = Autodesk.Revit.DB.Line.CreateBound(xYZ.Subtract(view.UpDirection.Multiply(0.5 * num)), xYZ.Subtract(view.RightDirection.Multiply(1.0 * num)).Subtract(view.UpDirection.Multiply(0.5 * num)));
-                    DetailCurve detailCurve = document.Create.NewDetailCurve(view, bound);
-                    list4.Add(detailCurve.Id);
+                    Autodesk.Revit.DB.Line tickLine = Autodesk.Revit.DB.Line.CreateBound(rowPoint.Subtract(view.UpDirection.Multiply(0.5 * rowHeight)), rowPoint.Subtract(view.RightDirection.Multiply(1.0 * rowHeight)).Subtract(view.UpDirection.Multiply(0.5 * rowHeight)));
+                    DetailCurve detailCurve = document.Create.NewDetailCurve(view, tickLine);
+                    groupMembers.Add(detailCurve.Id);
                     // Only the first row gets the leader back to the picked point; its id is
                     // stored so the label can find its leader again.
-                    if (num2 == 0)
+                    if (rowIndex == 0)
                     {
-                        Autodesk.Revit.DB.Line bound2 = Autodesk.Revit.DB.Line.CreateBound(xYZ.Subtract(view.RightDirection.Multiply(1.0 * num)).Subtract(view.UpDirection.Multiply(0.5 * num)), origin);
-                        DetailCurve detailCurve2 = document.Create.NewDetailCurve(view, bound2);
-                        elementId = detailCurve2.Id;
-                        list4.Add(detailCurve2.Id);
+                        Autodesk.Revit.DB.Line leaderLine = Autodesk.Revit.DB.Line.CreateBound(rowPoint.Subtract(view.RightDirection.Multiply(1.0 * rowHeight)).Subtract(view.UpDirection.Multiply(0.5 * rowHeight)), origin);
+                        DetailCurve leaderCurve = document.Create.NewDetailCurve(view, leaderLine);
+                        leaderId = leaderCurve.Id;
+                        groupMembers.Add(leaderCurve.Id);
                     }
                     // Row positions are kept so the width notes in the second pass line up with
                     // the name notes.
-                    list5.Add(xYZ);
+                    rowPoints.Add(rowPoint);
                     // A name note taller than this value has wrapped, so the next row goes two
                     // rows down instead of one.
                     if (textNote.Height > 0.02)
                     {
-                        xYZ = xYZ.Subtract(view.UpDirection.Multiply(2.0 * num));
+                        rowPoint = rowPoint.Subtract(view.UpDirection.Multiply(2.0 * rowHeight));
                     }
                     else
                     {
-                        xYZ = xYZ.Subtract(view.UpDirection.Multiply(1.0 * num));
+                        rowPoint = rowPoint.Subtract(view.UpDirection.Multiply(1.0 * rowHeight));
                     }
-                    num2++;
+                    rowIndex++;
                 }
                 if (!Application.isDemo)
                 {
-                    num2 = 0;
-                    foreach (CompoundStructureLayer width in source)
+                    rowIndex = 0;
+                    foreach (CompoundStructureLayer layer in source)
                     {
-                        CompoundStructureLayer compoundStructureLayer2 = width;
-                        string unit = Utils.getUnit(compoundStructureLayer2.Width);
+                        string unit = Utils.getUnit(layer.Width);
                         // Width column sits 18 rows to the right of the name, right-aligned in a
                         // 7-row-wide box, ending at 25 rows from the row start.
-                        TextNote textNote = document.Create.NewTextNote(view, list5[num2].Add(view.RightDirection.Multiply(18.0 * num)), view.RightDirection, view.UpDirection, lineWidth, TextAlignFlags.TEF_ALIGN_RIGHT, unit);
-                        textNote.Width = 7.0 * num;
+                        TextNote textNote = document.Create.NewTextNote(view, rowPoints[rowIndex].Add(view.RightDirection.Multiply(18.0 * rowHeight)), view.RightDirection, view.UpDirection, lineWidth, TextAlignFlags.TEF_ALIGN_RIGHT, unit);
+                        textNote.Width = 7.0 * rowHeight;
                         textNote.TextNoteType = textNoteType;
-                        list4.Add(textNote.Id);
-                        num2++;
+                        groupMembers.Add(textNote.Id);
+                        rowIndex++;
                     }
                 }
                 Group group = null;
@@ -205,7 +203,7 @@ namespace PopisSkladby
                 {
                     // If group creation fails, the error goes on to the command, so no other group
                     // is taken for the label.
-                    group = document.Create.NewGroup(list4);
+                    group = document.Create.NewGroup(groupMembers);
                 }
                 catch
                 {
@@ -213,10 +211,10 @@ namespace PopisSkladby
                 }
                 if (group == null)
                 {
-                    ElementClassFilter filter2 = new ElementClassFilter(typeof(Group));
-                    FilteredElementCollector filteredElementCollector2 = new FilteredElementCollector(document);
-                    filteredElementCollector2.WherePasses(filter2);
-                    group = (filteredElementCollector2.Last() as Group);
+                    ElementClassFilter groupFilter = new ElementClassFilter(typeof(Group));
+                    FilteredElementCollector groupCollector = new FilteredElementCollector(document);
+                    groupCollector.WherePasses(groupFilter);
+                    group = (groupCollector.Last() as Group);
                 }
                 if (group != null)
                 {
@@ -224,13 +222,13 @@ namespace PopisSkladby
                     // unique, so a further label of that element type in that view gets a number,
                     // e.g. "CS Popis Skladby - Brick 300 - Level 1 (2)".
                     group.GroupType.Name = FreeGroupTypeName(document, "CS Popis Skladby - " + pElem.Name + " - " + view.Name);
-                    StoreDataInGroup(group, origin, pElem.Id, elementId, touchingElements);
+                    StoreDataInGroup(group, origin, pElem.Id, leaderId, touchingElements);
                 }
                 // When an existing label is being replaced, its members and its group type are
                 // deleted only after the new group has been built.
                 if (grToDelete != null)
                 {
-                    ElementId typeId = (grToDelete as Element).GetTypeId();
+                    ElementId typeId = grToDelete.GetTypeId();
                     ICollection<ElementId> elementIds = grToDelete.UngroupMembers();
                     document.Delete(elementIds);
                     document.Delete(typeId);
@@ -258,11 +256,11 @@ namespace PopisSkladby
         /// </summary>
         public static void StoreDataInGroup(Group grp, XYZ dataToStore, ElementId eID, ElementId touchingCurve, List<int> touchingElements)
         {
-            List<Autodesk.Revit.DB.ExtensibleStorage.Schema> list = (from p in Autodesk.Revit.DB.ExtensibleStorage.Schema.ListSchemas()
+            List<Autodesk.Revit.DB.ExtensibleStorage.Schema> schemas = (from p in Autodesk.Revit.DB.ExtensibleStorage.Schema.ListSchemas()
                                                                      where p.SchemaName == "CS_Spine_ver3"
                                                                      select p).ToList<Autodesk.Revit.DB.ExtensibleStorage.Schema>();
             Autodesk.Revit.DB.ExtensibleStorage.Schema schema = null;
-            if (list.Count == 0)
+            if (schemas.Count == 0)
             {
                 // A new random GUID is made only when no schema with this name is loaded in the
                 // session.
@@ -284,7 +282,7 @@ namespace PopisSkladby
             }
             else
             {
-                schema = list[0];
+                schema = schemas[0];
             }
             Autodesk.Revit.DB.ExtensibleStorage.Entity entity = new Autodesk.Revit.DB.ExtensibleStorage.Entity(schema);
             Autodesk.Revit.DB.ExtensibleStorage.Field field = schema.GetField("StartLocation");
@@ -305,62 +303,62 @@ namespace PopisSkladby
         /// </summary>
         public static List<CompoundStructureLayer> getTouchingElementStructure(Document document, View view, Element pElem, XYZ origin)
         {
-            List<CompoundStructureLayer> list = new List<CompoundStructureLayer>();
+            List<CompoundStructureLayer> layers = new List<CompoundStructureLayer>();
             XYZ minPoint = origin.Subtract(view.UpDirection.Multiply(5.0));
             XYZ maxPoint = origin.Add(view.UpDirection.Multiply(5.0));
             Outline outline = new Outline(minPoint, maxPoint);
             FilteredElementCollector filteredElementCollector = new FilteredElementCollector(document, view.Id);
             if (pElem is Floor || pElem is CeilingAndFloor)
             {
-                BoundingBoxIntersectsFilter filter = new BoundingBoxIntersectsFilter(outline);
-                ElementClassFilter filter2 = new ElementClassFilter(typeof(CeilingAndFloor));
-                LogicalAndFilter filter3 = new LogicalAndFilter(filter, filter2);
+                BoundingBoxIntersectsFilter floorBoxFilter = new BoundingBoxIntersectsFilter(outline);
+                ElementClassFilter floorClassFilter = new ElementClassFilter(typeof(CeilingAndFloor));
+                LogicalAndFilter floorFilter = new LogicalAndFilter(floorBoxFilter, floorClassFilter);
                 filteredElementCollector.Excluding(new List<ElementId>
                 {
             pElem.Id
-                }).WherePasses(filter3);
+                }).WherePasses(floorFilter);
             }
             if (pElem is Wall)
             {
-                BoundingBoxIntersectsFilter filter4 = new BoundingBoxIntersectsFilter(outline);
-                ElementClassFilter filter5 = new ElementClassFilter(typeof(Wall));
-                LogicalAndFilter filter6 = new LogicalAndFilter(filter4, filter5);
+                BoundingBoxIntersectsFilter wallBoxFilter = new BoundingBoxIntersectsFilter(outline);
+                ElementClassFilter wallClassFilter = new ElementClassFilter(typeof(Wall));
+                LogicalAndFilter wallFilter = new LogicalAndFilter(wallBoxFilter, wallClassFilter);
                 filteredElementCollector.Excluding(new List<ElementId>
                 {
             pElem.Id
-                }).WherePasses(filter6);
+                }).WherePasses(wallFilter);
             }
             // The lower and upper extent of the element along the view's up axis: a coordinate
             // counts only if adding the up vector changes it. When the up vector is not aligned
             // with an axis, the last changed axis wins.
-            double num2 = 0.0;
-            double num3 = 0.0;
-            BoundingBoxXYZ boundingBoxXYZ2 = pElem.get_BoundingBox(view);
-            XYZ xYZ = boundingBoxXYZ2.Min.Add(view.UpDirection);
-            if (!xYZ.X.Equals(boundingBoxXYZ2.Min.X))
+            double bottom = 0.0;
+            double top = 0.0;
+            BoundingBoxXYZ box = pElem.get_BoundingBox(view);
+            XYZ shifted = box.Min.Add(view.UpDirection);
+            if (!shifted.X.Equals(box.Min.X))
             {
-                num2 = boundingBoxXYZ2.Min.X;
+                bottom = box.Min.X;
             }
-            if (!xYZ.Y.Equals(boundingBoxXYZ2.Min.Y))
+            if (!shifted.Y.Equals(box.Min.Y))
             {
-                num2 = boundingBoxXYZ2.Min.Y;
+                bottom = box.Min.Y;
             }
-            if (!xYZ.Z.Equals(boundingBoxXYZ2.Min.Z))
+            if (!shifted.Z.Equals(box.Min.Z))
             {
-                num2 = boundingBoxXYZ2.Min.Z;
+                bottom = box.Min.Z;
             }
-            xYZ = boundingBoxXYZ2.Max.Add(view.UpDirection);
-            if (!xYZ.X.Equals(boundingBoxXYZ2.Max.X))
+            shifted = box.Max.Add(view.UpDirection);
+            if (!shifted.X.Equals(box.Max.X))
             {
-                num3 = boundingBoxXYZ2.Max.X;
+                top = box.Max.X;
             }
-            if (!xYZ.Y.Equals(boundingBoxXYZ2.Max.Y))
+            if (!shifted.Y.Equals(box.Max.Y))
             {
-                num3 = boundingBoxXYZ2.Max.Y;
+                top = box.Max.Y;
             }
-            if (!xYZ.Z.Equals(boundingBoxXYZ2.Max.Z))
+            if (!shifted.Z.Equals(box.Max.Z))
             {
-                num3 = boundingBoxXYZ2.Max.Z;
+                top = box.Max.Z;
             }
             foreach (Element item in filteredElementCollector)
             {
@@ -368,62 +366,62 @@ namespace PopisSkladby
                 // between neighbours.
                 if (!touchingElements.Contains(item.Id.IntegerValue))
                 {
-                    BoundingBoxXYZ boundingBoxXYZ3 = item.get_BoundingBox(view);
-                    if (boundingBoxXYZ3 != null)
+                    BoundingBoxXYZ otherBox = item.get_BoundingBox(view);
+                    if (otherBox != null)
                     {
-                        double num4 = 0.0;
-                        double num5 = 0.0;
-                        xYZ = boundingBoxXYZ3.Max.Add(view.UpDirection);
-                        if (!xYZ.X.Equals(boundingBoxXYZ3.Max.X))
+                        double otherTop = 0.0;
+                        double otherBottom = 0.0;
+                        shifted = otherBox.Max.Add(view.UpDirection);
+                        if (!shifted.X.Equals(otherBox.Max.X))
                         {
-                            num4 = boundingBoxXYZ3.Max.X;
+                            otherTop = otherBox.Max.X;
                         }
-                        if (!xYZ.Y.Equals(boundingBoxXYZ3.Max.Y))
+                        if (!shifted.Y.Equals(otherBox.Max.Y))
                         {
-                            num4 = boundingBoxXYZ3.Max.Y;
+                            otherTop = otherBox.Max.Y;
                         }
-                        if (!xYZ.Z.Equals(boundingBoxXYZ3.Max.Z))
+                        if (!shifted.Z.Equals(otherBox.Max.Z))
                         {
-                            num4 = boundingBoxXYZ3.Max.Z;
+                            otherTop = otherBox.Max.Z;
                         }
-                        xYZ = boundingBoxXYZ3.Min.Add(view.UpDirection);
-                        if (!xYZ.X.Equals(boundingBoxXYZ3.Min.X))
+                        shifted = otherBox.Min.Add(view.UpDirection);
+                        if (!shifted.X.Equals(otherBox.Min.X))
                         {
-                            num5 = boundingBoxXYZ3.Min.X;
+                            otherBottom = otherBox.Min.X;
                         }
-                        if (!xYZ.Y.Equals(boundingBoxXYZ3.Min.Y))
+                        if (!shifted.Y.Equals(otherBox.Min.Y))
                         {
-                            num5 = boundingBoxXYZ3.Min.Y;
+                            otherBottom = otherBox.Min.Y;
                         }
-                        if (!xYZ.Z.Equals(boundingBoxXYZ3.Min.Z))
+                        if (!shifted.Z.Equals(otherBox.Min.Z))
                         {
-                            num5 = boundingBoxXYZ3.Min.Z;
+                            otherBottom = otherBox.Min.Z;
                         }
                         // A neighbour counts as adjoining when its top meets this element's bottom
                         // or its bottom meets this element's top.
-                        if (Utils.IsEqual(num4, num2) || Utils.IsEqual(num5, num3))
+                        if (Utils.IsEqual(otherTop, bottom) || Utils.IsEqual(otherBottom, top))
                         {
                             if (item is CeilingAndFloor)
                             {
                                 CeilingAndFloor floor = item as CeilingAndFloor;
                                 HostObjAttributes hostObjAttributes = document.GetElement(floor.GetTypeId()) as HostObjAttributes;
-                                list.AddRange((from p in hostObjAttributes.GetCompoundStructure().GetLayers()
+                                layers.AddRange((from p in hostObjAttributes.GetCompoundStructure().GetLayers()
                                                select p).ToList<CompoundStructureLayer>());
                             }
                             if (item is Wall)
                             {
-                                list.AddRange((from p in (item as Wall).WallType.GetCompoundStructure().GetLayers()
+                                layers.AddRange((from p in (item as Wall).WallType.GetCompoundStructure().GetLayers()
                                                select p).ToList<CompoundStructureLayer>());
                             }
                             touchingElements.Add(item.Id.IntegerValue);
                             // Neighbours of the neighbour follow right after its own layers, so
                             // layers appear in the order they were found.
-                            list.AddRange(getTouchingElementStructure(document, view, item, origin));
+                            layers.AddRange(getTouchingElementStructure(document, view, item, origin));
                         }
                     }
                 }
             }
-            return list;
+            return layers;
         }
     }
 }
