@@ -119,12 +119,12 @@ namespace WelneVia
 		private void ControlledApplication_DocumentClosing(object sender, DocumentClosingEventArgs e)
 		{
 			// Documents without project info are skipped. Their time is never tracked.
-			ProjectInfo item = ProjectInfo.ReadProjectInfo(e.Document);
+			ProjectInfo projectInfo = ProjectInfo.ReadProjectInfo(e.Document);
 
-			if (item != null)
+			if (projectInfo != null)
 			{
 				//Nacte project info
-				string projectID = item.projectID;
+				string projectID = projectInfo.projectID;
 				// The entry is dropped on close, so reopening the project adds it again in
 				// DocumentOpened without a duplicate-key error.
 				timerLog.Remove(projectID);
@@ -134,26 +134,26 @@ namespace WelneVia
 		private void ControlledApplication_DocumentSavedAs(object sender, DocumentSavedAsEventArgs e)
 		{
 			//Nacte Project Info z doc
-			ProjectInfo item = ProjectInfo.ReadProjectInfo(e.Document);
-			if (item != null)
+			ProjectInfo projectInfo = ProjectInfo.ReadProjectInfo(e.Document);
+			if (projectInfo != null)
 			{
 
 				//projectID v item je jako u documentu. Kdybychom project ID nenahradili tak se propojime s tim dokumentem
 
 				string newprojectID = Guid.NewGuid().ToString();
-				if (item.trackingEnabled)
+				if (projectInfo.trackingEnabled)
 				{
 
 					// The indexer throws KeyNotFoundException if the project ID was never added to
 					// timerLog. Entries are added only in DocumentOpened when the .csinfo file
 					// exists, or here under the new ID.
-					TimeCount.DataFormat item1 = timerLog[item.projectID];
+					TimeCount.DataFormat timeData = timerLog[projectInfo.projectID];
 
 					TimeCount.RWData rw = new TimeCount.RWData(e.Document);
-					rw.Save(item1);
+					rw.Save(timeData);
 
 					// Dictionary.Add throws if the new ID is already present.
-					timerLog.Add(newprojectID, item1);
+					timerLog.Add(newprojectID, timeData);
 				}
 
 				// Only a true Save As copy gets a fresh project ID, so it stops sharing a time log
@@ -162,10 +162,10 @@ namespace WelneVia
 				// the new one, so reopening the original adds it again in DocumentOpened.
 				if (e.OriginalPath != "")
 				{
-					timerLog.Remove(item.projectID);
-					item.projectID = newprojectID;
+					timerLog.Remove(projectInfo.projectID);
+					projectInfo.projectID = newprojectID;
 				}
-				ProjectInfo.SaveProjectInfo(item, e.Document);
+				ProjectInfo.SaveProjectInfo(projectInfo, e.Document);
 			}
 		}
 
@@ -174,28 +174,28 @@ namespace WelneVia
 			//to se nevola kdyz není aktivní projektový soubor a nemelo by se to volat...
 			if (File.Exists(e.GetDocument().PathName + ".csinfo") == true)
 			{
-				ProjectInfo item = ProjectInfo.ReadProjectInfo(e.GetDocument());
-				if (item != null)
+				ProjectInfo projectInfo = ProjectInfo.ReadProjectInfo(e.GetDocument());
+				if (projectInfo != null)
 				{
-					if (item.trackingEnabled)
+					if (projectInfo.trackingEnabled)
 					{
-						string projectID = item.projectID;
+						string projectID = projectInfo.projectID;
 						// This assumes DocumentOpened has already put this project into timerLog.
 						// Otherwise the indexer throws inside the change handler.
-						TimeCount.DataFormat item1 = timerLog[projectID];
-						TimeSpan timespanFromLast = DateTime.Now - item1.lastDateChange;
+						TimeCount.DataFormat timeData = timerLog[projectID];
+						TimeSpan timespanFromLast = DateTime.Now - timeData.lastDateChange;
 						bool arePerformed = false;
 						// A gap longer than delayTimeCounter minutes counts as a break. For
 						// example, with a delay of 15 and a change 40 minutes after the last one,
 						// the user is asked whether to add those 40 minutes. A gap of 10 minutes
 						// is added silently.
-						if (timespanFromLast.TotalMinutes > item.delayTimeCounter)
+						if (timespanFromLast.TotalMinutes > projectInfo.delayTimeCounter)
 						{
 							//Zeptat se jestli pokračovat a čas připočítat
 							TaskDialog taskDialogr = new TaskDialog(LocalizationManager.GetString("Sledovani Casu DialogHeadLine", currentCulture))
 							{
 								TitleAutoPrefix = false,
-								MainInstruction = LocalizationManager.GetString("Sledovani Casu Promt", currentCulture).Replace("XX", item.delayTimeCounter.ToString()),
+								MainInstruction = LocalizationManager.GetString("Sledovani Casu Promt", currentCulture).Replace("XX", projectInfo.delayTimeCounter.ToString()),
 								CommonButtons = TaskDialogCommonButtons.No | TaskDialogCommonButtons.Yes,
 								DefaultButton = Autodesk.Revit.UI.TaskDialogResult.Cancel,
 
@@ -219,18 +219,18 @@ namespace WelneVia
 						{
 							// The whole gap since the previous change is added, both to the
 							// project total and to the active session.
-							item1.timeSpend += timespanFromLast;
+							timeData.timeSpend += timespanFromLast;
 							// activeSession must be a key in workingSessions, or this throws.
 							// DocumentOpened adds that key when the document is opened.
-							item1.workingSessions[item1.activeSession].timeSpend += timespanFromLast;
-							item1.workingSessions[item1.activeSession].operationPerformed++;
+							timeData.workingSessions[timeData.activeSession].timeSpend += timespanFromLast;
+							timeData.workingSessions[timeData.activeSession].operationPerformed++;
 						}
 						// lastDateChange is reset whether or not the time was counted. A declined
 						// gap is therefore dropped, and the next gap is measured from now.
-						item1.lastDateChange = DateTime.Now;
+						timeData.lastDateChange = DateTime.Now;
 						// The value is written back to the dictionary so the update also holds if
 						// DataFormat is a value type.
-						timerLog[projectID] = item1;
+						timerLog[projectID] = timeData;
 					}
 				}
 			}
@@ -239,17 +239,17 @@ namespace WelneVia
 		private void ControlledApplication_DocumentSaved(object sender, DocumentSavedEventArgs e)
 		{
 			//zapsat do xml a zapsat do itemu toho
-			ProjectInfo item = ProjectInfo.ReadProjectInfo(e.Document);
-			if (item != null)
+			ProjectInfo projectInfo = ProjectInfo.ReadProjectInfo(e.Document);
+			if (projectInfo != null)
 			{
-				if (item.trackingEnabled)
+				if (projectInfo.trackingEnabled)
 				{
 					// This flushes the in-memory time log into the document on every save. A
 					// missing timerLog entry throws here, as it does in DocumentChanged.
-					TimeCount.DataFormat item1 = timerLog[item.projectID];
+					TimeCount.DataFormat timeData = timerLog[projectInfo.projectID];
 
 					TimeCount.RWData rw = new TimeCount.RWData(e.Document);
-					rw.Save(item1);
+					rw.Save(timeData);
 				}
 			}
 		}
@@ -297,14 +297,14 @@ namespace WelneVia
 			if (File.Exists(e.Document.PathName + ".csinfo") == true)
 			{
 				//Nacte Project Info z doc
-				ProjectInfo item = ProjectInfo.ReadProjectInfo(e.Document);
-				if (item != null)
+				ProjectInfo projectInfo = ProjectInfo.ReadProjectInfo(e.Document);
+				if (projectInfo != null)
 				{
 					TimeCount.RWData rw = new TimeCount.RWData(e.Document);
 
 					// A new session is started on every open. It is stored under the activeSession
 					// key that the read data supplies.
-					TimeCount.DataFormat item1 = rw.Read();
+					TimeCount.DataFormat timeData = rw.Read();
 
 					TimeCount.SessionInfo newSessionInfo = new TimeCount.SessionInfo();
 					newSessionInfo.isNew = true;
@@ -313,12 +313,12 @@ namespace WelneVia
 					newSessionInfo.startWorkingTime = DateTime.Now;
 					// Dictionary.Add throws if the stored data already contains a session under
 					// activeSession.
-					item1.workingSessions.Add(item1.activeSession, newSessionInfo);
+					timeData.workingSessions.Add(timeData.activeSession, newSessionInfo);
 
 					// This adds one timerLog entry per opened project. Opening a second document
 					// with the same project ID throws, because Add does not replace an existing
 					// key.
-					timerLog.Add(item.projectID, item1);
+					timerLog.Add(projectInfo.projectID, timeData);
 				}
 			}
 			else
@@ -384,15 +384,15 @@ namespace WelneVia
 
 				LegendaPodlahy.RWData rw = new LegendaPodlahy.RWData(document);
 
-				LegendaPodlahy.DataFormat item = rw.Read();
+				LegendaPodlahy.DataFormat legendData = rw.Read();
 
-				foreach (LegendaPodlahy.LegendaPodlahy body in item.describedFloors)
+				foreach (LegendaPodlahy.LegendaPodlahy describedFloor in legendData.describedFloors)
 				{
 					// Only legend entries that have a generated element are watched. Those without
 					// one have nothing in the model to delete.
-					if (body.generatedElement.HasValue)
+					if (describedFloor.generatedElement.HasValue)
 					{
-						fakticalWatchElements.Add(new ElementId(body.generatedElement.Value));
+						fakticalWatchElements.Add(new ElementId(describedFloor.generatedElement.Value));
 					}
 				}
 
@@ -838,12 +838,12 @@ namespace WelneVia
 			addPipeDimensionCommand.ToolTip = GetResourceString("KotaZedPipe description");
 			addPipeDimensionCommand.SetContextualHelp(new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#DimensionDuct"));
 
-			PushButtonData name3 = new PushButtonData("Zeď",
+			PushButtonData wallDimensionCommand = new PushButtonData("Zeď",
 				GetResourceString("Zeď"),
 				Application.AddInPath, "Dimension.DimensionWalls");
-			name3.LargeImage = new System.Windows.Media.Imaging.BitmapImage(new Uri(Application.ButtonIconsFolder + "\\IconWall.png"));
-			name3.ToolTip = GetResourceString("Zeď description");
-			name3.SetContextualHelp(new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#DimensionWall"));  
+			wallDimensionCommand.LargeImage = new System.Windows.Media.Imaging.BitmapImage(new Uri(Application.ButtonIconsFolder + "\\IconWall.png"));
+			wallDimensionCommand.ToolTip = GetResourceString("Zeď description");
+			wallDimensionCommand.SetContextualHelp(new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#DimensionWall"));  
 
 			SplitButtonData splitButtonData3 = new SplitButtonData("splitButton2", GetResourceString("Průběžná"));
 			splitButtonData3.SetContextualHelp(new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#Dimension"));
@@ -853,7 +853,7 @@ namespace WelneVia
 			splitButton3.SetContextualHelp(new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#Dimension"));
 			splitButton3.AddPushButton(addDimensionChainCommand);
 			splitButton3.AddPushButton(addPipeDimensionCommand);
-			splitButton3.AddPushButton(name3);
+			splitButton3.AddPushButton(wallDimensionCommand);
 
 			//------------------------------------------
 
@@ -943,7 +943,7 @@ namespace WelneVia
 #pragma warning disable CS0219 // Variable is assigned but its value is never used
 			// ScaleMinerPlugin creates this button on the annotation panel itself. The returned
 			// reference is not used here.
-			PushButton licenceButton = ScaleMinerPlugin.CommandScaleMinerPlugin.CreatePushButton(
+			PushButton scaleButton = ScaleMinerPlugin.CommandScaleMinerPlugin.CreatePushButton(
 				 poznamkaPanel,
 				 new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#LegendType"),
 				"Měřítka"
@@ -964,7 +964,7 @@ namespace WelneVia
 #pragma warning disable CS0219
 			// RevitCasua adds its legend-type button to the legend split button, after the three
 			// legend buttons above.
-			PushButton licTypCommand = RevitCasua.LegendCommand.CreatePushButton(splitButton,
+			PushButton legendTypeCommand = RevitCasua.LegendCommand.CreatePushButton(splitButton,
 																										new ContextualHelp(ContextualHelpType.ChmFile, GetResourceString("HelpUrl") + "#LegendType"),
 																										 "Legenda Typu"
 																									   , GetResourceString("LegendaTypu")

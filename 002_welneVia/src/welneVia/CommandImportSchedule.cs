@@ -86,9 +86,9 @@ namespace WelneVia
                 // id[0] is the header row that holds the CS_SCHEDULEID marker, and id[1] is the
                 // column of that marker.
                 int[] id = getColumnID(currentSheet);
-                int columnHeadersID = id[0];
+                int headerRow = id[0];
                 int columnID = id[1];
-                if (columnHeadersID == -1)
+                if (headerRow == -1)
                 {
                     System.Windows.Forms.MessageBox.Show("Unable to import table " + currentSheet.Name);
                     continue;
@@ -98,7 +98,7 @@ namespace WelneVia
                     System.Windows.Forms.MessageBox.Show("Unable to import table " + currentSheet.Name);
                     continue;
                 }
-                Dictionary<int, string> columnNames = getColumnNames(currentSheet, columnHeadersID);
+                Dictionary<int, string> columnNames = getColumnNames(currentSheet, headerRow);
                 TableData schedulTableData = viewCS.GetTableData();
                 TableSectionData tableSectionData = schedulTableData.GetSectionData(SectionType.Body);
 
@@ -125,7 +125,7 @@ namespace WelneVia
                     if (scheduleField.ParameterId.IntegerValue != -1)
                     {
                         
-                        updateValueParam(viewCS, currentColumn, currentSheet, columnHeadersID + 1, scheduleField.ParameterId, columnID, tableSectionData);
+                        updateValueParam(viewCS, currentColumn, currentSheet, headerRow + 1, scheduleField.ParameterId, columnID, tableSectionData);
                     }
                     else
                     {
@@ -223,10 +223,10 @@ namespace WelneVia
                         {
                             try
                             {
-                                Element el1 = doc.GetElement(new ElementId(int.Parse(originalElementID)));
-                                if (el1.Category.Id == cat)
+                                Element originalElement = doc.GetElement(new ElementId(int.Parse(originalElementID)));
+                                if (originalElement.Category.Id == cat)
                                 {
-                                    foundParam = getParam(el1, paramID);
+                                    foundParam = getParam(originalElement, paramID);
                                 }
                             }
                             catch
@@ -250,11 +250,11 @@ namespace WelneVia
 
 
 
-                        foreach (Element door in toUpdate)
+                        foreach (Element instance in toUpdate)
                         {
-                            if (door.Category.Id == cat)
+                            if (instance.Category.Id == cat)
                             {
-                                foundParam = getParam(door, paramID);
+                                foundParam = getParam(instance, paramID);
                                 if (foundParam != null)
                                 {
                                     setParameter(foundParam, newValue);
@@ -271,10 +271,10 @@ namespace WelneVia
                         {
                             try
                             {
-                                Element el1 = doc.GetElement(new ElementId(int.Parse(originalElementID)));
-                                if (el1.Category.Id == cat)
+                                Element originalElement = doc.GetElement(new ElementId(int.Parse(originalElementID)));
+                                if (originalElement.Category.Id == cat)
                                 {
-                                    foundParam = getParam(el1, paramID);
+                                    foundParam = getParam(originalElement, paramID);
                                 }
                             }
                             catch
@@ -443,7 +443,6 @@ namespace WelneVia
                     }
                     if (sheet.Cells[i, j].Value.ToString().Contains("CS_SCHEDULEID"))
                     {
-                        ExcelRow column = sheet.Row(i);
                         return new[] { i, j };
                     }
                 }
