@@ -38,7 +38,7 @@ namespace CopySheet
         /// <summary>
         /// This holds the title block types collected in initForm.
         /// </summary>
-        List<Element> list1;
+        List<Element> titleBlockTypes;
 
 
         /// <summary>
@@ -85,47 +85,47 @@ namespace CopySheet
         {
            //Rozpinsky
 
-            System.Data.DataTable dt1 = new System.Data.DataTable();
-            dt1.Columns.Add("ID");
-            dt1.Columns.Add("name");
+            System.Data.DataTable dtTitleBlocks = new System.Data.DataTable();
+            dtTitleBlocks.Columns.Add("ID");
+            dtTitleBlocks.Columns.Add("name");
 
             // The title block types, not their placed instances, are what the new sheets are
             // created from.
-            FilteredElementCollector collector1 = new FilteredElementCollector(document);
-            collector1.OfCategory(BuiltInCategory.OST_TitleBlocks);
-            collector1.WhereElementIsElementType();
-            list1 = collector1.ToElements().ToList();
-            foreach (Element e in list1)
+            FilteredElementCollector titleBlockCollector = new FilteredElementCollector(document);
+            titleBlockCollector.OfCategory(BuiltInCategory.OST_TitleBlocks);
+            titleBlockCollector.WhereElementIsElementType();
+            titleBlockTypes = titleBlockCollector.ToElements().ToList();
+            foreach (Element e in titleBlockTypes)
             {
-                DataRow row = dt1.NewRow();
+                DataRow row = dtTitleBlocks.NewRow();
                 // IDs are stored as strings so they match the string TitleBlockID values in the
                 // sheet table. The combo column binds on equal values.
                 row["ID"] = e.Id.IntegerValue.ToString();
                 row["name"] = e.Name + ": " + e.Name;
-                dt1.Rows.Add(row);
+                dtTitleBlocks.Rows.Add(row);
             }
 
 
             //vykresy
             ElementClassFilter filter = new ElementClassFilter(typeof(ViewSheet));
             FilteredElementCollector collector = new FilteredElementCollector(document);
-            List<ViewSheet> dd = collector.WherePasses(filter).ToElements().OfType<ViewSheet>().ToList();
+            List<ViewSheet> sheets = collector.WherePasses(filter).ToElements().OfType<ViewSheet>().ToList();
 
             System.Data.DataTable dtSheets = new System.Data.DataTable();
             dtSheets.Columns.Add("ID");
             dtSheets.Columns.Add("Name");
             dtSheets.Columns.Add("TitleBlockID");
             // The sheets are listed in name order.
-            foreach (ViewSheet e in dd.OrderBy(p => p.Name).ToList())
+            foreach (ViewSheet e in sheets.OrderBy(p => p.Name).ToList())
             {
 
                 DataRow row = dtSheets.NewRow();
                 row["ID"] = e.Id.IntegerValue;
                 row["Name"] = e.Name;
                 
-                ElementClassFilter filte1r = new ElementClassFilter(typeof(FamilyInstance));
-                FilteredElementCollector collector1r = new FilteredElementCollector(document, e.Id);
-                List<Element> rozp = collector1r.WherePasses(filte1r).ToElements().ToList();
+                ElementClassFilter familyInstanceFilter = new ElementClassFilter(typeof(FamilyInstance));
+                FilteredElementCollector familyInstanceCollector = new FilteredElementCollector(document, e.Id);
+                List<Element> rozp = familyInstanceCollector.WherePasses(familyInstanceFilter).ToElements().ToList();
                 if (rozp.Count > 0)
                 {
                     // The first FamilyInstance on the sheet is taken as its title block, and its
@@ -142,7 +142,7 @@ namespace CopySheet
             DataGridViewComboBoxColumn cmbCell = (DataGridViewComboBoxColumn)dgVykresy.Columns["Rozpiska"];
             // The combo column lists title block types by ID. The grid's TitleBlockID column
             // preselects each sheet's current type.
-            cmbCell.DataSource = dt1;
+            cmbCell.DataSource = dtTitleBlocks;
             cmbCell.DisplayMember = "name";
             cmbCell.ValueMember = "ID";
         }
@@ -263,7 +263,6 @@ namespace CopySheet
                                 // first parameter of that name on the new sheet receives the
                                 // value.
                                 Parameter pp = viewSheet.get_Parameter(p.Definition.Name);
-                                Element pEl = document.GetElement(p.Id);
                                 if (pp  != null)
                                 {
                                     // Parameters that are writable on the source may still be
@@ -325,20 +324,19 @@ namespace CopySheet
 
 
 
-                            List<ElementId> girdIds = sheet.GetAllViewports().ToList();
+                            List<ElementId> viewportIds = sheet.GetAllViewports().ToList();
 
-                            foreach(ElementId id in girdIds)
+                            foreach(ElementId id in viewportIds)
                             {
-                                var gr = document.GetElement(id) as Viewport;
-                                var type = document.GetElement(gr.ViewId) as Autodesk.Revit.DB.View;
-                                var circ_center = gr.GetBoxCenter();
-                                var circ_box = gr.get_BoundingBox(sheet);
+                                var viewport = document.GetElement(id) as Viewport;
+                                var placedView = document.GetElement(viewport.ViewId) as Autodesk.Revit.DB.View;
+                                var circ_center = viewport.GetBoxCenter();
+                                var circ_box = viewport.get_BoundingBox(sheet);
                                 var circ_tr = new UV();
 
                                 if (circ_box != null)
                                 {
-                                    var circv_tr = new XYZ(type.Outline.Max.U, type.Outline.Max.V, 0);
-                                    var circv_bl = new XYZ(type.Outline.Min.U, type.Outline.Min.V, 0);
+                                    var circv_tr = new XYZ(placedView.Outline.Max.U, placedView.Outline.Max.V, 0);
                                     circ_tr = new UV(circ_box.Max.X - circv_tr.X, circ_box.Max.Y - circv_tr.Y);
                                     
 
@@ -346,19 +344,19 @@ namespace CopySheet
                                 // A legend can be placed on many sheets, so the same view is
                                 // placed again. Other views can sit on only one sheet, so they are
                                 // duplicated first.
-                                if (type.ViewType == ViewType.Legend)
+                                if (placedView.ViewType == ViewType.Legend)
                                 {
-                                    var nev = Viewport.Create(document, viewSheet.Id, type.Id, new XYZ());
-                                    if (nev != null)
+                                    var newViewport = Viewport.Create(document, viewSheet.Id, placedView.Id, new XYZ());
+                                    if (newViewport != null)
                                     {
                                         // The viewport is re-centred on the original box centre,
                                         // so the point given to Create only matters until this
                                         // call.
-                                        nev.SetBoxCenter(circ_center);
-                                        ElementId idtype = gr.GetTypeId();
+                                        newViewport.SetBoxCenter(circ_center);
+                                        ElementId idtype = viewport.GetTypeId();
                                         if (idtype != null)
                                         {
-                                            nev.ChangeTypeId(idtype);
+                                            newViewport.ChangeTypeId(idtype);
                                         }
                                     }
                                         
@@ -367,33 +365,33 @@ namespace CopySheet
                                 {
                                     // WithDetailing brings the view-specific annotation along with
                                     // the duplicate.
-                                    var newId = type.Duplicate(ViewDuplicateOption.WithDetailing);
-                                    var vv = document.GetElement(newId) as Autodesk.Revit.DB.View;
+                                    var newId = placedView.Duplicate(ViewDuplicateOption.WithDetailing);
+                                    var newView = document.GetElement(newId) as Autodesk.Revit.DB.View;
 
                                    // These characters are not allowed in Revit view names. They
                                    // are stripped so that setting the name with the prefix does
                                    // not throw.
-                                   string p=type.Name.Replace("\\","");
-                                    p = p.Replace(":", "");
-                                    p = p.Replace("{", "");
-                                    p = p.Replace("}", "");
-                                    p = p.Replace("[", "");
-                                    p = p.Replace("]", "");
-                                    p = p.Replace("|", "");
-                                    p = p.Replace(";", "");
-                                    p = p.Replace("<", "");
-                                    p = p.Replace(">", "");
-                                    p = p.Replace("?", "");
-                                    p = p.Replace("`", "");
-                                    p = p.Replace("~", "");
+                                   string viewName=placedView.Name.Replace("\\","");
+                                    viewName = viewName.Replace(":", "");
+                                    viewName = viewName.Replace("{", "");
+                                    viewName = viewName.Replace("}", "");
+                                    viewName = viewName.Replace("[", "");
+                                    viewName = viewName.Replace("]", "");
+                                    viewName = viewName.Replace("|", "");
+                                    viewName = viewName.Replace(";", "");
+                                    viewName = viewName.Replace("<", "");
+                                    viewName = viewName.Replace(">", "");
+                                    viewName = viewName.Replace("?", "");
+                                    viewName = viewName.Replace("`", "");
+                                    viewName = viewName.Replace("~", "");
                                     try
                                     {
-                                        vv.Name = txtPrefix.Text + p;
-                                        var nev = Viewport.Create(document, viewSheet.Id, vv.Id, new XYZ(circ_tr.U, circ_tr.V, 0));
-                                        nev.SetBoxCenter(circ_center);
+                                        newView.Name = txtPrefix.Text + viewName;
+                                        var newViewport = Viewport.Create(document, viewSheet.Id, newView.Id, new XYZ(circ_tr.U, circ_tr.V, 0));
+                                        newViewport.SetBoxCenter(circ_center);
                                         // The viewport type is copied so the title and border
                                         // style match the source sheet.
-                                        nev.ChangeTypeId(gr.GetTypeId());
+                                        newViewport.ChangeTypeId(viewport.GetTypeId());
                                     }
                                     catch(Exception es)
                                     {
@@ -407,9 +405,9 @@ namespace CopySheet
                             }
 
                             //pridani schedule
-                            ElementClassFilter filte1r = new ElementClassFilter(typeof(ScheduleSheetInstance));
-                            FilteredElementCollector collector1r = new FilteredElementCollector(document, sheet.Id);
-                            List<ScheduleSheetInstance> lss = collector1r.WherePasses(filte1r).ToElements().OfType<ScheduleSheetInstance>().ToList();
+                            ElementClassFilter scheduleFilter = new ElementClassFilter(typeof(ScheduleSheetInstance));
+                            FilteredElementCollector scheduleCollector = new FilteredElementCollector(document, sheet.Id);
+                            List<ScheduleSheetInstance> lss = scheduleCollector.WherePasses(scheduleFilter).ToElements().OfType<ScheduleSheetInstance>().ToList();
 
                             foreach(ScheduleSheetInstance ss in lss)
                             {
@@ -420,7 +418,7 @@ namespace CopySheet
                                 {
                                     // The original insertion point keeps the schedule at the same
                                     // spot on the new sheet.
-                                    ScheduleSheetInstance d = ScheduleSheetInstance.Create(document, viewSheet.Id, ss.ScheduleId, ss.Point);
+                                    ScheduleSheetInstance.Create(document, viewSheet.Id, ss.ScheduleId, ss.Point);
                                 }
                             }
                             
