@@ -91,9 +91,9 @@ namespace Dimension
             {
                 Solid gsol = gobj as Solid;
 
-                foreach (Autodesk.Revit.DB.Face soli_1 in gsol.Faces)
+                foreach (Autodesk.Revit.DB.Face face in gsol.Faces)
                 {
-                    f1 = soli_1;
+                    f1 = face;
                     break;
                 }
                 break;
@@ -197,9 +197,9 @@ namespace Dimension
                 ++refCount;
             }
 
-            Autodesk.Revit.DB.Transaction newPlaneTx = new Autodesk.Revit.DB.Transaction(document);
+            Autodesk.Revit.DB.Transaction dimensionTx = new Autodesk.Revit.DB.Transaction(document);
             // All dimensions and tags are created in this single transaction.
-            newPlaneTx.Start("kota");
+            dimensionTx.Start("kota");
 
 
             
@@ -317,10 +317,10 @@ namespace Dimension
                 if (familyTagCount2 == 0)
                     document.LoadFamily(WelneVia.Application.ButtonIconsFolder + @"\CS_Popis_vysky_okna_parapetu.rfa");
 
-                List<Autodesk.Revit.DB.FamilySymbol> windowSymbol = GetFirstFamilySymbol(document, Autodesk.Revit.DB.BuiltInCategory.OST_WindowTags);
+                List<Autodesk.Revit.DB.FamilySymbol> tagSymbols = GetFirstFamilySymbol(document, Autodesk.Revit.DB.BuiltInCategory.OST_WindowTags);
                 Autodesk.Revit.DB.FamilySymbol winTag = null;
                 Autodesk.Revit.DB.FamilySymbol doorTag = null;
-                foreach (Autodesk.Revit.DB.FamilySymbol fsymb in windowSymbol)
+                foreach (Autodesk.Revit.DB.FamilySymbol fsymb in tagSymbols)
                 {
                     // Windows take the first symbol of the named family. Doors below take the last
                     // match, because that loop has no break.
@@ -331,8 +331,8 @@ namespace Dimension
                     }
                 }
 
-                windowSymbol = GetFirstFamilySymbol(document, Autodesk.Revit.DB.BuiltInCategory.OST_DoorTags);
-                foreach (Autodesk.Revit.DB.FamilySymbol fsymb in windowSymbol)
+                tagSymbols = GetFirstFamilySymbol(document, Autodesk.Revit.DB.BuiltInCategory.OST_DoorTags);
+                foreach (Autodesk.Revit.DB.FamilySymbol fsymb in tagSymbols)
                 {
                     if (fsymb.Family.Name == "CS_Popis_vysky_dveri")
                     {
@@ -367,10 +367,10 @@ namespace Dimension
                         Autodesk.Revit.DB.Parameter pWinThic = winType.get_Parameter(Autodesk.Revit.DB.BuiltInParameter.DOOR_THICKNESS);
                         double thickShift = pWinThic != null ? (pWinThic.AsDouble() / 2) : 0;
 
-                        Autodesk.Revit.DB.IndependentTag indep4 = this.document.Create.NewTag(this.view, fiWin.Key, false, tgmode, tgoro, fiWin.Value);
-                        indep4.ChangeTypeId(winTag.Id);
+                        Autodesk.Revit.DB.IndependentTag tag = this.document.Create.NewTag(this.view, fiWin.Key, false, tgmode, tgoro, fiWin.Value);
+                        tag.ChangeTypeId(winTag.Id);
 
-                        indep4.Location.Move(wallDirection.Multiply(thickShift));
+                        tag.Location.Move(wallDirection.Multiply(thickShift));
                         // Distance from the opening point to the openings dimension line. Moving
                         // by that amount brings the tag onto the line. The extra 0.5 ft, whose
                         // sign depends on which way YaxisDirection faces in the view, sets it just
@@ -384,7 +384,7 @@ namespace Dimension
                         {
                             shift_tag += 0.5;
                         }
-                        indep4.Location.Move(YaxisDirection.Multiply(shift_tag));
+                        tag.Location.Move(YaxisDirection.Multiply(shift_tag));
                     }
 
 
@@ -425,10 +425,10 @@ namespace Dimension
 
                         thickShift /= 2;
 
-                        Autodesk.Revit.DB.IndependentTag indep4 = this.document.Create.NewTag(this.view, fiDoor.Key, false, tgmode, tgoro, fiDoor.Value);
-                        indep4.ChangeTypeId(doorTag.Id);
+                        Autodesk.Revit.DB.IndependentTag tag = this.document.Create.NewTag(this.view, fiDoor.Key, false, tgmode, tgoro, fiDoor.Value);
+                        tag.ChangeTypeId(doorTag.Id);
 
-                        indep4.Location.Move(wallDirection.Multiply(thickShift));
+                        tag.Location.Move(wallDirection.Multiply(thickShift));
                         double shift_tag = d2.Curve.Distance(fiDoor.Value);
                         if (YaxisDirection.IsAlmostEqualTo(view.UpDirection) || YaxisDirection.IsAlmostEqualTo(view.RightDirection.Negate()))
                         {
@@ -438,7 +438,7 @@ namespace Dimension
                         {
                             shift_tag += 0.5;
                         }
-                        indep4.Location.Move(YaxisDirection.Multiply(shift_tag));
+                        tag.Location.Move(YaxisDirection.Multiply(shift_tag));
                     }
                 }
                 // Set to 2 after openings even without a wall string, so the edge string always
@@ -452,11 +452,11 @@ namespace Dimension
                 // The overall edges string uses the two extreme references, offset by divDimShift
                 // gaps. For example, with walls and openings both on and 300 mm, it sits 1.969 ft
                 // out.
-                Autodesk.Revit.DB.Dimension dOpening = this.document.Create.NewDimension(this.view, topdimShift, arrayrfref);
-                dOpening.Location.Move(YaxisDirection.Multiply(divDimShift * (double.Parse(f.txtMezera.Text) / 304.8))); // 304.8=1ft
+                Autodesk.Revit.DB.Dimension dOverall = this.document.Create.NewDimension(this.view, topdimShift, arrayrfref);
+                dOverall.Location.Move(YaxisDirection.Multiply(divDimShift * (double.Parse(f.txtMezera.Text) / 304.8))); // 304.8=1ft
             }
 
-            newPlaneTx.Commit();
+            dimensionTx.Commit();
 
 
         }

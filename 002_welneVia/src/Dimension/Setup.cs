@@ -106,30 +106,29 @@ namespace Dimension
         }
 
 		/// <summary>
-		/// Accepts only when both text boxes parse as numbers greater than zero. isError is true
-		/// for valid input, despite its name. A parse failure and a value of zero or less both
-		/// leave the dialog open with lblError shown.
+		/// Accepts only when both text boxes parse as numbers greater than zero. A parse failure
+		/// and a value of zero or less both leave the dialog open with lblError shown.
 		/// </summary>
 		private void _btnSet_Click(object sender, EventArgs e)
 		{
-			bool isError = true;
+			bool isValid = true;
 			try
 			{
 				if (double.Parse(txtMezera.Text) <= 0)
 				{
-					isError = false;
+					isValid = false;
 				}
 				if (double.Parse(txtVzdalenost.Text) <= 0)
 				{
-					isError = false;
+					isValid = false;
 				}
 			}
 			catch
 			{
 				lblError.Visible = true;
-				isError = false;
+				isValid = false;
 			}
-			if (isError)
+			if (isValid)
 			{
 				lblError.Visible = false;
 				// Closes the dialog and lets pending window messages run before the event fires.
