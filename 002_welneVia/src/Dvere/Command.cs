@@ -56,11 +56,11 @@ namespace Dvere
             List<ElementId> doors = new List<ElementId>();
 
             // ALL VIEWS WHICH CAN BE USED FOR DOOR FAMILIES
-            ElementClassFilter rfilter1 = new ElementClassFilter(typeof(View));
+            ElementClassFilter viewFilter = new ElementClassFilter(typeof(View));
             FilteredElementCollector vCol = new FilteredElementCollector(document);
             // Only floor plans are kept, and every door is passed once per floor plan, so a model
             // with three plans describes each door three times.
-            List<View> views = vCol.WherePasses(rfilter1)
+            List<View> views = vCol.WherePasses(viewFilter)
                 .OfType<View>()
                 .Where(p => p.ViewType == ViewType.FloorPlan)
                 .ToList();
@@ -73,19 +73,19 @@ namespace Dvere
                 try
                 {
                     // FAMILY INSTANCES
-                    ElementClassFilter rfilter2 = new ElementClassFilter(typeof(FamilyInstance));
+                    ElementClassFilter familyInstanceFilter = new ElementClassFilter(typeof(FamilyInstance));
 
                     // DOOR FILTER
-                    ElementCategoryFilter rfilter3 = new ElementCategoryFilter(BuiltInCategory.OST_Doors);
+                    ElementCategoryFilter doorFilter = new ElementCategoryFilter(BuiltInCategory.OST_Doors);
 
                     // COMBINED FILTER
-                    LogicalAndFilter rfilter4 = new LogicalAndFilter(rfilter2, rfilter3);
+                    LogicalAndFilter doorInstanceFilter = new LogicalAndFilter(familyInstanceFilter, doorFilter);
 
                     // COLLECT ALL
                     FilteredElementCollector col = new FilteredElementCollector(document);
                     // The collector covers the whole document, not the view, so each floor plan
                     // gets the same door ids and only the view passed to execute changes.
-                    ids = col.WherePasses(rfilter4).ToElementIds();
+                    ids = col.WherePasses(doorInstanceFilter).ToElementIds();
                 }
                 catch
                 {

@@ -59,13 +59,13 @@ namespace Dvere
 
             // RELATED DOORS FILTER
             // FAMILY INSTANCES
-            ElementClassFilter rfilter2 = new ElementClassFilter(typeof(FamilyInstance));
+            ElementClassFilter familyInstanceFilter = new ElementClassFilter(typeof(FamilyInstance));
 
             // DOOR FILTER
-            ElementCategoryFilter rfilter3 = new ElementCategoryFilter(BuiltInCategory.OST_Doors);
+            ElementCategoryFilter doorFilter = new ElementCategoryFilter(BuiltInCategory.OST_Doors);
 
             // COMBINED FILTER
-            LogicalAndFilter rfilter4 = new LogicalAndFilter(rfilter2, rfilter3);
+            LogicalAndFilter doorInstanceFilter = new LogicalAndFilter(familyInstanceFilter, doorFilter);
 
             // The updater is registered only when absent, so repeated runs do not register the
             // same id twice. The true argument marks it optional for documents opened without this
@@ -76,11 +76,11 @@ namespace Dvere
             // Triggers belong to this document only, so enabling here does not label doors in
             // other open documents.
             UpdaterRegistry.AddTrigger(WelneVia.Application.updater.GetUpdaterId(),
-                document, rfilter4, Element.GetChangeTypeAny());
+                document, doorInstanceFilter, Element.GetChangeTypeAny());
 
             // Additions get their own trigger, and the updater reads both added and modified ids.
             UpdaterRegistry.AddTrigger(WelneVia.Application.updater.GetUpdaterId(),
-                document, rfilter4, Element.GetChangeTypeElementAddition());
+                document, doorInstanceFilter, Element.GetChangeTypeElementAddition());
 
             return Result.Succeeded;
         }
