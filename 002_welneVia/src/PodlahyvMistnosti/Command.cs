@@ -68,18 +68,18 @@ namespace PodlahyvMistnosti
 					List<string> layers = new List<string>();
 					foreach(ElementId id in kp.Value)
 					{
-						Element e = document.GetElement(id);
-						Element	type = document.GetElement(e.GetTypeId());
+						Element floor = document.GetElement(id);
+						Element	type = document.GetElement(floor.GetTypeId());
 						Parameter p = type.get_Parameter(BuiltInParameter.ALL_MODEL_TYPE_NAME);
-						string s = p.AsString();
+						string typeName = p.AsString();
 						// Empty type names are skipped and duplicates are kept out, so a room
 						// bounded by several floors of one type lists that type once, in
 						// first-seen order.
-						if(s!= "")
+						if(typeName!= "")
 						{
-							if(!layers.Contains(s))
+							if(!layers.Contains(typeName))
 							{
-								layers.Add(s);
+								layers.Add(typeName);
 							}
 						}
 					}
@@ -124,15 +124,15 @@ namespace PodlahyvMistnosti
 				document.Application.SharedParametersFilename = filename;
 				DefinitionFile defFile = document.Application.OpenSharedParameterFile();
 				DefinitionGroups myGroups = defFile.Groups;
-				List<DefinitionGroup> l = myGroups.OfType<DefinitionGroup>().Where(p2 =>p2.Name == "RaldeRio").ToList();
+				List<DefinitionGroup> groups = myGroups.OfType<DefinitionGroup>().Where(p2 =>p2.Name == "RaldeRio").ToList();
 				DefinitionGroup myGroup = null;
-				if (l.Count == 0)
+				if (groups.Count == 0)
 				{
 					myGroup = myGroups.Create("RaldeRio");
 				}
 				else
 				{
-					myGroup = l.First();
+					myGroup = groups.First();
 				}
 				List<Definition> defs = myGroup.Definitions.OfType<Definition>().Where(p2 => p2.Name == "Typ Podlahy").ToList();
 				Definition pDefinition = null;
@@ -178,17 +178,17 @@ namespace PodlahyvMistnosti
 			var spatialElementGeometryCalculator = new SpatialElementGeometryCalculator(document);
 			var roomBoundElementsDict = new Dictionary<Element, List<ElementId>>();
 
-			List<ElementId> touchingWallIds;
+			List<ElementId> boundingFloorIds;
 			foreach (SpatialElement spatialElem in roomElements)
 			{
 
-				touchingWallIds = new List<ElementId>();
-				roomBoundElementsDict.Add(spatialElem, touchingWallIds);
+				boundingFloorIds = new List<ElementId>();
+				roomBoundElementsDict.Add(spatialElem, boundingFloorIds);
 
 				SpatialElementGeometryResults ser = null;
 				try
 				{
-					ser = spatialElementGeometryCalculator.CalculateSpatialElementGeometry(spatialElem as SpatialElement);
+					ser = spatialElementGeometryCalculator.CalculateSpatialElementGeometry(spatialElem);
 				}
 				catch { }
 				if(ser==null)
@@ -204,7 +204,7 @@ namespace PodlahyvMistnosti
 					// Only boundary subfaces hosted by a floor-category element are collected; the
 					// same floor can appear once per face it bounds, and those repeats are
 					// filtered out later by type name.
-					var parallelWallForFace = from SpatialElementBoundarySubface subface
+					var floorIdsForFace = from SpatialElementBoundarySubface subface
 											  in subfaces
 											  let boundingLinkElementId = subface.SpatialBoundaryElement
 											  let elementId
@@ -214,12 +214,12 @@ namespace PodlahyvMistnosti
 											  let host = document.GetElement(elementId) as Floor
 											  select elementId;
 
-					foreach (var curId in parallelWallForFace)
+					foreach (var curId in floorIdsForFace)
 					{
 						if (roomBoundElementsDict.ContainsKey(spatialElem))
 						{
-							touchingWallIds = roomBoundElementsDict[spatialElem];
-							touchingWallIds.Add(curId);
+							boundingFloorIds = roomBoundElementsDict[spatialElem];
+							boundingFloorIds.Add(curId);
 						}
 					}
 				}
@@ -251,7 +251,7 @@ namespace PodlahyvMistnosti
 			bb.Enabled = true;
 
 			XYZ maxPoint = new XYZ(LENGTH, LENGTH, 0);
-			XYZ minPoint = new XYZ(-10, -10, -5);
+			XYZ minPoint = new XYZ(-LENGTH, -LENGTH, -HEIGHT);
 			bb.Max = maxPoint;
 			bb.Min = minPoint;
 			var trans = GenerateFloorTransform(fl);
@@ -264,10 +264,10 @@ namespace PodlahyvMistnosti
 			// This is reset before each search; it stops the recursion from visiting an element
 			// twice.
 			touchingElements = new List<int>();
-			List<Floor> list = getTouchingFloor(document, vs, fl, null);
+			List<Floor> touchingFloors = getTouchingFloor(document, vs, fl, null);
 
 			tran.Commit();
-			return list;
+			return touchingFloors;
 		}
 		private List<Element> GetRoomsElements()
 		{
@@ -332,7 +332,7 @@ namespace PodlahyvMistnosti
 		/// </summary>
 		public List<Floor> getTouchingFloor(Document document, View view, Element pElem, XYZ origin)
 		{
-			List<Floor> tp = new List<Floor>();
+			List<Floor> touchingFloors = new List<Floor>();
 			BoundingBoxXYZ pElemBB = pElem.get_BoundingBox(view);
 			if (origin == null)
 				origin = pElemBB.Max.Subtract(view.RightDirection.Multiply(0.1));
@@ -350,15 +350,13 @@ namespace PodlahyvMistnosti
 				BoundingBoxIntersectsFilter bbif = new BoundingBoxIntersectsFilter(myOutLn);
 				ElementClassFilter floorFilter = new ElementClassFilter(typeof(Floor));
 				ElementClassFilter ceilFilter = new ElementClassFilter(typeof(CeilingAndFloor));
-				LogicalOrFilter erios = new LogicalOrFilter(floorFilter, ceilFilter);
-				LogicalAndFilter erbbif = new LogicalAndFilter(bbif, erios);
+				LogicalOrFilter floorOrCeilingFilter = new LogicalOrFilter(floorFilter, ceilFilter);
+				LogicalAndFilter touchingFilter = new LogicalAndFilter(bbif, floorOrCeilingFilter);
 				ICollection<ElementId> excludedIds = new List<ElementId>();
 				excludedIds.Add(pElem.Id);
-				col.Excluding(excludedIds).WherePasses(erbbif);
+				col.Excluding(excludedIds).WherePasses(touchingFilter);
 			}
 
-			int pos = 0;
-			string section = string.Empty;
 			{
 				double minPos = 0;
 				double maxPos = 0;
@@ -391,31 +389,31 @@ namespace PodlahyvMistnosti
 					if (touchingElements.Contains(elem.Id.IntegerValue))
 						continue;
 
-					BoundingBoxXYZ bbb = elem.get_BoundingBox(view);
-					if (bbb == null) continue;
+					BoundingBoxXYZ otherBox = elem.get_BoundingBox(view);
+					if (otherBox == null) continue;
 
 					double max = 0, min = 0;
 
-					pp = bbb.Max.Add(view.UpDirection);
-					if (pp.X != bbb.Max.X)
-						max = bbb.Max.X;
-					if (pp.Y != bbb.Max.Y)
-						max = bbb.Max.Y;
-					if (pp.Z != bbb.Max.Z)
-						max = bbb.Max.Z;
+					pp = otherBox.Max.Add(view.UpDirection);
+					if (pp.X != otherBox.Max.X)
+						max = otherBox.Max.X;
+					if (pp.Y != otherBox.Max.Y)
+						max = otherBox.Max.Y;
+					if (pp.Z != otherBox.Max.Z)
+						max = otherBox.Max.Z;
 
-					pp = bbb.Min.Add(view.UpDirection);
-					if (pp.X != bbb.Min.X)
+					pp = otherBox.Min.Add(view.UpDirection);
+					if (pp.X != otherBox.Min.X)
 					{
-						min = bbb.Min.X;
+						min = otherBox.Min.X;
 					}
-					if (pp.Y != bbb.Min.Y)
+					if (pp.Y != otherBox.Min.Y)
 					{
-						min = bbb.Min.Y;
+						min = otherBox.Min.Y;
 					}
-					if (pp.Z != bbb.Min.Z)
+					if (pp.Z != otherBox.Min.Z)
 					{
-						min = bbb.Min.Z;
+						min = otherBox.Min.Z;
 					}
 
 					// Touching means one element's bottom equals the other's top within the
@@ -424,16 +422,16 @@ namespace PodlahyvMistnosti
 					{
 						if (elem is Floor)
 						{
-							tp.Add(elem as Floor);
+							touchingFloors.Add(elem as Floor);
 						}
 
 						touchingElements.Add(elem.Id.IntegerValue);
-						tp.AddRange(getTouchingFloor(document, view, elem, origin));
+						touchingFloors.AddRange(getTouchingFloor(document, view, elem, origin));
 					}
 				}
 			}
 
-			return tp;
+			return touchingFloors;
 		}
 		 
 		private class RevitWindow : System.Windows.Forms.IWin32Window
