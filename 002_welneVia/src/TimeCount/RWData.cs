@@ -79,16 +79,16 @@ namespace TimeCount
             {
                 using (StreamReader reader = new StreamReader(path))
                 {
-                    Object obj = Code.Decode64(reader.ReadLine());
+                    Object decoded = Code.Decode64(reader.ReadLine());
 
-                    if (obj is DataFormat)
+                    if (decoded is DataFormat)
                     {
-                        df = obj as DataFormat;
+                        df = decoded as DataFormat;
                     }
-                    else if (obj is TimeCounter.DataFormat) //load old file
+                    else if (decoded is TimeCounter.DataFormat) //load old file
                     {
 
-                        TimeCounter.DataFormat oldDf = obj as TimeCounter.DataFormat;
+                        TimeCounter.DataFormat oldDf = decoded as TimeCounter.DataFormat;
                         df.activeSession = oldDf.activeSession;
                         df.lastDateChange = oldDf.lastDateChange;
 

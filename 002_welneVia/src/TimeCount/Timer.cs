@@ -103,13 +103,13 @@ namespace TimeCount
 
         private void f_onEnabled(object sender, EventArgs e)
         {
-            CheckBox or = sender as CheckBox;
+            CheckBox checkBox = sender as CheckBox;
             WelneVia.ProjectInfo info = ProjectInfo.ReadProjectInfo(document);
             if (info != null)
             {
-                info.trackingEnabled = or.Checked;
+                info.trackingEnabled = checkBox.Checked;
                 ProjectInfo.SaveProjectInfo(info, document);
-                if (or.Checked)
+                if (checkBox.Checked)
                 {
                     DataFormat df = Application.timerLog[info.projectID];
                     df.lastDateChange = System.DateTime.Now;
@@ -119,24 +119,24 @@ namespace TimeCount
             {
                 try
                 {
-                    WelneVia.ProjectInfo info1 = new WelneVia.ProjectInfo();
-                    info1.projectID = Guid.NewGuid().ToString();
-                    info1.delayTimeCounter = 10;
-                    info1.trackingEnabled = or.Checked;
-                    ProjectInfo.SaveProjectInfo(info1, document);
+                    WelneVia.ProjectInfo newInfo = new WelneVia.ProjectInfo();
+                    newInfo.projectID = Guid.NewGuid().ToString();
+                    newInfo.delayTimeCounter = 10;
+                    newInfo.trackingEnabled = checkBox.Checked;
+                    ProjectInfo.SaveProjectInfo(newInfo, document);
 
 
-                    DataFormat df1 = new DataFormat();
-                    df1.lastDateChange = System.DateTime.Now;
-                    df1.timeSpend = new TimeSpan(0, 0, 0, 0, 0);
-                    df1.activeSession = 1;
+                    DataFormat newData = new DataFormat();
+                    newData.lastDateChange = System.DateTime.Now;
+                    newData.timeSpend = new TimeSpan(0, 0, 0, 0, 0);
+                    newData.activeSession = 1;
                     SessionInfo sessionInfo = new SessionInfo();
                     sessionInfo.isNew = true;
                     sessionInfo.operationPerformed = 0;
                     sessionInfo.timeSpend = new TimeSpan(0, 0, 0);
                     sessionInfo.startWorkingTime = System.DateTime.Now;
-                    df1.workingSessions.Add(df1.activeSession, sessionInfo);
-                    Application.timerLog.Add(info1.projectID, df1);
+                    newData.workingSessions.Add(newData.activeSession, sessionInfo);
+                    Application.timerLog.Add(newInfo.projectID, newData);
                 }
                 catch
                 {
