@@ -214,8 +214,8 @@ namespace RevitTest2015
             }
 
             app.SharedParametersFilename = tempFile;
-            ExternalDefinitonCreationOptions eo12 = new ExternalDefinitonCreationOptions(name, type);
-            ExternalDefinition myDefinition = app.OpenSharedParameterFile().Groups.Create("TemporaryDefintionGroup").Definitions.Create(eo12) as ExternalDefinition;
+            ExternalDefinitonCreationOptions creationOptions = new ExternalDefinitonCreationOptions(name, type);
+            ExternalDefinition myDefinition = app.OpenSharedParameterFile().Groups.Create("TemporaryDefintionGroup").Definitions.Create(creationOptions) as ExternalDefinition;
 
             // The original file name is restored before binding. The definition is still used
             // after its temporary file is deleted.
@@ -227,22 +227,22 @@ namespace RevitTest2015
 
             BindingMap currentMap = new UIApplication(app).ActiveUIDocument.Document.ParameterBindings;
 
-            DefinitionBindingMapIterator schemaCategories =
-            ((DefinitionBindingMap)currentMap).ForwardIterator();
+            DefinitionBindingMapIterator bindingIterator =
+            currentMap.ForwardIterator();
 
-            bool test = true;
+            bool nameIsFree = true;
 
             // The match is by name only, so an existing parameter with the same name but a
             // different type also stops the insert.
-            while (schemaCategories.MoveNext())
+            while (bindingIterator.MoveNext())
             {
-                Definition definition = schemaCategories.Key;
+                Definition definition = bindingIterator.Key;
 
-                ElementBinding binding = (ElementBinding)schemaCategories.Current;
+                ElementBinding binding = (ElementBinding)bindingIterator.Current;
 
                 if (definition.Name == name)
                 {
-                    test = false;
+                    nameIsFree = false;
                 }
             }
 
@@ -252,7 +252,7 @@ namespace RevitTest2015
                 int ty = 0;
             }
 
-            if (test)
+            if (nameIsFree)
             {
 
                 // The bindings belong to the active UI document, which is the document the command

@@ -92,12 +92,12 @@ namespace RevitTest2015 {
 
             List<string> csvList = new List<string> ();
             foreach ( Object item in listBoxSchedules.Items ) {
-                SchedulesView item1 = (SchedulesView) item;
-                if ( item1.IsChecked ) {
+                SchedulesView schedule = (SchedulesView) item;
+                if ( schedule.IsChecked ) {
                     Autodesk.Revit.DB.Transaction t = new Autodesk.Revit.DB.Transaction ( document );
                     t.Start ( "X1" );
 
-                    ViewSchedule ss = document.GetElement ( new ElementId ( item1.ID ) ) as ViewSchedule;
+                    ViewSchedule ss = document.GetElement ( new ElementId ( schedule.ID ) ) as ViewSchedule;
 
                     if ( cbExportSingleFiles.IsChecked == true ) {
                         // One file per schedule, named after the schedule, in the chosen folder.
@@ -118,13 +118,13 @@ namespace RevitTest2015 {
 
                     // The sheet name starts with the schedule's element id, e.g. id 1234 and name
                     // "Doors" give "1234-Doors".
-                    ExcelWorksheet worksheet = excel.Workbook.Worksheets.Add ( ss.Id.IntegerValue.ToString () + "-" + item1.Name );
+                    ExcelWorksheet worksheet = excel.Workbook.Worksheets.Add ( ss.Id.IntegerValue.ToString () + "-" + schedule.Name );
                     // With protection on, only cells set to Locked = false can be edited.
                     worksheet.Protection.IsProtected = true;
 
                     List<int> hiddenColumns = new List<int> ();
 
-                    int csv = 0;
+                    int idColumn = 0;
 
                     int columns = ss.Definition.GetFieldCount ();
                     List<ScheduleFieldId> tmpDeletedField = new List<ScheduleFieldId> ();
@@ -156,44 +156,43 @@ namespace RevitTest2015 {
                         }
                     }
 
-                    bool tryagain = false;
+                    bool skipSchedule = false;
 
                     FilteredElementCollector collector = new FilteredElementCollector ( document, ss.Id );
                     List<Element> elFilterList = new List<Element> ();
                     // Keeps one sample element per category. Cell parameters are later resolved
                     // against the sample of the cell's category.
-                    foreach ( Element item2 in collector.ToElements () ) {
+                    foreach ( Element element in collector.ToElements () ) {
                         bool exists = false;
-                        foreach ( Element item3 in elFilterList ) {
-                            Element elItem = item3;
-                            if ( elItem.Category != null ) {
-                                if ( item2.Category.Id == elItem.Category.Id ) {
+                        foreach ( Element sample in elFilterList ) {
+                            if ( sample.Category != null ) {
+                                if ( element.Category.Id == sample.Category.Id ) {
                                     exists = true;
                                 }
                             }
                         }
                         if ( !exists ) {
-                            elFilterList.Add ( item2 );
+                            elFilterList.Add ( element );
                         }
 
                         //na kazdy element se nasype id, aby se na importu dala dohledat instance nebo zarazel prvek hromadne
                         try {
-                            Parameter fInstId = item2.get_Parameter ( "CS_SCHEDULEID" );
-                            fInstId.Set ( item2.Id.IntegerValue );
-                            fInstId = item2.get_Parameter ( "CS_SCHEDULETYPEID" );
-                            Element typeP = document.GetElement ( item2.GetTypeId () );
+                            Parameter fInstId = element.get_Parameter ( "CS_SCHEDULEID" );
+                            fInstId.Set ( element.Id.IntegerValue );
+                            fInstId = element.get_Parameter ( "CS_SCHEDULETYPEID" );
+                            Element typeP = document.GetElement ( element.GetTypeId () );
                             if ( typeP != null ) {
                                 fInstId.Set ( typeP.Id.IntegerValue );
                             }
                         } catch {
-                            System.Windows.MessageBox.Show ( "Element \"" + item2.Name + "\" from table \"" + ss.Name + "\" does not contain ID. Schedule cannot be imported back to Revit" );
-                            tryagain = true;
+                            System.Windows.MessageBox.Show ( "Element \"" + element.Name + "\" from table \"" + ss.Name + "\" does not contain ID. Schedule cannot be imported back to Revit" );
+                            skipSchedule = true;
                             break;
                         }
                     }
 
                     // The schedule is skipped and its field changes are undone.
-                    if ( tryagain ) {
+                    if ( skipSchedule ) {
                         t.RollBack ();
                         continue;
                     }
@@ -207,63 +206,62 @@ namespace RevitTest2015 {
                     TableSectionData sectionData = table.GetSectionData ( SectionType.Body );
 
                     // Row 1 holds "heading/fieldId" for each visible field in field order, e.g.
-                    // "Width/5". Hidden fields are skipped, so column c2 lines up with the body
+                    // "Width/5". Hidden fields are skipped, so column sheetColumn lines up with the body
                     // columns.
-                    int c2 = 1;
+                    int sheetColumn = 1;
                     foreach ( ScheduleFieldId fieldId in ss.Definition.GetFieldOrder () ) {
                         ScheduleField field = ss.Definition.GetField ( fieldId );
                         if ( field.IsHidden ) {
                             continue;
                         }
-                        worksheet.Cells[1, c2].Value = field.ColumnHeading + "/" + field.FieldId.IntegerValue.ToString ();
-                        c2++;
+                        worksheet.Cells[1, sheetColumn].Value = field.ColumnHeading + "/" + field.FieldId.IntegerValue.ToString ();
+                        sheetColumn++;
                     }
 
                     worksheet.Row ( 1 ).Hidden = true;
-                    csv = -1;
+                    idColumn = -1;
                     // Sheet row i+2 leaves row 1 for the field headers, and j+1 turns the 0-based
                     // table column into EPPlus's 1-based column.
                     for ( int i = sectionData.FirstRowNumber; i < sectionData.NumberOfRows; i++ ) {
                         for ( int j = sectionData.FirstColumnNumber; j < sectionData.NumberOfColumns; j++ ) {
-                            string w = ss.GetCellText ( SectionType.Body, i, j );
-                            string w1 = "";
+                            string cellText = ss.GetCellText ( SectionType.Body, i, j );
+                            string idCellText = "";
 
                             // The first cell reading exactly "CS_SCHEDULEID" is the heading of the
                             // added ID column, so its column index is kept and reused for every
                             // later row.
-                            if ( csv == -1 && w == "CS_SCHEDULEID" ) {
+                            if ( idColumn == -1 && cellText == "CS_SCHEDULEID" ) {
                                 //v ramci radku se zjisti, jestli je to sloupec, ktery ma cislo prvku - to se zkontroluje podle nazvu parametru. pokud je, pak se ulozi jeho sloupcova pozice
                                 //  v pripade, ze se uz index postupne zjistil (z predchozich radku) pak pri dalsich iteracich uz k tomu nedojde
-                                csv = j;
+                                idColumn = j;
                             }
 
                             // Hides both ID columns in the sheet, detected by their heading text.
-                            if ( w.Contains ( "CS_SCHEDULE" ) ) {
+                            if ( cellText.Contains ( "CS_SCHEDULE" ) ) {
                                 worksheet.Column ( j + 1 ).Hidden = true;
                             }
 
-                            if ( csv != -1 ) w1 = ss.GetCellText ( SectionType.Body, i, csv );
+                            if ( idColumn != -1 ) idCellText = ss.GetCellText ( SectionType.Body, i, idColumn );
 
                             ElementId categoryId = sectionData.GetCellCategoryId ( i, j );
-                            Element el1 = null;
-                            foreach ( Element item2 in elFilterList ) {
-                                Element elItem = item2;
-                                if ( elItem.Category == null ) {
+                            Element sampleElement = null;
+                            foreach ( Element sample in elFilterList ) {
+                                if ( sample.Category == null ) {
                                     continue;
                                 }
-                                if ( elItem.Category.Id == categoryId ) {
-                                    el1 = elItem;
+                                if ( sample.Category.Id == categoryId ) {
+                                    sampleElement = sample;
                                     break;
                                 }
                             }
 
                             Parameter param = null;
 
-                            if ( el1 != null ) {
+                            if ( sampleElement != null ) {
                                 //komplikovane - kvuli spolecnym parametrum (parametru typu) musi nejprve zjistit, jestli *paramId* najde jako parametr instance, pokud ne, pak se teprve zkouma jako *paramId* parametr typu
-                                param = CommandImportSchedule.getParam ( el1, sectionData.GetCellParamId ( i, j ) );
+                                param = CommandImportSchedule.getParam ( sampleElement, sectionData.GetCellParamId ( i, j ) );
                                 if ( param == null ) {
-                                    var tmpTypeEl = document.GetElement ( el1.GetTypeId () );
+                                    var tmpTypeEl = document.GetElement ( sampleElement.GetTypeId () );
                                     if ( tmpTypeEl != null ) {
                                         param = CommandImportSchedule.getParam ( tmpTypeEl, sectionData.GetCellParamId ( i, j ) );
                                     }
@@ -294,7 +292,7 @@ namespace RevitTest2015 {
                                 worksheet.Cells[i + 2, j + 1].Style.Fill.BackgroundColor.SetColor ( colFromHex );
                             }
 
-                            worksheet.Cells[i + 2, j + 1].Value = w;
+                            worksheet.Cells[i + 2, j + 1].Value = cellText;
 
 
                             // Every cell inside a merged span reaches the same span again. Merging
@@ -412,8 +410,8 @@ namespace RevitTest2015 {
             string[] lines = System.IO.File.ReadAllLines ( fileName );
             List<List<string>> listLines = new List<List<string>> ();
             foreach ( string line in lines ) {
-                List<string> izd = line.Split ( '\t' ).ToList ();
-                listLines.Add ( izd );
+                List<string> fields = line.Split ( '\t' ).ToList ();
+                listLines.Add ( fields );
             }
             return listLines;
         }
