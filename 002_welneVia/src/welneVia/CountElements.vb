@@ -107,7 +107,7 @@ Public Class CountElements : Implements IExternalCommand
 		Dim FactorLength As Double
 		Dim FactorArea As Double
 		' NameArea, not NameLength, is what the form shows as the unit text.
-		Dim DisplayUnitSystem As Integer = myFUNCTION_DisplayUnit_IM(Document, FactorLength, FactorArea, NameLength, NameArea)
+		myFUNCTION_DisplayUnit_IM(Document, FactorLength, FactorArea, NameLength, NameArea)
 		
 		Dim as_index As Integer
 		For as_index = 1 to 4

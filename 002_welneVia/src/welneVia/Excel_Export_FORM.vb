@@ -168,7 +168,7 @@ Partial Public Class Excel_Export_FORM
         Dim myExcelWS_NameLENGTH As String = "--"
         Dim myExcelWS_NameAREA As String = "--"
 
-        Dim myDisplayUnitSystem As Integer = myFUNCTION_DisplayUnit_IM(RevitDocument, myExcelWS_VarLENGTH, myExcelWS_VarAREA, myExcelWS_NameLENGTH, myExcelWS_NameAREA)
+        myFUNCTION_DisplayUnit_IM(RevitDocument, myExcelWS_VarLENGTH, myExcelWS_VarAREA, myExcelWS_NameLENGTH, myExcelWS_NameAREA)
 
         '-----------------------------------------------------------------------------------------------------
 

@@ -220,7 +220,7 @@ Namespace welneVia
 							Dim myDisplayUnitsToSquareMetricsFactor As Double
 							Dim myDisplayUnitsToMetricsSymbol As String = "--"
 							Dim myDisplayUnitsToSquareMetricsSymbol As String = "--"
-							Dim myDisplayUnitSystem As Integer = myFUNCTION_DisplayUnit_IM(mDocument, myDisplayUnitsToMetricsFactor, myDisplayUnitsToSquareMetricsFactor, myDisplayUnitsToMetricsSymbol, myDisplayUnitsToSquareMetricsSymbol)
+							myFUNCTION_DisplayUnit_IM(mDocument, myDisplayUnitsToMetricsFactor, myDisplayUnitsToSquareMetricsFactor, myDisplayUnitsToMetricsSymbol, myDisplayUnitsToSquareMetricsSymbol)
 
 							'__________________________________________________________________________________________________________________________________
 
