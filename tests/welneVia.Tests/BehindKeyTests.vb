@@ -152,7 +152,7 @@ Public Class BehindKeyTests
         Dim doc As Document = TestModel.Load()
         Dim cmd As New welneVia.ManageImportedCAD
         Dim args() As Object = {doc, doc.Element(New ElementId(500)), 1, 2, "", ""}
-        Assert.Equal(1, cmd.GetType().GetMethod("myFUNCTION_DoCheck", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(cmd, args))
+        Assert.Equal(1, Call_(cmd, cmd.GetType(), "myFUNCTION_DoCheck", args))
         Assert.Equal({"plan.dwg", "dwg"}, {args(4), args(5)})
         Assert.Equal(0, Call_(cmd, cmd.GetType(), "myFUNCTION_DoCheck", doc, doc.Element(New ElementId(200)), 2, 2, "", ""))
 
