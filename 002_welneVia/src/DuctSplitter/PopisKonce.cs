@@ -301,9 +301,6 @@ namespace DuctSplitter
                 {
                     if (airEl is FamilyInstance)
                     {
-                        BoundingBoxXYZ bbox = airEl.get_BoundingBox(view);
-                        width = Math.Abs(bbox.Max.X - bbox.Min.X);
-                        height = Math.Abs(bbox.Max.Y - bbox.Min.Y);
                         var dWidth = air.width - width;
                         var dHeigth = air.height - height;
                         if (dWidth > -0.00001 && dWidth < 0.0001 && dHeigth > -0.00001 && dHeigth < 0.0001 && air.typeID == airEl.GetTypeId())
@@ -318,7 +315,6 @@ namespace DuctSplitter
                         Autodesk.Revit.DB.Parameter parLength = airEl.get_Parameter("Length");
                         if (parLength != null)
                         {
-                            length = parLength.AsDouble();
                             var dLength = air.length - length;
                             if (dLength > -0.00001 && dLength < 0.0001 && air.typeID == airEl.GetTypeId())
                             {
