@@ -353,17 +353,9 @@ namespace PopisSkladby
                                 }
                             }
 
-                            Group newGroup = null;
-                            try
-                            {
-                                newGroup = doc.Create.NewGroup(groupMembers);
-                            }
-                            catch (Exception)
-                            {
-                                // A failed group stops the rebuild, so no other group takes the
-                                // label data and the old label stays.
-                                throw;
-                            }
+                            // A failed group stops the rebuild, so no other group takes the
+                            // label data and the old label stays.
+                            Group newGroup = doc.Create.NewGroup(groupMembers);
 
                             ElementClassFilter classFilter = new ElementClassFilter(typeof(Group));
                             FilteredElementCollector col = new FilteredElementCollector(data.GetDocument());

@@ -198,24 +198,9 @@ namespace PopisSkladby
                         rowIndex++;
                     }
                 }
-                Group group = null;
-                try
-                {
-                    // If group creation fails, the error goes on to the command, so no other group
-                    // is taken for the label.
-                    group = document.Create.NewGroup(groupMembers);
-                }
-                catch
-                {
-                    throw;
-                }
-                if (group == null)
-                {
-                    ElementClassFilter groupFilter = new ElementClassFilter(typeof(Group));
-                    FilteredElementCollector groupCollector = new FilteredElementCollector(document);
-                    groupCollector.WherePasses(groupFilter);
-                    group = (groupCollector.Last() as Group);
-                }
+                // If group creation fails, the error goes on to the command, so no other group
+                // is taken for the label.
+                Group group = document.Create.NewGroup(groupMembers);
                 if (group != null)
                 {
                     // The group type name includes the element and view names. Type names must be
