@@ -4,7 +4,6 @@ namespace Dvere
     using System.Linq;
     using Autodesk.Revit.DB;
     using Autodesk.Revit.DB.ExtensibleStorage;
-    using Microsoft.Win32;
 
     /// <summary>
     /// Labels one door in one view as left or right opening: a text note in front of the door,
@@ -16,6 +15,14 @@ namespace Dvere
         /// Document of the doors
         /// </summary>
         public Document document;
+
+        /// <summary>
+        /// The label schema and the texts for left and right doors, looked up by the first execute
+        /// that gets to them and kept for the other doors of this instance
+        /// </summary>
+        private Schema schema;
+        private string leftText;
+        private string rightText;
 
         /// <summary>
         /// Describe door in view
@@ -33,7 +40,8 @@ namespace Dvere
                 return;
 
             // REMOVE THE OLD LABEL OF THIS DOOR IN THIS VIEW
-            Schema schema = GetSchema();
+            if (schema == null)
+                schema = GetSchema();
             foreach (TextNote old in new FilteredElementCollector(document, view.Id).OfClass(typeof(TextNote)).OfType<TextNote>().ToList())
             {
                 Entity entity = old.GetEntity(schema);
@@ -42,10 +50,9 @@ namespace Dvere
             }
 
             // A MIRRORED DOOR (ONE FLIP) OPENS TO THE OTHER SIDE
-            RegistryKey key = Registry.CurrentUser.CreateSubKey("Software\\RaldeRio WelneVia");
-            string text = door.HandFlipped != door.FacingFlipped
-                ? key.GetValue("Door_Right", "P").ToString()
-                : key.GetValue("Door_Left", "L").ToString();
+            if (leftText == null || rightText == null)
+                DvereSetup.ReadTexts(out leftText, out rightText);
+            string text = door.HandFlipped != door.FacingFlipped ? rightText : leftText;
 
             // IN FRONT OF THE WALL, ONE TEXT ROW (0.01 FT ON PAPER) FROM THE DOOR
             XYZ point = location.Point.Add(door.FacingOrientation.Multiply(0.01 * view.Scale));

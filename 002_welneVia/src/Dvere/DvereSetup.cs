@@ -10,20 +10,42 @@ namespace Dvere
     /// </summary>
     public partial class DvereSetup : Form
     {
+        /// <summary>
+        /// Per-user registry key of the add-in, and the names of the two texts in it
+        /// </summary>
+        private const string KeyPath = "Software\\RaldeRio WelneVia";
+        private const string LeftName = "Door_Left";
+        private const string RightName = "Door_Right";
+
         public DvereSetup()
         {
             InitializeComponent();
             Text = WelneVia.Application.LocalizationManager.GetString("Dvere Setup", WelneVia.Application.currentCulture);
-            RegistryKey key = Registry.CurrentUser.CreateSubKey("Software\\RaldeRio WelneVia");
-            txtLeft.Text = key.GetValue("Door_Left", "L").ToString();
-            txtRight.Text = key.GetValue("Door_Right", "P").ToString();
+            ReadTexts(out string left, out string right);
+            txtLeft.Text = left;
+            txtRight.Text = right;
+        }
+
+        /// <summary>
+        /// Reads the texts for left and right doors; "L" and "P" until the setup saves others.
+        /// The key is created when missing.
+        /// </summary>
+        /// <param name="left">text for a left door</param>
+        /// <param name="right">text for a right door</param>
+        internal static void ReadTexts(out string left, out string right)
+        {
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(KeyPath))
+            {
+                left = key.GetValue(LeftName, "L").ToString();
+                right = key.GetValue(RightName, "P").ToString();
+            }
         }
 
         private void btnOK_Click(object sender, EventArgs e)
         {
-            RegistryKey key = Registry.CurrentUser.CreateSubKey("Software\\RaldeRio WelneVia");
-            key.SetValue("Door_Left", txtLeft.Text);
-            key.SetValue("Door_Right", txtRight.Text);
+            RegistryKey key = Registry.CurrentUser.CreateSubKey(KeyPath);
+            key.SetValue(LeftName, txtLeft.Text);
+            key.SetValue(RightName, txtRight.Text);
             Close();
         }
     }
