@@ -11,6 +11,20 @@ namespace TimeCount
         public DateTime lastDateChange;
         public int activeSession;
         public Dictionary<int, SessionInfo> workingSessions = new Dictionary<int, SessionInfo>();
+
+        /// <summary>The time rounded to the nearest second: past 500 ms it goes up one second.</summary>
+        internal static TimeSpan RoundToSecond(TimeSpan time)
+        {
+            if (time.Milliseconds > 500)
+                time = time.Add(TimeSpan.FromSeconds(1));
+            return time;
+        }
+
+        /// <summary>The time as "HH:mm:ss", the hours counted in full (past 24 too).</summary>
+        internal static string HoursText(TimeSpan time)
+        {
+            return ((int)time.TotalHours).ToString("00") + ":" + time.Minutes.ToString("00") + ":" + time.Seconds.ToString("00");
+        }
     }
 
     /// <summary>One working session: from opening the model until it is closed.</summary>

@@ -55,10 +55,7 @@ namespace TimeCount
                 {
                     if (session.Value.timeSpend.TotalSeconds != 0 && session.Value.operationPerformed != 0)
                     {
-                        TimeSpan spend = session.Value.timeSpend;
-                        if (spend.Milliseconds > 500)
-                            spend = spend.Add(TimeSpan.FromSeconds(1));
-                        string time = ""+((int)spend.TotalHours).ToString("00") + ":"+ spend.Minutes.ToString("00") + ":"+ spend.Seconds.ToString("00");
+                        string time = DataFormat.HoursText(DataFormat.RoundToSecond(session.Value.timeSpend));
                         sw.WriteLine(session.Value.startWorkingTime.ToShortDateString() + " " + session.Value.startWorkingTime.ToLongTimeString() + separator + time + separator + session.Value.operationPerformed+ separator + doc.Application.Username+ separator+ doc.PathName);
                         n++;
                         if (n == 3 && Application.isDemo) break;

@@ -68,9 +68,7 @@ namespace TimeCount
                     DataFormat df = Application.timerLog[info.projectID];
                     timeDetailForm.cbEnabled.Checked = info.trackingEnabled;
                     timeDetailForm.txtTime.Text = info.delayTimeCounter.ToString();
-                    TimeSpan total = df.timeSpend;
-                    if (total.Milliseconds > 500)
-                        total = total.Add(TimeSpan.FromSeconds(1));
+                    TimeSpan total = DataFormat.RoundToSecond(df.timeSpend);
                     timeDetailForm.lblTotalTime.Text = total.Days.ToString("00")+ ":"+ total.Hours.ToString("00") + ":" + total.Minutes.ToString("00") + ":" + total.Seconds.ToString("00");
                     DataTable dt = new DataTable();
                     dt.Columns.Add("startTime");
@@ -80,10 +78,7 @@ namespace TimeCount
                     {
                         DataRow r = dt.NewRow();
                         r["startTime"] = s.Value.startWorkingTime.ToShortDateString() + " " + s.Value.startWorkingTime.ToLongTimeString();
-                        TimeSpan spend = s.Value.timeSpend;
-                        if (spend.Milliseconds > 500)
-                            spend = spend.Add(TimeSpan.FromSeconds(1));
-                        r["timeSpend"] = ((int)spend.TotalHours).ToString("00")+":"+ spend.Minutes.ToString("00") +":"+ spend.Seconds.ToString("00");
+                        r["timeSpend"] = DataFormat.HoursText(DataFormat.RoundToSecond(s.Value.timeSpend));
                         r["operationPerformed"] = s.Value.operationPerformed.ToString();
                         dt.Rows.Add(r);
                     }
