@@ -8,7 +8,6 @@ using Microsoft.Win32;
 using RevitStub;
 using Xunit;
 using Application = WelneVia.Application;
-using RevitApplication = Autodesk.Revit.ApplicationServices.Application;
 
 namespace RaldeRio.WelneVia.Tests
 {
@@ -21,8 +20,7 @@ namespace RaldeRio.WelneVia.Tests
             StartTests.Settings("00000409");
             string path = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "cs6-" + Guid.NewGuid())).FullName, "model.rvt");
             File.WriteAllText(path, $"<model title=\"model\" activeView=\"{activeView}\">{elements}</model>");
-            var revit = new RevitApplication();
-            AddInStart.BehindLicenceCheck(typeof(Application).Assembly, revit);
+            var revit = TimeCountTests.StartHandlers();
             Answers.Reset();
             return revit.OpenDocumentFile(path);
         }
@@ -36,6 +34,9 @@ namespace RaldeRio.WelneVia.Tests
         {
             using (var t = new Transaction(doc, "change")) { t.Start(); change(); t.Commit(); }
         }
+
+        /// <summary>The texts of a label: its names (layers, types) and widths, sorted as Notes sorts them.</summary>
+        internal static string[] Label(string[] names, params double[] widths) => names.Concat(widths.Select(w => global::WelneVia.Utils.getUnit(w))).OrderBy(t => t).ToArray();
 
         /// <summary>The texts of the notes drawn in a view.</summary>
         internal static List<string> Notes(Document doc, int view) =>

@@ -5,7 +5,6 @@ using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using LegendaPodlahy;
 using RevitStub;
-using WelneVia;
 using Xunit;
 using Application = WelneVia.Application;
 
@@ -44,8 +43,7 @@ namespace RaldeRio.WelneVia.Tests
             var samples = doc.AllElements.OfType<Group>().ToList();
             Assert.Equal(new[] { 130, 131 }, samples.Select(g => g.get_Parameter(BuiltInParameter.ELEM_PARTITION_PARAM).AsElementId().IntegerValue).OrderBy(i => i));
             Assert.Null(doc.GetElement(new ElementId(150)));
-            string mm(double feet) => Utils.getUnit(feet);
-            Assert.Equal(new[] { "Concrete", "Screed", "Screed", "Slab 200", "Terrace", mm(0.1), mm(0.164), mm(0.656) }.OrderBy(t => t), Models.Notes(doc, 101));
+            Assert.Equal(Models.Label(new[] { "Concrete", "Screed", "Screed", "Slab 200", "Terrace" }, 0.1, 0.164, 0.656), Models.Notes(doc, 101));
             var records = new RWData(doc).Read().describedFloors;
             Assert.All(records, r => Assert.True(r.isGenerated));
 
@@ -71,9 +69,8 @@ namespace RaldeRio.WelneVia.Tests
 
             var legends = doc.AllElements.OfType<Autodesk.Revit.DB.View>().Where(v => v.ViewType == ViewType.Legend).ToList();
             Assert.Equal(new[] { "Legend 1", "Legend 12" }, legends.Select(v => v.Name));
-            string mm(double feet) => Utils.getUnit(feet);
-            Assert.Equal(new[] { "Concrete", "Screed", "Slab 200", mm(0.164), mm(0.656) }.OrderBy(t => t), Models.Notes(doc, 101));
-            Assert.Equal(new[] { "Screed", "Terrace", mm(0.1) }.OrderBy(t => t), Models.Notes(doc, legends[1].Id.IntegerValue));
+            Assert.Equal(Models.Label(new[] { "Concrete", "Screed", "Slab 200" }, 0.164, 0.656), Models.Notes(doc, 101));
+            Assert.Equal(Models.Label(new[] { "Screed", "Terrace" }, 0.1), Models.Notes(doc, legends[1].Id.IntegerValue));
         }
 
         [Fact]

@@ -34,7 +34,7 @@ namespace RaldeRio.WelneVia.Tests
         }
         /// <summary>Runs the add-in's command class by name, as the host does.</summary>
         internal static Result Run(string command, Document doc) =>
-            Host.RunCommand((IExternalCommand)Activator.CreateInstance(typeof(Optimal.RWData).Assembly.GetType(command, true)), doc);
+            Models.Run(command, doc);
         static void Answer(string form, Action<Form> action) => Forms.Answer(form, f => { action(f); f.Close(); });
 
         /// <summary>Creates insulation from the grid's first row, then removes it: the ducts insulated in between.</summary>

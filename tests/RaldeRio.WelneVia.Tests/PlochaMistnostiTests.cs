@@ -30,7 +30,7 @@ namespace RaldeRio.WelneVia.Tests
             return Host.Open(path);
         }
         internal static Result Run(string command, Document doc, out string message) =>
-            Host.RunCommand((IExternalCommand)System.Activator.CreateInstance(typeof(PlochaMistnosti.Command).Assembly.GetType(command)), doc, out message);
+            Models.Run(command, doc, out message);
         internal static string Text(Element e, string name) => e.LookupParameter(name)?.AsString();
     }
 
@@ -72,13 +72,11 @@ namespace RaldeRio.WelneVia.Tests
         {
             var doc = Computed(out var room, out var result, d =>
             {
-                using (var t = new Transaction(d, "room deleted"))
+                Models.Change(d, () =>
                 {
-                    t.Start();
                     PlochaMistnosti.RWData.StoreDataInModelCurve(new ElementId(41), d.GetElement(new ElementId(20)));
                     d.Delete(new ElementId(41));
-                    t.Commit();
-                }
+                });
             });
             Assert.Equal(Result.Succeeded, result);
             Assert.Equal(82.2, room.LookupParameter("Total area").AsDouble(), 3);
@@ -98,12 +96,7 @@ namespace RaldeRio.WelneVia.Tests
         public void RoomUpdater_ChangedRoom_IsMarkedStale_AndLosesItsBoundaryLines()
         {
             var doc = Computed(out var room, out _);
-            using (var t = new Transaction(doc, "move walls"))
-            {
-                t.Start();
-                room.SetBoundary(new[] { new XYZ(0.5, 0.5, 0), new XYZ(8, 0.5, 0), new XYZ(8, 9.5, 0), new XYZ(0.5, 9.5, 0) });
-                t.Commit();
-            }
+            Models.Change(doc, () => room.SetBoundary(new[] { new XYZ(0.5, 0.5, 0), new XYZ(8, 0.5, 0), new XYZ(8, 9.5, 0), new XYZ(0.5, 9.5, 0) }));
             Assert.Equal("No", RoomsModel.Text(room, "Area computed"));
             Assert.Equal(0, room.LookupParameter("Total area").AsDouble());
             Assert.Empty(doc.AllElements.OfType<ModelCurve>());

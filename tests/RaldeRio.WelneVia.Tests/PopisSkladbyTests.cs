@@ -2,7 +2,6 @@ using System.Linq;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using RevitStub;
-using WelneVia;
 using Xunit;
 using Application = WelneVia.Application;
 
@@ -22,9 +21,6 @@ namespace RaldeRio.WelneVia.Tests
             <element id='131' class='WallType' category='OST_Walls' name='Brick 200'><layer width='0.05' material='120' /><layer width='0.6' material='121' /></element>
             <element id='200' class='Wall' category='OST_Walls' name='Brick 300' type='130'><line from='0 0 0' to='20 0 0' /></element>";
 
-        /// <summary>The texts of a label: a name and a width for each layer.</summary>
-        static string[] Label(string[] materials, params double[] widths) => materials.Concat(widths.Select(w => Utils.getUnit(w))).OrderBy(t => t).ToArray();
-
         [Fact]
         public void Commands_LabelsThePickedWallWithItsLayers_TheUpdaterRelabelsItWhenTheWallChanges()
         {
@@ -34,12 +30,12 @@ namespace RaldeRio.WelneVia.Tests
 
             var group = doc.AllElements.OfType<Group>().Single();
             Assert.Equal("CS Popis Skladby - Brick 300 - Level 1", group.GroupType.Name);
-            Assert.Equal(Label(new[] { "Plaster", "Brick", "Insulation" }, 0.05, 0.8, 0.3), Models.Notes(doc, 101));
+            Assert.Equal(Models.Label(new[] { "Plaster", "Brick", "Insulation" }, 0.05, 0.8, 0.3), Models.Notes(doc, 101));
             Assert.Equal(4, doc.AllElements.OfType<DetailLine>().Count());
 
             Models.Change(doc, () => doc.GetElement(new ElementId(200)).ChangeTypeId(new ElementId(131)));
             Assert.Equal("CS Popis Skladby - Brick 300 - Level 1", doc.AllElements.OfType<Group>().Single().GroupType.Name);
-            Assert.Equal(Label(new[] { "Plaster", "Brick" }, 0.05, 0.6), Models.Notes(doc, 101));
+            Assert.Equal(Models.Label(new[] { "Plaster", "Brick" }, 0.05, 0.6), Models.Notes(doc, 101));
         }
 
         [Fact]

@@ -18,7 +18,7 @@ namespace RaldeRio.WelneVia.Tests
         readonly string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "timecount-" + Guid.NewGuid())).FullName;
         readonly string id = Guid.NewGuid().ToString();
 
-        static RevitApplication StartHandlers()
+        internal static RevitApplication StartHandlers()
         {
             var revit = new RevitApplication();
             AddInStart.BehindLicenceCheck(typeof(Application).Assembly, revit);
