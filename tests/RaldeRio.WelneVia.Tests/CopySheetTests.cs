@@ -26,12 +26,11 @@ namespace RaldeRio.WelneVia.Tests
             <element id='220' class='ViewSheet' category='OST_Sheets' name='Roof' viewType='DrawingSheet'><p bip='SHEET_NUMBER' storage='String' value='A103' /></element>
             <element id='221' class='FamilyInstance' category='OST_TitleBlocks' name='A3' type='110' view='220'><point at='1 1 0' /></element>";
 
-        static void Fill(Form f, string viewPrefix)
+        /// <summary>ticked: the Select cell of each row from the first, set as given.</summary>
+        static void Fill(Form f, string viewPrefix, params bool[] ticked)
         {
             var grid = (DataGridView)Forms.Find(f, "dgVykresy");
-            grid.Rows[0].Cells["Select"].Value = false;
-            grid.Rows[1].Cells["Select"].Value = true;
-            grid.Rows[2].Cells["Select"].Value = true;
+            for (int r = 0; r < ticked.Length; r++) grid.Rows[r].Cells["Select"].Value = ticked[r];
             Forms.Set(f, "txtPrefix", viewPrefix);
             Forms.Set(f, "txtprefixSheet", "N ");
             Forms.Set(f, "txtSheetPrefix", "B");
@@ -43,7 +42,7 @@ namespace RaldeRio.WelneVia.Tests
         public void CopySheet_CopiesTheTickedSheetsNumberedInOrder_WithTitleBlockParametersViewsAndSchedules()
         {
             var doc = Models.Open(Sheets);
-            Forms.Answer("CopySheetForm", f => Fill(f, "N-"));
+            Forms.Answer("CopySheetForm", f => Fill(f, "N-", false, true, true));
             Assert.Equal(Result.Succeeded, Models.Run("CopySheet.CopySheetCommand", doc));
 
             var copies = doc.AllElements.OfType<ViewSheet>().Where(s => s.Id.IntegerValue >= 1000).OrderBy(s => s.SheetNumber).ToList();
@@ -62,15 +61,7 @@ namespace RaldeRio.WelneVia.Tests
         public void CopySheet_ASheetWithoutATitleBlock_IsCopiedWithoutOne()
         {
             var doc = Models.Open(Sheets);
-            Forms.Answer("CopySheetForm", f =>
-            {
-                ((DataGridView)Forms.Find(f, "dgVykresy")).Rows[0].Cells["Select"].Value = true;
-                Forms.Set(f, "txtPrefix", "N-");
-                Forms.Set(f, "txtprefixSheet", "N ");
-                Forms.Set(f, "txtSheetPrefix", "B");
-                Forms.Set(f, "txtSheetNum", "201");
-                Forms.Set(f, "click", "btnCopy");
-            });
+            Forms.Answer("CopySheetForm", f => Fill(f, "N-", true));
             Assert.Equal(Result.Succeeded, Models.Run("CopySheet.CopySheetCommand", doc));
 
             var copy = doc.AllElements.OfType<ViewSheet>().Single(s => s.Id.IntegerValue >= 1000);
@@ -84,7 +75,7 @@ namespace RaldeRio.WelneVia.Tests
         {
             var doc = Models.Open(Sheets);
             bool shown = false;
-            Forms.Answer("CopySheetForm", f => { Fill(f, ""); shown = Forms.Find(f, "lblErrorPrefixView").Visible; f.Close(); });
+            Forms.Answer("CopySheetForm", f => { Fill(f, "", false, true, true); shown = Forms.Find(f, "lblErrorPrefixView").Visible; f.Close(); });
             Assert.Equal(Result.Succeeded, Models.Run("CopySheet.CopySheetCommand", doc));
             Assert.True(shown);
             Assert.Equal(3, doc.AllElements.OfType<ViewSheet>().Count());

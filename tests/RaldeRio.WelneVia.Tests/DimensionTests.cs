@@ -9,16 +9,29 @@ namespace RaldeRio.WelneVia.Tests
     [Collection("WelneVia.Application")]
     public class DimensionTests
     {
-        [Fact]
-        public void DimensionWalls_TwoParallelWallsWithADoor_GiveOverallOpeningsAndWallStrings_AndADoorTag()
+        /// <summary>In the floor plan, picks the wall with the door and the wall parallel to it.</summary>
+        static Document WallsPicked(string extra = "")
         {
-            var doc = RoomsModel.Open();
+            var doc = RoomsModel.Open(extra);
             doc.ActiveView = (View)doc.GetElement(new ElementId(6));
             Answers.Pick(10);                       // the wall with the door
             Answers.Pick(12); Answers.Finish();     // the wall parallel to it
+            return doc;
+        }
+
+        /// <summary>Runs the command on the picked walls with the Setup form's defaults.</summary>
+        static Result DimensionWalls(Document doc)
+        {
             Answers.Point(new XYZ(5, 5, 0));        // the side to dimension: inside the rooms
             Forms.AnswerLine("Setup | click=_btnSet");
-            Assert.Equal(Result.Succeeded, RoomsModel.Run("Dimension.DimensionWalls", doc, out _));
+            return RoomsModel.Run("Dimension.DimensionWalls", doc, out _);
+        }
+
+        [Fact]
+        public void DimensionWalls_TwoParallelWallsWithADoor_GiveOverallOpeningsAndWallStrings_AndADoorTag()
+        {
+            var doc = WallsPicked();
+            Assert.Equal(Result.Succeeded, DimensionWalls(doc));
 
             var dims = doc.AllElements.OfType<Autodesk.Revit.DB.Dimension>().ToList();
             Assert.Equal(3, dims.Count);
@@ -31,18 +44,13 @@ namespace RaldeRio.WelneVia.Tests
         [Fact]
         public void DimensionWalls_WindowTypeWithoutThickness_IsTaggedBesideTheDoor()
         {
-            var doc = RoomsModel.Open(@"
+            var doc = WallsPicked(@"
                 <element id='21' class='FamilySymbol' category='OST_Windows' name='1200 x 1500' family='Window'>
                   <p bip='DOOR_WIDTH' storage='Double' value='4' /><p bip='DOOR_HEIGHT' storage='Double' value='5' /></element>
                 <element id='22' class='FamilyInstance' category='OST_Windows' name='1200 x 1500' type='21' level='1' host='10'><point at='15 0 3' /></element>
                 <element id='23' class='Family' category='OST_WindowTags' name='CS_Popis_vysky_okna_parapetu' />
                 <element id='24' class='FamilySymbol' category='OST_WindowTags' name='Sill' family='CS_Popis_vysky_okna_parapetu' />");
-            doc.ActiveView = (View)doc.GetElement(new ElementId(6));
-            Answers.Pick(10);
-            Answers.Pick(12); Answers.Finish();
-            Answers.Point(new XYZ(5, 5, 0));
-            Forms.AnswerLine("Setup | click=_btnSet");
-            Assert.Equal(Result.Succeeded, RoomsModel.Run("Dimension.DimensionWalls", doc, out _));
+            Assert.Equal(Result.Succeeded, DimensionWalls(doc));
             Assert.Equal(3, doc.AllElements.OfType<Autodesk.Revit.DB.Dimension>().Count());
             Assert.Equal(new[] { 20, 22 }, doc.AllElements.OfType<IndependentTag>().Select(t => t.TaggedLocalElementId.IntegerValue).OrderBy(i => i));
         }
@@ -50,10 +58,7 @@ namespace RaldeRio.WelneVia.Tests
         [Fact]
         public void DimensionWalls_PointPickCancelled_FailsAndClosesItsTransaction()
         {
-            var doc = RoomsModel.Open();
-            doc.ActiveView = (View)doc.GetElement(new ElementId(6));
-            Answers.Pick(10);
-            Answers.Pick(12); Answers.Finish();     // then Escape instead of a point
+            var doc = WallsPicked();                // then Escape instead of a point
             Assert.Equal(Result.Failed, RoomsModel.Run("Dimension.DimensionWalls", doc, out _));
             Assert.DoesNotContain(Answers.Logged, l => l.Contains("left open"));
         }

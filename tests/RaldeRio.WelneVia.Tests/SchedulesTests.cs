@@ -1,6 +1,5 @@
 using System.IO;
 using System.Linq;
-using System.Windows.Forms;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using OfficeOpenXml;
@@ -21,31 +20,32 @@ namespace RaldeRio.WelneVia.Tests
               <field id='1' heading='Mark/Label' param='ALL_MODEL_MARK' /><field id='2' heading='CS_SCHEDULEID' param='CS_SCHEDULEID' /><field id='3' heading='CS_SCHEDULETYPEID' param='CS_SCHEDULETYPEID' /></element>";
 
         /// <summary>Picks the file in the open dialog.</summary>
-        static void Choose(string path) => Forms.Answer("DialogForm", f =>
-        {
-            System.Collections.Generic.IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => All(x).Prepend(x));
-            All(f).OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown).Text = path;
-            Forms.Set(f, "click", "Open");
-        });
+        static void Choose(string path) => Forms.Answer("DialogForm", f => { Forms.Set(f, "file", path); Forms.Set(f, "click", "Open"); });
 
-        [Fact]
-        public void ImportSchedule_WritesTheEditedCellsOfAnExportedWorkbookBack_SkippingAnUnknownSchedule()
+        /// <summary>An exported workbook beside the model: hidden row 1 "heading/field id", then the schedule's body
+        /// (headings, door 300 marked D1-new, then the given door), on each named sheet.</summary>
+        static string Workbook(Document doc, object[] lastDoor, params string[] sheets)
         {
-            var doc = Models.Open(Doors);
             string xlsx = Path.Combine(Path.GetDirectoryName(doc.PathName), "doors.xlsx");
             using (var excel = new ExcelPackage(new FileInfo(xlsx)))
             {
-                // the export's layout: hidden row 1 "heading/field id", then the schedule's body (headings, one row a door)
                 var rows = new[] { new object[] { "Mark/Label/1", "CS_SCHEDULEID/2", "CS_SCHEDULETYPEID/3" }, new object[] { "Mark/Label", "CS_SCHEDULEID", "CS_SCHEDULETYPEID" },
-                                   new object[] { "D1-new", 300, 120 }, new object[] { "D2", 301, 120 } };
-                foreach (var name in new[] { "500-Doors", "999-Gone" })
+                                   new object[] { "D1-new", 300, 120 }, lastDoor };
+                foreach (var name in sheets)
                 {
                     var sheet = excel.Workbook.Worksheets.Add(name);
                     for (int r = 0; r < rows.Length; r++) for (int c = 0; c < 3; c++) sheet.Cells[r + 1, c + 1].Value = rows[r][c];
                 }
                 excel.Save();
             }
-            Choose(xlsx);
+            return xlsx;
+        }
+
+        [Fact]
+        public void ImportSchedule_WritesTheEditedCellsOfAnExportedWorkbookBack_SkippingAnUnknownSchedule()
+        {
+            var doc = Models.Open(Doors);
+            Choose(Workbook(doc, new object[] { "D2", 301, 120 }, "500-Doors", "999-Gone"));
             Assert.Equal(Result.Succeeded, Models.Run("WelneVia.CommandImportSchedule", doc));
             Assert.Equal("D1-new", doc.GetElement(new ElementId(300)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString());
             Assert.Equal("D2", doc.GetElement(new ElementId(301)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString());
@@ -56,16 +56,7 @@ namespace RaldeRio.WelneVia.Tests
         public void ImportSchedule_ARowThatCannotBeWritten_IsNamedToTheUser()
         {
             var doc = Models.Open(Doors);
-            string xlsx = Path.Combine(Path.GetDirectoryName(doc.PathName), "doors.xlsx");
-            using (var excel = new ExcelPackage(new FileInfo(xlsx)))
-            {
-                var rows = new[] { new object[] { "Mark/Label/1", "CS_SCHEDULEID/2", "CS_SCHEDULETYPEID/3" }, new object[] { "Mark/Label", "CS_SCHEDULEID", "CS_SCHEDULETYPEID" },
-                                   new object[] { "D1-new", 300, 120 }, new object[] { "D9", 399, 120 } };   // door 399 was deleted since the export
-                var sheet = excel.Workbook.Worksheets.Add("500-Doors");
-                for (int r = 0; r < rows.Length; r++) for (int c = 0; c < 3; c++) sheet.Cells[r + 1, c + 1].Value = rows[r][c];
-                excel.Save();
-            }
-            Choose(xlsx);
+            Choose(Workbook(doc, new object[] { "D9", 399, 120 }, "500-Doors"));   // door 399 was deleted since the export
             Assert.Equal(Result.Succeeded, Models.Run("WelneVia.CommandImportSchedule", doc));
             Assert.Equal("D1-new", doc.GetElement(new ElementId(300)).get_Parameter(BuiltInParameter.ALL_MODEL_MARK).AsString());
             Assert.Contains(Answers.Logged, l => l.Contains("500-Doors: 4") && !l.Contains(": 2"));
