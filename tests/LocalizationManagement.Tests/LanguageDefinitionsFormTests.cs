@@ -12,12 +12,10 @@ namespace LocalizationManagement.Tests
     {
         private LocalizationManager Create(string culture, string key) 
         {
-            var manager = new LocalizationManager("Main", Folder, new CultureInfo(culture), AssemblyCallType.CallingAssembly, LocalizationLearningMode.DefaultValue);
+            var manager = Create(culture, LocalizationLearningMode.DefaultValue);
             manager.SetString(key, key + " " + culture);
             return manager;
         }
-
-        private static LocalizationManager Reload(string file) => new LocalizationManager(file, LocalizationLearningMode.ProductionRelease);
 
         /// <summary>
         /// Opens the full editor the way a caller does, runs the steps in it and presses OK or Storno.
@@ -63,7 +61,7 @@ namespace LocalizationManagement.Tests
                 var grid = Field<DataGridView>(f, "dg_Languages");
                 grid.ClearSelection();
                 foreach (var row in grid.Rows.Cast<DataGridViewRow>().Where(r => (string)r.Cells[0].Value != "cs-CZ")) row.Selected = true;
-                When(m => m.GetType().Name == "MessageBoxForm", m => m.DialogResult = DialogResult.Yes);
+                WhenMessageBox(m => m.DialogResult = DialogResult.Yes);
                 Field<ToolStripMenuItem>(f, "MenuItemRemoveSelectedLanguage").PerformClick();
                 Assert.Equal(new[] { "cs-CZ" }, grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells[0].Value));
             }));

@@ -9,9 +9,6 @@ namespace LocalizationManagement.Tests
 {
     public class LocalizationManagerTests : FolderTest
     {
-        private LocalizationManager Create(string culture, LocalizationLearningMode mode, string name = "Main") =>
-            new LocalizationManager(name, Folder, new CultureInfo(culture), AssemblyCallType.CallingAssembly, mode);
-
         [Fact]
         public void CreatesTheFileAndReloadsIt()
         {
@@ -33,7 +30,7 @@ namespace LocalizationManagement.Tests
             {
                 new LocalizationManager("Beside", new CultureInfo("cs-CZ"), AssemblyCallType.CallingAssembly, LocalizationLearningMode.DefaultValue).SetString("Hello", "Ahoj");
                 Assert.True(File.Exists(file));
-                Assert.Equal("Ahoj", new LocalizationManager(file, LocalizationLearningMode.ProductionRelease).GetString("Hello"));
+                Assert.Equal("Ahoj", Reload(file).GetString("Hello"));
             }
             finally { File.Delete(file); }
             Assert.Throws<System.NotSupportedException>(() => new LocalizationManager("Beside", new CultureInfo("cs-CZ"), AssemblyCallType.Other, LocalizationLearningMode.DefaultValue));
@@ -102,7 +99,7 @@ namespace LocalizationManagement.Tests
 
             // Release: a language with no file is refused, and the manager keeps its language and strings.
             var release = Create("en-US", LocalizationLearningMode.ProductionRelease);
-            When(f => f.GetType().Name == "MessageBoxForm", f => f.Close());
+            WhenMessageBox(f => f.Close());
             Assert.False(release.SwitchToLanguage("de-DE"));
             Assert.Equal("en-US", release.CultureCode);
             Assert.Equal("Hello", release.GetString("Hello"));
@@ -116,7 +113,7 @@ namespace LocalizationManagement.Tests
                 "<Strings><StringEntry Key=\"A\">1</StringEntry><StringEntry Key=\"A\">2</StringEntry><StringEntry Key=\"B\">3</StringEntry>");
             File.WriteAllText(FileOf("Main", "cs-CZ"), broken);
 
-            When(f => f.GetType().Name == "MessageBoxForm", f => f.Close());
+            WhenMessageBox(f => f.Close());
             var manager = Create("cs-CZ", LocalizationLearningMode.DefaultValue);
             Assert.False(manager.Save());
             manager.SetString("C", "4");

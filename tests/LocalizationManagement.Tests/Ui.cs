@@ -1,8 +1,10 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using RaldeRio.LocalizationManagement;
 using Xunit;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
@@ -20,6 +22,13 @@ namespace LocalizationManagement.Tests
         protected readonly string Folder = Path.Combine(Path.GetTempPath(), "lmtest-" + Guid.NewGuid().ToString("N"));
 
         protected string FileOf(string name, string culture) => Path.Combine(Folder, "Localizations", name + "." + culture + ".elf");
+
+        /// <summary>A manager of that name and culture in the test's folder (its file created or loaded).</summary>
+        protected LocalizationManager Create(string culture, LocalizationLearningMode mode, string name = "Main") =>
+            new LocalizationManager(name, Folder, new CultureInfo(culture), AssemblyCallType.CallingAssembly, mode);
+
+        /// <summary>The file loaded again, in ProductionRelease mode.</summary>
+        protected static LocalizationManager Reload(string file) => new LocalizationManager(file, LocalizationLearningMode.ProductionRelease);
 
         public void Dispose()
         {
@@ -44,6 +53,9 @@ namespace LocalizationManagement.Tests
         }
 
         protected static Timer When<T>(Action<T> act) where T : Form => When(f => f is T, f => act((T)f));
+
+        /// <summary>Once the library's message box shows, runs act on it.</summary>
+        protected static Timer WhenMessageBox(Action<Form> act) => When(f => f.GetType().Name == "MessageBoxForm", act);
 
         protected static T Field<T>(object form, string name) =>
             (T)form.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
