@@ -491,6 +491,7 @@ namespace RaldeRio.LocalizationManagement {
             // An invalid culture code makes the CultureInfo constructor throw. A failed load lands
             // here too: the caller sees false and the manager stays on its language.
             var culture = this.Culture;
+            var country = this.CountryName;
             var file = this.LocalizationFileName;
             var strings = new Dictionary<string, string>(this.StringResources);
             try { // if there's a problem with the culture code specified, quit
@@ -501,6 +502,7 @@ namespace RaldeRio.LocalizationManagement {
             }
             catch {
                 this.Culture = culture;
+                this.CountryName = country;
                 this.LocalizationFileName = file;
                 this.StringResources = strings;
                 return false;

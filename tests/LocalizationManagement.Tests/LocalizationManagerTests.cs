@@ -103,6 +103,13 @@ namespace LocalizationManagement.Tests
             Assert.False(release.SwitchToLanguage("de-DE"));
             Assert.Equal("en-US", release.CultureCode);
             Assert.Equal("Hello", release.GetString("Hello"));
+
+            // A broken file (a key twice) is refused too, and the language keeps its name.
+            Create("fr-FR", LocalizationLearningMode.DefaultValue).SetString("A", "1");
+            File.WriteAllText(FileOf("Main", "fr-FR"), File.ReadAllText(FileOf("Main", "fr-FR")).Replace("</Strings>", "<StringEntry Key=\"A\">2</StringEntry></Strings>"));
+            WhenMessageBox(f => f.Close());
+            Assert.False(release.SwitchToLanguage("fr-FR"));
+            Assert.Equal(new CultureInfo("en-US").DisplayName, release.CountryName);
         }
 
         [Fact]
