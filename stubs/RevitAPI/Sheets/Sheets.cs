@@ -67,7 +67,7 @@ namespace Autodesk.Revit.DB
             doc.AddElement(sheet);
             sheet.SheetNumber = n.ToString();
             if (doc.GetElement(titleBlockTypeId) is FamilySymbol tb)
-                doc.AddElement(new FamilyInstance { Name = tb.Name, Category = tb.Category, OwnerViewId = sheet.Id, Location = new LocationPoint(XYZ.Zero) }).ChangeTypeId(tb.Id);
+                doc.Create.NewFamilyInstance(XYZ.Zero, tb, sheet);
             return sheet;
         }
         public ISet<ElementId> GetAllViewports() => new HashSet<ElementId>(Document.AllElements.OfType<Viewport>().Where(v => v.OwnerViewId == Id).Select(v => v.Id));
