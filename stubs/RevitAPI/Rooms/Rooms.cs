@@ -142,10 +142,10 @@ namespace Autodesk.Revit.DB
         /// <summary>Stand-in: the two faces of a straight wall as lines at its base, left then right of its direction.</summary>
         internal IEnumerable<Line> FaceLines()
         {
-            if (!((Location as LocationCurve)?.Curve is Line l)) yield break;
-            var n = new XYZ(-l.Direction.Y, l.Direction.X, 0) * (Width / 2);
-            yield return Line.CreateBound(l.GetEndPoint(0) + n, l.GetEndPoint(1) + n);
-            yield return Line.CreateBound(l.GetEndPoint(0) - n, l.GetEndPoint(1) - n);
+            if (!(WallBox.Of(this) is WallBox b)) yield break;
+            var n = b.N * b.HalfWidth; var end = ((LocationCurve)Location).Curve.GetEndPoint(1);
+            yield return Line.CreateBound(b.O + n, end + n);
+            yield return Line.CreateBound(b.O - n, end - n);
         }
     }
 

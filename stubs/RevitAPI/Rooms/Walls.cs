@@ -92,8 +92,7 @@ namespace Autodesk.Revit.DB
             var b = HostBox; var op = Opening(b);
             if (op == null) return base.get_Geometry(o);
             var c = new[] { b.World(op[0], -b.HalfWidth, op[2]), b.World(op[1], -b.HalfWidth, op[2]), b.World(op[1], b.HalfWidth, op[2]), b.World(op[0], b.HalfWidth, op[2]) };
-            var lines = Enumerable.Range(0, 4).Select(i => (GeometryObject)Line.CreateBound(c[i], c[(i + 1) % 4]));
-            return new GeometryElement(new GeometryObject[] { new GeometryInstance { SymbolGeometry = new GeometryElement(lines) } });
+            return new GeometryElement(new GeometryObject[] { new GeometryInstance { SymbolGeometry = new GeometryElement(Polygon.Edges(c)) } });
         }
         /// <summary>Where a ray runs inside its panel (DOOR_THICKNESS thick, in the middle of the wall), or null.</summary>
         internal double[] RayInside(XYZ origin, XYZ dir)
