@@ -242,6 +242,12 @@ namespace Autodesk.Revit.DB
             var l = pts.ToList();
             return new BoundingBoxXYZ { Min = new XYZ(l.Min(p => p.X) - pad, l.Min(p => p.Y) - pad, l.Min(p => p.Z) - pad), Max = new XYZ(l.Max(p => p.X) + pad, l.Max(p => p.Y) + pad, l.Max(p => p.Z) + pad) };
         }
+        /// <summary>The box around the boxes (nulls left out); null when there are none.</summary>
+        internal static BoundingBoxXYZ AroundBoxes(IEnumerable<BoundingBoxXYZ> boxes)
+        {
+            var corners = boxes.Where(b => b != null).SelectMany(b => new[] { b.Min, b.Max }).ToList();
+            return corners.Count == 0 ? null : Around(corners);
+        }
     }
     public partial class BoundingBoxUV { public BoundingBoxUV() { } public BoundingBoxUV(double u0, double v0, double u1, double v1) { Min = new UV(u0, v0); Max = new UV(u1, v1); } public UV Min { get; set; } public UV Max { get; set; } }
 

@@ -60,11 +60,7 @@ namespace Autodesk.Revit.DB
     public partial class Group
     {
         /// <summary>The members' boxes together (the group's point when it has none).</summary>
-        public override BoundingBoxXYZ get_BoundingBox(View view)
-        {
-            var boxes = GetMemberIds().Select(m => Document.GetElement(m).get_BoundingBox(view)).Where(b => b != null).ToList();
-            return boxes.Count == 0 ? base.get_BoundingBox(view) : BoundingBoxXYZ.Around(boxes.SelectMany(b => new[] { b.Min, b.Max }));
-        }
+        public override BoundingBoxXYZ get_BoundingBox(View view) => BoundingBoxXYZ.AroundBoxes(GetMemberIds().Select(m => Document.GetElement(m).get_BoundingBox(view))) ?? base.get_BoundingBox(view);
         /// <summary>Frees the members and deletes the group.</summary>
         public ICollection<ElementId> UngroupMembers()
         {
@@ -142,8 +138,8 @@ namespace Autodesk.Revit.Creation
             var owner = members.Select(m => m.OwnerViewId).Distinct().ToList();
             var detail = owner.Count == 1 && owner[0] != ElementId.InvalidElementId;
             var cat = detail ? Category.Of(BuiltInCategory.OST_IOSDetailGroups) : null;
-            var boxes = members.Select(m => m.get_BoundingBox(null)).Where(b => b != null).SelectMany(b => new[] { b.Min, b.Max }).ToList();
-            var center = boxes.Count == 0 ? XYZ.Zero : (BoundingBoxXYZ.Around(boxes).Min + BoundingBoxXYZ.Around(boxes).Max) / 2;
+            var box = BoundingBoxXYZ.AroundBoxes(members.Select(m => m.get_BoundingBox(null)));
+            var center = box == null ? XYZ.Zero : (box.Min + box.Max) / 2;
             var type = Doc.AddElement(new GroupType { Name = "Group " + (Doc.AllElements.OfType<GroupType>().Count() + 1), Category = cat, Template = ids.ToList(), Origin = center });
             var group = Doc.AddElement(new Group { Name = type.Name, Category = cat, OwnerViewId = detail ? owner[0] : ElementId.InvalidElementId, Location = new GroupLocation(center) });
             group.ChangeTypeId(type.Id);
