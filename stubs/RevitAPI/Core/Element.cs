@@ -240,6 +240,8 @@ namespace Autodesk.Revit.DB
             value = v; DisplayText = null;
             return true;
         }
+        /// <summary>Stand-in: the host sets a value it computes (an area, a length): Set with the read-only flag lifted; the parameter is read-only after.</summary>
+        internal void SetComputed(double d) { IsReadOnly = false; Set(d); IsReadOnly = true; }
         public override string ToString() => Definition.Name + "=" + AsValueString();
     }
 }

@@ -142,8 +142,7 @@ namespace Autodesk.Revit.DB
         /// <summary>Keeps the "Length" parameter at the curve's length.</summary>
         internal void UpdateLength()
         {
-            var p = LookupParameter("Length") ?? AddParameter("Length", 0.0);
-            p.IsReadOnly = false; p.Set(((LocationCurve)Location).Curve.Length); p.IsReadOnly = true;
+            (LookupParameter("Length") ?? AddParameter("Length", 0.0)).SetComputed(((LocationCurve)Location).Curve.Length);
         }
         protected internal override void ReadXml(XElement x)
         {

@@ -91,8 +91,7 @@ namespace Autodesk.Revit.DB.Architecture
         {
             var old = boundary; Changing(() => boundary = old);
             boundary = points.ToList();
-            var p = get_Parameter(BuiltInParameter.ROOM_AREA) ?? AddParameter(BuiltInParameter.ROOM_AREA, 0.0, true);
-            p.IsReadOnly = false; p.Set(Polygon.Area(boundary)); p.IsReadOnly = true;
+            (get_Parameter(BuiltInParameter.ROOM_AREA) ?? AddParameter(BuiltInParameter.ROOM_AREA, 0.0, true)).SetComputed(Polygon.Area(boundary));
         }
         protected internal override void ReadXml(XElement x)
         {
