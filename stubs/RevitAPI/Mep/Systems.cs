@@ -26,7 +26,7 @@ namespace Autodesk.Revit.DB
             }
             return seen;
         }
-        static bool IsFitting(Element e) => e.Category?.Id.IntegerValue == (int)BuiltInCategory.OST_DuctFitting || e.Category?.Id.IntegerValue == (int)BuiltInCategory.OST_PipeFitting;
+        static bool IsFitting(Element e) => e.Category?.BuiltInCategory == BuiltInCategory.OST_DuctFitting || e.Category?.BuiltInCategory == BuiltInCategory.OST_PipeFitting;
         ElementSet Set(System.Func<Element, bool> f) { var s = new ElementSet(); foreach (var e in Network().Where(f).OrderBy(e => e.Id.IntegerValue)) s.Insert(e); return s; }
         /// <summary>The ducts or pipes and fittings of the system.</summary>
         internal ElementSet Curves => Set(e => e is MEPCurve || IsFitting(e));
@@ -88,7 +88,7 @@ namespace Autodesk.Revit.Creation
         /// given point, joined to the given connectors; it has a Mark and no length of its own.</summary>
         FamilyInstance NewFitting(string name, XYZ at, Element of, params (XYZ, Connector)[] ends)
         {
-            var cat = Category.Of(of is Pipe || of?.Category?.Id.IntegerValue == (int)BuiltInCategory.OST_PipeCurves ? BuiltInCategory.OST_PipeFitting : BuiltInCategory.OST_DuctFitting);
+            var cat = Category.Of(of is Pipe || of?.Category?.BuiltInCategory == BuiltInCategory.OST_PipeCurves ? BuiltInCategory.OST_PipeFitting : BuiltInCategory.OST_DuctFitting);
             var fi = new FamilyInstance { Name = name, Category = cat, Location = new LocationPoint(at) };
             var type = Doc.AllElements.OfType<FamilySymbol>().FirstOrDefault(s => s.Category == cat);
             if (type != null) fi.ChangeTypeId(type.Id);

@@ -60,7 +60,7 @@ namespace Autodesk.Revit.Creation
         }
         public IndependentTag NewTag(View view, Element element, bool addLeader, TagMode mode, TagOrientation orientation, XYZ point)
         {
-            var c = element.Category?.Id.IntegerValue == (int)BuiltInCategory.OST_Doors ? BuiltInCategory.OST_DoorTags : element.Category?.Id.IntegerValue == (int)BuiltInCategory.OST_Windows ? BuiltInCategory.OST_WindowTags : BuiltInCategory.OST_GenericAnnotation;
+            var c = element.Category?.BuiltInCategory == BuiltInCategory.OST_Doors ? BuiltInCategory.OST_DoorTags : element.Category?.BuiltInCategory == BuiltInCategory.OST_Windows ? BuiltInCategory.OST_WindowTags : BuiltInCategory.OST_GenericAnnotation;
             return Doc.AddElement(new IndependentTag { Category = Category.Of(c), OwnerViewId = view.Id, TaggedLocalElementId = element.Id, Location = new LocationPoint(point) });
         }
     }

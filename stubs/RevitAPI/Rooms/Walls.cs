@@ -41,8 +41,9 @@ namespace Autodesk.Revit.DB
 
     public partial class Wall
     {
-        public IList<ElementId> FindInserts(bool addRectOpenings, bool includeShadows, bool includeEmbeddedWalls, bool includeSharedEmbeddedInserts) =>
-            Document.AllElements.OfType<FamilyInstance>().Where(f => f.HostId == Id).Select(f => f.Id).ToList();
+        /// <summary>The family instances (doors, windows) hosted in the wall.</summary>
+        IEnumerable<FamilyInstance> Inserts => Document.AllElements.OfType<FamilyInstance>().Where(f => f.HostId == Id);
+        public IList<ElementId> FindInserts(bool addRectOpenings, bool includeShadows, bool includeEmbeddedWalls, bool includeSharedEmbeddedInserts) => Inserts.Select(f => f.Id).ToList();
         public override BoundingBoxXYZ get_BoundingBox(View view) => WallBox.Of(this) is WallBox b ? b.Box(0, b.Length, -b.HalfWidth, b.HalfWidth, b.Z0, b.Z1) : base.get_BoundingBox(view);
         /// <summary>A straight wall's geometry: its box as a solid of six faces.</summary>
         public override GeometryElement get_Geometry(Options o)
@@ -62,7 +63,7 @@ namespace Autodesk.Revit.DB
             var parts = new List<double[]>();
             if (box == null) return parts;
             parts.Add(box);
-            foreach (var f in Document.AllElements.OfType<FamilyInstance>().Where(f => f.HostId == Id))
+            foreach (var f in Inserts)
             {
                 var cut = f.Opening(b) is double[] o ? b.Inside(origin, dir, o[0], o[1], -b.HalfWidth - 1, b.HalfWidth + 1, o[2], o[3]) : null;
                 if (cut == null) continue;
